@@ -1,0 +1,314 @@
+Imports BridgeTraderInterfaces
+
+Partial Public Class CBTAccount
+
+    Partial Private Class UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+
+        Public Function OTVlgbmjgIKtlxAYgcZhmFkcClem(accountNumber As String) As IBTAccountBalanceInfo
+            Dim rv As IBTAccountBalanceInfo = Nothing
+
+            If Not yuYdlwhHvGFhquiWciltpSXNEOfs.TryGetValue(accountNumber, rv) Then
+                Dim positions = ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber)
+
+                If positions IsNot Nothing Then
+                    If Not positions.Any Then
+                        rv = New IgcdnLicsaISuirkPpXNrewYUFYL(kvsMhQzpapvKPQfZUrEVaMlwbBAA, accountNumber)
+                    Else
+                        Dim accountMarks = eQiyXlXSkBBgbdUodbSWGqTYonCx(accountNumber)
+
+                        rv = New IgcdnLicsaISuirkPpXNrewYUFYL(kvsMhQzpapvKPQfZUrEVaMlwbBAA, positions, accountMarks)
+                        ' A cached summary is returned as is until this cache entry is replaced,
+                        ' even if the positions change.
+                        yuYdlwhHvGFhquiWciltpSXNEOfs(accountNumber) = rv
+                    End If
+                End If
+            End If
+            Return rv
+        End Function
+
+        Public Function mVNEWAccimsvePkyueNrwDZoMRFK(accountNumber As String) As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+            Return mVNEWAccimsvePkyueNrwDZoMRFK(ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber))
+        End Function
+
+        Public Function mVNEWAccimsvePkyueNrwDZoMRFK() As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+            Return mVNEWAccimsvePkyueNrwDZoMRFK(uFWhDwzOHEgaaIbuvQJXpVNOlHdFb)
+        End Function
+
+        ''' <summary>
+        ''' A null sequence gives an empty container bound to the same trader.
+        ''' </summary>
+        Private Function mVNEWAccimsvePkyueNrwDZoMRFK(positions As IEnumerable(Of IBTPosition)) As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+            Dim rv As New UsyxWHEINKLcTZpoKBtyUWFsiIkBA(kvsMhQzpapvKPQfZUrEVaMlwbBAA)
+
+            If positions IsNot Nothing Then
+                For Each position In positions
+                    rv.wPcvETXVGaWqHnnptfoKAvhtYtMaA(position)
+                Next
+            End If
+            Return rv
+        End Function
+
+        Public ReadOnly Property yNVrCWACzKDrgdvlcpYmBZdDSYNeA As String
+            Get
+                ' An unset or empty currency falls back to the trader's base currency.
+                If Not String.IsNullOrEmpty(eMGEPNwslCOAuzxyiifwxEQFMFqQ) Then
+
+                    Return eMGEPNwslCOAuzxyiifwxEQFMFqQ
+                Else
+
+                    Return kvsMhQzpapvKPQfZUrEVaMlwbBAA.BaseCurrency
+                End If
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' This and the accessors below return the fields themselves, not copies. Changes made by
+        ''' callers alter this object's state.
+        ''' </summary>
+        Public Function wfkSniuKwxlabRvwgzWvtESkBGVh() As Dictionary(Of Long, IBTPosition)
+            Return aXKCyMZyapOrUnONKErCyfilRWQe
+        End Function
+
+        Public Function ptgiuUSwmtmGLPBjNNpkfFAbPDuB() As List(Of IBTPosition)
+            Return uFWhDwzOHEgaaIbuvQJXpVNOlHdFb
+        End Function
+
+        Public Function cYJGuvbKGXjBXuaALFZfHeIEGhshb() As Dictionary(Of String, List(Of IBTPosition))
+            Return kfORVIotHZbgTEdIkAoSKIRnceUQ
+        End Function
+
+        Public Function cHYCZujruXhgoUInGgulGQuNehLFA() As List(Of IBTPosition)
+            Return SlucFRgbGPACBytQvhqnXyNsEzVl
+        End Function
+
+        Public Function NNMbPLBpXrpgcaRAmQKTQicoNPsI() As List(Of IBTOpenPosition)
+            Return DGHmbTHbKEIAeBWDrPoxFGNLvNXsA
+        End Function
+
+        Public Function ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber As String) As IEnumerable(Of IBTPosition)
+            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(accountNumber, piTEZczhQlThGRkLnvyWYfjrOsrJ.Account)
+        End Function
+
+        Public Function OKrilTULhEuuiVaaxiSWADromfbbb(accountNumbers As IEnumerable(Of String)) As IEnumerable(Of IBTPosition)
+            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(accountNumbers, piTEZczhQlThGRkLnvyWYfjrOsrJ.Account)
+        End Function
+
+        Public Function SXnHLiZiPjyaBdrKehcQZQpPdOlbA(product As String) As IEnumerable(Of IBTPosition)
+            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(product, piTEZczhQlThGRkLnvyWYfjrOsrJ.Product)
+        End Function
+
+        Public Function lgLvENVBxDQwfxYXqoqCrQYNDyYr(products As IEnumerable(Of String)) As IEnumerable(Of IBTPosition)
+            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(products, piTEZczhQlThGRkLnvyWYfjrOsrJ.Product)
+        End Function
+
+        Private Function LbFPUuWMQtuneyGncaCkHQdCIvqb(key As String, kind As piTEZczhQlThGRkLnvyWYfjrOsrJ) As IEnumerable(Of IBTPosition)
+            Dim positions As List(Of IBTPosition) = Nothing
+
+            ' A null or empty key yields no positions.
+            If Not String.IsNullOrEmpty(key) Then
+                Select Case kind
+                    Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Account
+                        kfORVIotHZbgTEdIkAoSKIRnceUQ.TryGetValue(key, positions)
+                    Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Product
+                        laNfFkMifGezvCSzVKLtAzCVgdjD.TryGetValue(key, positions)
+                End Select
+            End If
+
+            ' The result is never Nothing. It is the stored list itself when found, so later
+            ' changes to that list show through.
+            Return If(positions, Enumerable.Empty(Of IBTPosition)())
+        End Function
+
+        Private Function LbFPUuWMQtuneyGncaCkHQdCIvqb(keys As IEnumerable(Of String), kind As piTEZczhQlThGRkLnvyWYfjrOsrJ) As IEnumerable(Of IBTPosition)
+            Dim result As IEnumerable(Of IBTPosition)
+
+            ' Null or empty keys return the whole list instead of an empty result. Account
+            ' filtering reads the list held in SlucFRgbGPACBytQvhqnXyNsEzVl, while product
+            ' filtering reads uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.
+            If keys?.Any Then
+                If keys.Count = 1 Then
+                    result = LbFPUuWMQtuneyGncaCkHQdCIvqb(keys.First, kind)
+                Else
+                    ' The filter is lazy. It is evaluated on enumeration against the list as it is
+                    ' then, and it calls keys.Contains for each position. Keys may be enumerated
+                    ' several times, so pass a materialized collection.
+                    Select Case kind
+                        Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Account
+                            result = SlucFRgbGPACBytQvhqnXyNsEzVl.Where(Function(p) keys.Contains(p.AccountNumber))
+                        Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Product
+                            result = uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.Where(Function(p) keys.Contains(p.Product))
+                        Case Else
+                            result = Enumerable.Empty(Of IBTPosition)()
+                    End Select
+                End If
+            Else
+                Select Case kind
+                    Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Account
+                        result = SlucFRgbGPACBytQvhqnXyNsEzVl
+                    Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Product
+                        result = uFWhDwzOHEgaaIbuvQJXpVNOlHdFb
+                    Case Else
+                        result = Enumerable.Empty(Of IBTPosition)()
+                End Select
+            End If
+
+            Return result
+        End Function
+
+        Public Function eQiyXlXSkBBgbdUodbSWGqTYonCx(accountNumber As String) As YSwmuywrMEbdBtLmaOkNkoTfeiko
+            Dim acccountMarks As YSwmuywrMEbdBtLmaOkNkoTfeiko = Nothing
+
+            ' A null or empty account number returns Nothing instead of throwing on the dictionary
+            ' lookup.
+            If Not String.IsNullOrEmpty(accountNumber) Then
+                oFQQRFClPxbJZKKBWfMfLibATMOV.TryGetValue(accountNumber, acccountMarks)
+
+            End If
+            Return acccountMarks
+        End Function
+
+        Public Function fyTRwvCyrlwmBMeFNAwGpFLBFany() As IEnumerable(Of String)
+            ' These return live key collections. Changing the dictionary while enumerating one
+            ' throws.
+            Return palKYUhTxvSUVPIjDgLqaxPiCJLX.Keys
+        End Function
+
+        Public Function hMNYeATMBfSRaPLHaUNKRwobelBR() As IEnumerable(Of String)
+            Return SUFSdKkkEaEtUbStQNJLRimEHDRX.Keys
+        End Function
+
+        Public Function kfJEFpLdlXGKzaRXJfBdprewOeMK() As IEnumerable(Of String)
+            Return XkDZmzIaPgBtTkkaLsRzBByjCAaQc.Keys
+        End Function
+
+        Public Function HAAetiQyavCbeTozmwAXHQwfoDAl() As IEnumerable(Of String)
+            Return oFQQRFClPxbJZKKBWfMfLibATMOV.Keys
+        End Function
+
+        Public Function EfZerVroUsEEJqYjOlbIfmpbuojM(key As String) As Boolean
+            Return oFQQRFClPxbJZKKBWfMfLibATMOV.ContainsKey(key)
+        End Function
+
+        Public Function ovsWtUmtuLDjMcyJKDKkIoPzdyYx() As HashSet(Of String)
+            Return OavruEeNaNcjQFvFztTMHhOjToce
+        End Function
+
+        Public Function gBAeeTgpWOjuiOtLnpSRfmvKxdyEc() As HashSet(Of String)
+            Return dHWFmzPlbMWysvjfZHNtjkwTqlzJ
+        End Function
+
+        Public Function ZaZRnxYcNnIVdymIlDbUHffeaIawA() As Dictionary(Of raBfkvIrFbsdRvyUyzevTLBwYWURA, Double)
+            Return jeIrkyQDsSKfhHtpTLPMOnjUDnjfA
+        End Function
+
+        Public Function vvuRZkNZIpmiHubssMkSzEJUurOu(orderId As Long) As IBTOpenPosition
+            Dim rv As IBTPosition = Nothing
+            aXKCyMZyapOrUnONKErCyfilRWQe.TryGetValue(orderId, rv)
+            ' Returns Nothing both when the order id is unknown and when the stored position is
+            ' not an IBTOpenPosition.
+            Return TryCast(rv, IBTOpenPosition)
+        End Function
+
+    End Class
+
+    Private Class bDOfQbbukVHGGUYPnMoQuLVbnTUB
+        Public ReadOnly dkDcSemahsQpXYdiwIHYKnFwqEYH As BridgeTraderReportCoverages
+        Public ReadOnly ghbuGHfqLgytgWtfgksChTBhDEXs As DateTime
+        Public ReadOnly JVKGmJGLrEbivRWExZZzsCtzCNqjA As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+
+        ''' <summary>
+        ''' The trader is only read here, so passing it ByRef does not let this constructor replace
+        ''' the caller's variable.
+        ''' </summary>
+        Public Sub New(reportTime As DateTime, coverages As BridgeTraderReportCoverages, ByRef trader As IBridgeTrader)
+            ghbuGHfqLgytgWtfgksChTBhDEXs = reportTime
+            dkDcSemahsQpXYdiwIHYKnFwqEYH = coverages
+            ' Each instance starts with its own empty position container for the given trader.
+            JVKGmJGLrEbivRWExZZzsCtzCNqjA = New UsyxWHEINKLcTZpoKBtyUWFsiIkBA(trader)
+        End Sub
+    End Class
+
+    Private Class mTjvTIfLrnCSmipRvPaSQLMvAIyBb
+        Public ReadOnly fmtyNoIBAPGPWbRjbWtxPUULjYOqA As Boolean
+        Public ReadOnly KDvFNikWiEshqVWNxIehuVutHWZpA As String
+
+        Public Sub New(flag As Boolean, text As String)
+            fmtyNoIBAPGPWbRjbWtxPUULjYOqA = flag
+            KDvFNikWiEshqVWNxIehuVutHWZpA = text
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' Holds option values per position and integer key, each valid for thirty seconds after it was
+    ''' last set.
+    ''' </summary>
+    Private Class dsmGADMLBGKJSRcZwBtcEIfppMzi
+        Private m_Values As Dictionary(Of IBTPosition, Dictionary(Of Integer, dBWkipOFRtFxCGMvKxgwkBSMXErTA))
+
+        Public Sub New()
+            m_Values = New Dictionary(Of IBTPosition, Dictionary(Of Integer, dBWkipOFRtFxCGMvKxgwkBSMXErTA))
+        End Sub
+
+        Default Public Property Item(position As IBTPosition, key As Integer) As Double?
+            Get
+                Dim rv As Double? = Nothing
+
+                ' Positions that are not options are never stored, so the getter always returns
+                ' Nothing for them.
+                If position.isOption Then
+                    If m_Values.ContainsKey(position) Then
+                        Dim byKey = m_Values(position)
+                        If byKey.ContainsKey(key) Then
+                            Dim entry = byKey(key)
+                            ' The check is inclusive, so a value is still returned at exactly its
+                            ' expiry instant. Expired entries are never removed here; they are
+                            ' only skipped, so a read after expiry returns Nothing until the next
+                            ' set.
+                            If DateTime.UtcNow <= entry.udjjIixdCKSDKscwRZwikkwZdDwd Then
+                                rv = entry.GHSRwyAqrOeenIIVjacLcXNPVBYLA
+                            End If
+                        End If
+                    End If
+                End If
+                Return rv
+            End Get
+            Set(value As Double?)
+                ' The setter ignores values for positions that are not options.
+                If position.isOption Then
+                    Dim byKey As Dictionary(Of Integer, dBWkipOFRtFxCGMvKxgwkBSMXErTA) = Nothing
+
+                    ' Positions are keyed by the equality of IBTPosition, so an equal but distinct
+                    ' position object finds the same values.
+                    If Not m_Values.TryGetValue(position, byKey) Then
+                        byKey = New Dictionary(Of Integer, dBWkipOFRtFxCGMvKxgwkBSMXErTA)
+                        m_Values.Add(position, byKey)
+                    End If
+
+                    If byKey IsNot Nothing Then
+                        ' Setting Nothing removes only that key. The per-position dictionary
+                        ' stays, even when it becomes empty.
+                        If Not value.HasValue Then
+                            If byKey.ContainsKey(key) Then
+                                byKey.Remove(key)
+                            End If
+                        Else
+                            Dim entry As dBWkipOFRtFxCGMvKxgwkBSMXErTA
+                            If Not byKey.TryGetValue(key, entry) Then
+                                entry = New dBWkipOFRtFxCGMvKxgwkBSMXErTA()
+                                byKey.Add(key, entry)
+                            End If
+                            entry.GHSRwyAqrOeenIIVjacLcXNPVBYLA = value.GetValueOrDefault
+                            ' Every set restarts the thirty-second window. For example, a value
+                            ' set at 10:00:00 UTC is readable through 10:00:30 UTC.
+                            entry.udjjIixdCKSDKscwRZwikkwZdDwd = DateTime.UtcNow.AddSeconds(30)
+                            ' Writing the entry back keeps the update if the entry type is a value
+                            ' type; if it is a reference type, this does nothing extra.
+                            byKey(key) = entry
+                        End If
+                    End If
+                End If
+            End Set
+        End Property
+    End Class
+
+End Class

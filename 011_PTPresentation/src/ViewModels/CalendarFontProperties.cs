@@ -1,0 +1,12 @@
+namespace PTPresentation.ViewModels
+{
+    /// <summary>
+    /// Font keys for the calendar body, header and week-day names.
+    /// </summary>
+    public enum CalendarFontProperties
+    {
+        BodyFont,
+        HeaderFont,
+        WeekNameFont
+    }
+}

@@ -1,0 +1,13 @@
+namespace PTPresentation.ViewModels
+{
+    /// <summary>
+    /// Colour keys for the context menu on the main form.
+    /// </summary>
+    public enum MainFormColorProperties
+    {
+        ContextMenuItemBackColor,
+        ContextMenuItemSelectedForeColor,
+        ContextMenuItemSelectedBackColor,
+        ContextMenuBorderColor
+    }
+}

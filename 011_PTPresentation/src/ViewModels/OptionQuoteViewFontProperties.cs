@@ -1,0 +1,16 @@
+namespace PTPresentation.ViewModels
+{
+    /// <summary>
+    /// Font keys for the option quote view.
+    /// </summary>
+    public enum OptionQuoteViewFontProperties
+    {
+        MainHeaderFont,
+        BidAskHeaderFont,
+        BelowTheMoneyFont,
+        AboveTheMoneyFont,
+        StrikeFont,
+        QuoteTitleFont,
+        QuoteSpreadFont
+    }
+}

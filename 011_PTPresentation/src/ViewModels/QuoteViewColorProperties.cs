@@ -1,0 +1,15 @@
+namespace PTPresentation.ViewModels
+{
+    /// <summary>
+    /// Colour keys for the quote view, covering the finder, expander, instrument and overlay text.
+    /// </summary>
+    public enum QuoteViewColorProperties
+    {
+        QuoteViewBackgroundColor,
+        InstrumentFinderBackgroundColor,
+        ExpanderBackgroundColor,
+        InstrumentBackgroundColor,
+        OverlayTextColor,
+        OverlayGlowColor
+    }
+}

@@ -1,0 +1,26 @@
+namespace PTPresentation.ViewModels
+{
+    /// <summary>
+    /// Colour keys for general window controls. The scroll bar has separate values for the hover,
+    /// pressed and disabled states.
+    /// </summary>
+    public enum WindowColorProperties
+    {
+        DropDownHighlightColor,
+        TextBoxBackColor,
+        TextBoxReadOnlyBackColor,
+        ScrollBarBackColor,
+        ScrollBarBorderColor,
+        ScrollBarDisabledBorderColor,
+        ScrollBarThumbColor,
+        ScrollBarThumbHoverColor,
+        ScrollBarThumbPressedColor,
+        ScrollBarArrowColor,
+        ScrollBarArrowHoverColor,
+        ScrollBarArrowPressedColor,
+        ScrollBarArrowDisabledColor,
+        ScrollBarArrowBackColor,
+        ScrollBarArrowHoverBackColor,
+        ScrollBarArrowPressedBackColor
+    }
+}
