@@ -482,8 +482,8 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
     Protected Overridable Sub Table_ColumnChanging(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         If e.Row.RowState <> DataRowState.Detached Then
             Dim colType As ptGridColumnType = CType(e.Column.ExtendedProperties("cellType"), ptGridColumnType)
-            If colType = ptStrings.GridColumnExtendedProperties.ptGridColumnType.HigherLowerColorStyle Or colType =
-                ptStrings.GridColumnExtendedProperties.ptGridColumnType.HigherLowerColorStyleAndLink Then
+            If colType = ptGridColumnType.HigherLowerColorStyle Or colType =
+                ptGridColumnType.HigherLowerColorStyleAndLink Then
 
                 Using ApplicationModel.CreateBenchmarkingSection(m_tableEventHandlerBM, "colchanging-updatecolorstyle")
                     'check if the value under this cell has increased/decreased, and set a flag

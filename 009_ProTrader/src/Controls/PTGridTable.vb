@@ -112,6 +112,18 @@ Public Class PTGridRow
 	End Property
 
 	''' <summary>
+	''' The default property under the name some forms use.
+	''' </summary>
+	Public Property idxValue(key As String) As Object
+		Get
+			Return Me.Item(key)
+		End Get
+		Set(value As Object)
+			Me.Item(key) = value
+		End Set
+	End Property
+
+	''' <summary>
 	''' Like Dictionary.Add, throws when the key already exists.
 	''' </summary>
 	Public Shadows Sub Add(key As String, value As Object)

@@ -524,7 +524,7 @@ Namespace Forms
         Protected Overridable Sub OnLoadCore()
             'placeholder For | overrides Of OnLoadCore, allowing subclasses To focus only on The loading logic + initialization
         End Sub
-        Public Function CaptionText() As String
+        Public Function CaptionText() As String Implements Controls.IPTRadDockHostedControl.CaptionText
             '-----------------------------------------------------------------------------
             Return Me.Text
         End Function

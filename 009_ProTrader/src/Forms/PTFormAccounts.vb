@@ -625,7 +625,7 @@ Public Class PTFormAccounts
             If percentValue Is Nothing Then
                 e.DisplayText = mStrings.GetValue("lbl.no.applicable")
             ElseIf Not Double.IsNaN(percentValue.Value) Then
-                e.DisplayText = Format(percentValue.GetValueOrDefault(0.0), "0.00 %")
+                e.DisplayText = Microsoft.VisualBasic.Format(percentValue.GetValueOrDefault(0.0), "0.00 %")
             Else
                 e.DisplayText = String.Empty
             End If

@@ -282,7 +282,7 @@ Namespace Forms
 			pricesRow.Add("col.high.low.mid", companyPrice.Prices.CalcData(CalcValueTypes.ptPrice_Avg))
 			' The "%" format multiplies by 100, so this value is shown as a fraction. For example,
 			' 0.0123 shows as "1.23 %".
-			pricesRow.Add("col.percent.chg", Format(companyPrice.Prices.CalcData(CalcValueTypes.ptPrice_PC), "0.00 %"))
+			pricesRow.Add("col.percent.chg", Microsoft.VisualBasic.Format(companyPrice.Prices.CalcData(CalcValueTypes.ptPrice_PC), "0.00 %"))
 			pricesRow.Add("col.time", companyPrice.Prices.TradeDate)
 			pricesRow.Add("col.party", Prices.BankName)
 
@@ -295,8 +295,8 @@ Namespace Forms
 			pricesRow.Add("col.pip.dollar", mApplication.GetPipValue(symbolName, "USD", calcDate, mIsHistoricalData))
 
 			'Interests on cost of carry 
-			pricesRow.Add("col.int.long.percentage", Format(longInterestPercentage / 100, "0.00 %"))
-			pricesRow.Add("col.int.short.percentage", Format(shortInterestPercentage / 100, "0.00 %"))
+			pricesRow.Add("col.int.long.percentage", Microsoft.VisualBasic.Format(longInterestPercentage / 100, "0.00 %"))
+			pricesRow.Add("col.int.short.percentage", Microsoft.VisualBasic.Format(shortInterestPercentage / 100, "0.00 %"))
 			' Plug in the source currency code in GetExchangerate(primay asset currency) to get the cross rate
 			Dim crossRate As Double = mApplication.GetExchangeRate(Prices.Symbol, currencyCode, calcDate, mIsHistoricalData)
 			' Daily carry in base currency: spot × yearly rate × cross rate × last price, spread

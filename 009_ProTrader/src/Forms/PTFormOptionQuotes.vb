@@ -372,12 +372,12 @@ Public Class PTFormOptionQuotes
                     Else
                         sb.Append(vbTab)
                     End If
-                    sb.Append(vbTab & FormatValueWithDecimals(lBItem.value.Raw, decimalValid) & vbTab & vbTab & Format(lBItem.volatility.Trader, "0.00 %") & vbTab & "|  ")
+                    sb.Append(vbTab & FormatValueWithDecimals(lBItem.value.Raw, decimalValid) & vbTab & vbTab & Microsoft.VisualBasic.Format(lBItem.volatility.Trader, "0.00 %") & vbTab & "|  ")
                 End If
                 If lAItem Is Nothing Then
                     sb.Append(vbTab & vbTab & vbTab & vbTab)
                 Else
-                    sb.Append(Format(lAItem.volatility.Trader, "0.00 %") & "  " & vbTab & FormatValueWithDecimals(lAItem.value.Raw, decimalValid))
+                    sb.Append(Microsoft.VisualBasic.Format(lAItem.volatility.Trader, "0.00 %") & "  " & vbTab & FormatValueWithDecimals(lAItem.value.Raw, decimalValid))
                     If Not String.IsNullOrEmpty(lAItem.StatusText) Then
                         sb.Append(vbTab & "   " & lAItem.feedInfoUsed.ShortName & "*" & lAItem.StatusText)
                     Else
@@ -523,10 +523,10 @@ Public Class PTFormOptionQuotes
                         End If
                         If PtGridOptionView("col.bid.vol") Then
                             ' Shows the volatility of the first depth entry on each side.
-                            update("col.bid.vol") = Format(CType(optQuote, MibeVanPrices.COptionQuote).OptionDepth(PriceValueTypes.bid)(0).volatility.Trader, "0.00 %")
+                            update("col.bid.vol") = Microsoft.VisualBasic.Format(CType(optQuote, MibeVanPrices.COptionQuote).OptionDepth(PriceValueTypes.bid)(0).volatility.Trader, "0.00 %")
                         End If
                         If PtGridOptionView("col.ask.vol") Then
-                            update("col.ask.vol") = Format(CType(optQuote, MibeVanPrices.COptionQuote).OptionDepth(PriceValueTypes.ask)(0).volatility.Trader, "0.00 %")
+                            update("col.ask.vol") = Microsoft.VisualBasic.Format(CType(optQuote, MibeVanPrices.COptionQuote).OptionDepth(PriceValueTypes.ask)(0).volatility.Trader, "0.00 %")
                         End If
 
                         If PtGridOptionView("col.chg") Then
@@ -534,7 +534,7 @@ Public Class PTFormOptionQuotes
                         End If
 
                         If PtGridOptionView("col.prob.percentage") Then
-                            update("col.prob.percentage") = Format(optQuote.OptionCalcData(OptionCalcValueTypes.percentProbability), "0.00 %")
+                            update("col.prob.percentage") = Microsoft.VisualBasic.Format(optQuote.OptionCalcData(OptionCalcValueTypes.percentProbability), "0.00 %")
                         End If
                         If PtGridOptionView("col.range") Then
                             update("col.range") = optQuote.CalcData(CalcValueTypes.range)
@@ -558,13 +558,13 @@ Public Class PTFormOptionQuotes
                             update("col.vega") = optQuote.GreekData(GreekValueTypes.vega)
                         End If
                         If PtGridOptionView("col.volatility.percent") Then
-                            update("col.volatility.percent") = Format(optQuote.OptionCalcData(OptionCalcValueTypes.volatility), "0.00 %")
+                            update("col.volatility.percent") = Microsoft.VisualBasic.Format(optQuote.OptionCalcData(OptionCalcValueTypes.volatility), "0.00 %")
                         End If
                         If PtGridOptionView("col.skew.percent") Then
-                            update("col.skew.percent") = Format(optQuote.OptionCalcData(OptionCalcValueTypes.skew), "0.00 %")
+                            update("col.skew.percent") = Microsoft.VisualBasic.Format(optQuote.OptionCalcData(OptionCalcValueTypes.skew), "0.00 %")
                         End If
                         If PtGridOptionView("col.percent.chg") Then
-                            update("col.percent.chg") = Format(optQuote.CalcData(CalcValueTypes.percent), "0.00 %")
+                            update("col.percent.chg") = Microsoft.VisualBasic.Format(optQuote.CalcData(CalcValueTypes.percent), "0.00 %")
                         End If
                         If PtGridOptionView("col.spread") Then
                             update("col.spread") = optQuote.CalcData(CalcValueTypes.spread)

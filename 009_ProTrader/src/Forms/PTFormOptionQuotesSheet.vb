@@ -355,20 +355,20 @@ Public Class PTFormOptionQuotesSheet
         End If
 
         PtGridOptionDE.Visible = True
-        PtGridOptionView.CreateDataColumn("col.cross.rate", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Far, Controls.ptGridColumnType.NotShownInGrid, Controls.ptGridFormatType.Normal, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
-        PtGridOptionView.CreateDataColumn("strike_precision", GetType(Object), Nothing, DevExpress.Utils.HorzAlignment.Far, Controls.ptGridColumnType.NotShownInGrid, Controls.ptGridFormatType.Normal, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
-        PtGridOptionView.CreateDataColumn("col.strike", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, Controls.ptGridColumnType.Normal, Controls.ptGridFormatType.StrikePriceString, False, 0, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, "strike_precision", Nothing, Nothing)
+        PtGridOptionView.CreateDataColumn("col.cross.rate", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Far, ProTrader.Controls.ptGridColumnType.NotShownInGrid, ProTrader.Controls.ptGridFormatType.Normal, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
+        PtGridOptionView.CreateDataColumn("strike_precision", GetType(Object), Nothing, DevExpress.Utils.HorzAlignment.Far, ProTrader.Controls.ptGridColumnType.NotShownInGrid, ProTrader.Controls.ptGridFormatType.Normal, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
+        PtGridOptionView.CreateDataColumn("col.strike", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, ProTrader.Controls.ptGridColumnType.Normal, ProTrader.Controls.ptGridFormatType.StrikePriceString, False, 0, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, "strike_precision", Nothing, Nothing)
 
         For k As Integer = 1 To mExpiryCount
             ' This hidden column holds the IOptionQuote for expiry k. It is read back on a link
             ' click, on tooltip hover and when the grid is filled.
-            PtGridOptionView.CreateDataColumn(String.Format("oq-{0}", k), GetType(Object), New String() {k, "oq"}, DevExpress.Utils.HorzAlignment.Far, Controls.ptGridColumnType.NotShownInGrid, Controls.ptGridFormatType.Normal, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
+            PtGridOptionView.CreateDataColumn(String.Format("oq-{0}", k), GetType(Object), New String() {k, "oq"}, DevExpress.Utils.HorzAlignment.Far, ProTrader.Controls.ptGridColumnType.NotShownInGrid, ProTrader.Controls.ptGridFormatType.Normal, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
             ' Column names are 2k-1 for bid and 2k for ask, so expiry 3 gives "5" and "6". The
             ' band path {k, field} puts each column under a child band named by the field, inside
             ' a parent band named by k. GetExpiryForColumn and GetFieldNameForColumn read those
             ' two names back, so the path must keep this shape.
-            PtGridOptionView.CreateDataColumn(CStr(2 * k - 1), GetType(Decimal), New String() {k, "col.bid"}, DevExpress.Utils.HorzAlignment.Far, Controls.ptGridColumnType.Link, Controls.ptGridFormatType.ProductPriceString, False, 2 * k - 1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, "col.cross.rate", "lbl.no.bid", 21)
-            PtGridOptionView.CreateDataColumn(CStr(2 * k), GetType(Decimal), New String() {k, "col.ask"}, DevExpress.Utils.HorzAlignment.Far, Controls.ptGridColumnType.Link, Controls.ptGridFormatType.ProductPriceString, False, 2 * k, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, "col.cross.rate", "lbl.no.offer", 3)
+            PtGridOptionView.CreateDataColumn(CStr(2 * k - 1), GetType(Decimal), New String() {k, "col.bid"}, DevExpress.Utils.HorzAlignment.Far, ProTrader.Controls.ptGridColumnType.Link, ProTrader.Controls.ptGridFormatType.ProductPriceString, False, 2 * k - 1, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, "col.cross.rate", "lbl.no.bid", 21)
+            PtGridOptionView.CreateDataColumn(CStr(2 * k), GetType(Decimal), New String() {k, "col.ask"}, DevExpress.Utils.HorzAlignment.Far, ProTrader.Controls.ptGridColumnType.Link, ProTrader.Controls.ptGridFormatType.ProductPriceString, False, 2 * k, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, "col.cross.rate", "lbl.no.offer", 3)
         Next
 
         PtGridOptionView.CreateLayout(DockStyle.Fill, DevExpress.Utils.WordWrap.NoWrap)

@@ -401,7 +401,7 @@ Partial Public Class PTFormOrder
 #Region " Form Initialization "
 
     ' For spot only
-    Public Overloads Sub InitializeForm(ByVal operationType As PTOrderOperationType, ByVal requestedPriceSpotLimit As Double, Optional ByVal product As String = "", Optional ByVal customOrderSize As Integer = 0)
+    Public Overloads Sub InitializeForm(ByVal operationType As PTOrderOperationType, ByVal requestedPriceSpotLimit As Double, Optional ByVal product As String = "", Optional ByVal customOrderSize As Integer = 0) Implements IOrderForm.InitializeForm
         ' The flag is read in OnLoadCore, which then applies the spot limit price.
         mOpenAsSpotLimitOrder = True
         mRequestedPriceForSpotLimit = requestedPriceSpotLimit
@@ -410,7 +410,7 @@ Partial Public Class PTFormOrder
 
     ' For cash and options
     ' The default values open a Cash BUY ticket
-    Public Overloads Sub InitializeForm(ByVal operationType As PTOrderOperationType, Optional ByVal product As String = "", Optional ByVal customOrderSize As Integer = 0, Optional ByRef position As IBTOpenPosition = Nothing, Optional ByVal optionType As fxbOptionType = fxbOptionType.fxbOptionCall, Optional ByVal strike As Double = 0, Optional ByVal tenor As String = "")
+    Public Overloads Sub InitializeForm(ByVal operationType As PTOrderOperationType, Optional ByVal product As String = "", Optional ByVal customOrderSize As Integer = 0, Optional ByRef position As IBTOpenPosition = Nothing, Optional ByVal optionType As fxbOptionType = fxbOptionType.fxbOptionCall, Optional ByVal strike As Double = 0, Optional ByVal tenor As String = "") Implements IOrderForm.InitializeForm
 
         If Me.DesignMode Then Exit Sub
 

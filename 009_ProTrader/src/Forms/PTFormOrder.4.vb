@@ -485,8 +485,6 @@ Partial Public Class PTFormOrder
 
     End Sub
 
-    Private Delegate Sub dlgUpdateStrike(ByVal price As FxBPricesInterfaces.IPrices)
-
     ''' <param name="productChanged">useful to always bump strikes default without prodChanged producer may need to keep a cache of value or something</param>
     Private Sub UpdateStrike( _
       ByRef price As FxBPricesInterfaces.IPrices, _

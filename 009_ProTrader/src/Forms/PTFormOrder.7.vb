@@ -462,8 +462,6 @@ Namespace Forms
         Private Delegate Sub UpdateSellTextDelegate(ByVal sellText As String)
         Private Delegate Sub UpdateBuyTextDelegate(ByVal buyText As String)
         Private Delegate Sub UpdateExpiryDelegate()
-        Private Delegate Sub dlgButtonEnabled(ByVal IsEnabled As Boolean, ByRef btn As DevExpress.XtraEditors.SimpleButton)
         Private Delegate Sub dlgUpdateStrike(ByRef price As FxBPricesInterfaces.IPrices)
-        Private Delegate Sub dlgSetStatus(ByVal text As String)
     End Class
 End Namespace

@@ -13,26 +13,26 @@ Module PTPresentationStyleMapper
    ''' Bold is a weight, not a WPF style, so it maps to Normal here and is handled by GetFontWeight.
    ''' Only exact combinations match: Italic Or Underline falls to Case Else and gives Normal.
    ''' </summary>
-   Public Function GetFontStyle(ByVal style As Drawing.FontStyle) As Windows.FontStyle
+   Public Function GetFontStyle(ByVal style As System.Drawing.FontStyle) As Windows.FontStyle
       Select Case style
-         Case Drawing.FontStyle.Bold
+         Case System.Drawing.FontStyle.Bold
             Return Windows.FontStyles.Normal
-         Case Drawing.FontStyle.Bold Or Drawing.FontStyle.Italic
+         Case System.Drawing.FontStyle.Bold Or System.Drawing.FontStyle.Italic
             Return Windows.FontStyles.Italic
-         Case Drawing.FontStyle.Regular
+         Case System.Drawing.FontStyle.Regular
             Return Windows.FontStyles.Normal
-         Case Drawing.FontStyle.Italic
+         Case System.Drawing.FontStyle.Italic
             Return Windows.FontStyles.Italic
          Case Else
             Return Windows.FontStyles.Normal
       End Select
    End Function
 
-   Public Function GetFontWeight(ByVal style As Drawing.FontStyle) As Windows.FontWeight
+   Public Function GetFontWeight(ByVal style As System.Drawing.FontStyle) As Windows.FontWeight
       Select Case style
-         Case Drawing.FontStyle.Bold
+         Case System.Drawing.FontStyle.Bold
             Return Windows.FontWeights.Bold
-         Case Drawing.FontStyle.Bold Or Drawing.FontStyle.Italic
+         Case System.Drawing.FontStyle.Bold Or System.Drawing.FontStyle.Italic
             Return Windows.FontWeights.Bold
          Case Else
             Return Windows.FontWeights.Regular
