@@ -250,7 +250,7 @@ Public Class PTChartFX
         ' Drawings are tracked by type so that their theme colour, which is looked up by type, can
         ' be reapplied here.
         For Each kvDrawingsByType In mDrawingFeaturesByType
-            For Each drawing In kvDrawingsByType.Value
+            For Each drawing As DrawingFeature In kvDrawingsByType.Value
                 ApplyDrawingFeatureStyle(kvDrawingsByType.Key, drawing)
             Next
         Next
