@@ -1,0 +1,33 @@
+Imports System.Xml.Serialization
+
+Namespace workspace
+
+    Partial Public Class PTWorkspace
+        Public priceAlerts As New PTWorkspacePriceAlerts
+    End Class
+
+    ''' <summary>The price alerts the user set, kept with the workspace.</summary>
+    Public Class PTWorkspacePriceAlerts
+
+        ''' <summary>Raised when an alert is added or removed.</summary>
+        Public Event OnChange()
+
+        <XmlElement("alert")>
+        Public items As New List(Of Base.PTPriceAlert)
+
+        Public Sub Add(ByVal alert As Base.PTPriceAlert)
+            items.Add(alert)
+            RaiseEvent OnChange()
+        End Sub
+
+        Public Sub Remove(ByVal alert As Base.PTPriceAlert)
+            If items.Remove(alert) Then RaiseEvent OnChange()
+        End Sub
+
+        Public Sub Remove(ByVal alertID As String)
+            If items.RemoveAll(Function(a) a.alertID = alertID) > 0 Then RaiseEvent OnChange()
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,83 @@
+Imports System.Drawing
+Imports System.IO
+Imports EvtaTro.Tools.Common.Services.Style
+Imports EvtaTro.Tools.Common.Services.Style.Data
+Imports ProTrader.workspace
+Imports Xunit
+
+''' <summary>
+''' The workspace is saved and loaded again unchanged, falls back to the shipped default when
+''' the user's file is missing or broken, and hands 003's style service the XML it reads.
+''' </summary>
+Public Class WorkspacePersistenceTests
+
+    Private Shared ReadOnly ShippedDefault As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Settings", "PTWorkspace.xml")
+
+    Private Shared Function TempFile() As String
+        Return Path.Combine(Path.GetTempPath(), "pt-workspace-" & Guid.NewGuid().ToString("N") & ".xml")
+    End Function
+
+    Private Shared Function ChangedWorkspace() As PTWorkspace
+        Dim workspace As PTWorkspace = PTWorkspace.Load(Nothing, ShippedDefault)
+        workspace.styles.window.backColor.SetFrom(Color.FromArgb(255, 10, 20, 30))
+        workspace.styles.grid.fontRow.SetFrom(New Font(FontFamily.GenericMonospace, 13, FontStyle.Italic))
+        workspace.styles.calendar.todayBorderColor.SetFrom(Color.Gold)
+        workspace.mainGroup.windows.Add(New PTWorkspaceWinOrder With {.id = Guid.NewGuid(), .formType = "ProTrader.Forms.PTFormOrder", .left = 10, .top = 20, .width = 300, .height = 200})
+        workspace.mainGroup.windows.Add(New PTWorkspaceWinReports With {.id = Guid.NewGuid(), .formType = "ProTrader.Forms.PTFormReports", .width = 640, .height = 480})
+        Return workspace
+    End Function
+
+    <Fact>
+    Public Sub WorkspaceWithTwoWindowsAndChangedStylesLoadsBackEqual()
+        Dim workspace As PTWorkspace = ChangedWorkspace()
+        Dim file As String = TempFile()
+
+        workspace.Save(file)
+        Dim loaded As PTWorkspace = PTWorkspace.Load(file, ShippedDefault)
+
+        Assert.Equal(workspace.SaveToString(), loaded.SaveToString())
+        Assert.Equal({GetType(PTWorkspaceWinOrder), GetType(PTWorkspaceWinReports)}, loaded.mainGroup.windows.Select(Function(w) w.GetType()))
+        Assert.Equal(workspace.mainGroup.windows(1).id, loaded.mainGroup.windows(1).id)
+        Assert.Equal(300, loaded.mainGroup.windows(0).width)
+        Assert.Equal(Color.FromArgb(255, 10, 20, 30).ToArgb(), loaded.styles.window.backColor.ToColor().ToArgb())
+        Assert.Equal(Color.Gold, loaded.styles.calendar.todayBorderColor.ToColor())
+        Using font As Font = workspace.styles.grid.fontRow.ToFont()
+            Assert.True(loaded.styles.grid.fontRow.IsEqual(font))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MissingOrBrokenWorkspaceFileLoadsTheDefaultOne()
+        Dim defaultFile As String = TempFile()
+        ChangedWorkspace().Save(defaultFile)
+        Dim broken As String = TempFile()
+        File.WriteAllText(broken, "<PTWorkspace><styles><window>")
+
+        For Each userFile As String In {TempFile(), broken}
+            Dim loaded As PTWorkspace = PTWorkspace.Load(userFile, defaultFile)
+            Assert.Equal(Color.FromArgb(255, 10, 20, 30).ToArgb(), loaded.styles.window.backColor.ToColor().ToArgb())
+            Assert.Equal(2, loaded.mainGroup.windows.Count)
+        Next
+
+        Dim shipped As PTWorkspace = PTWorkspace.Load(broken, ShippedDefault)
+        Assert.Empty(shipped.mainGroup.windows)
+        Assert.NotNull(shipped.styles.calendar.headerFont.foreColor)
+        Assert.NotNull(shipped.styles.dockWindow.dockedSelectedStyle.backColor)
+        Assert.NotNull(PTWorkspace.Load(broken, broken).styles.grid.fontRow)
+    End Sub
+
+    <Fact>
+    Public Sub StyleServiceReadsTheStylesOfTheWorkspaceString()
+        Dim workspace As PTWorkspace = ChangedWorkspace()
+        Dim service As New StyleService(ShippedDefault)
+        service.SetXMLOverride(workspace.SaveToString())
+
+        Dim read As CommonStyle = service.CreateStyle(Of CommonStyle)()
+
+        Assert.Equal(Color.FromArgb(255, 10, 20, 30).ToArgb(), read.styles.window.backColor.ToCLRColor().ToArgb())
+        Using expected As Font = workspace.styles.grid.fontRow.ToFont(), actual As Font = read.styles.grid.fontRow.ToCLRFont()
+            Assert.Equal(expected, actual)
+        End Using
+    End Sub
+
+End Class
