@@ -120,7 +120,7 @@ Partial Public Class CCompanySettings
         Return mLast
     End Function
 
-    Private ReadOnly Property iExpirySettingValues(ByVal ExpiryDate As Date) As IPricesSettings Implements ICompanySettings.Item
+    Private ReadOnly Property iExpirySettingValues(ByVal ExpiryDate As Date) As IPricesSettings Implements ICompanySettings.PricesSettings
         Get
             ' An exact match comes first. Otherwise the first entry, in enumeration order, that
             ' expires after the requested day is used. If no entry is later, the last entry is
@@ -164,7 +164,7 @@ Partial Public Class CCompanySettings
     ''' Only the month is compared, not the year. The first match in enumeration order wins. Returns
     ''' Nothing when no entry matches.
     ''' </summary>
-    Private ReadOnly Property yIndexMonth(ByVal Month As Short) As IPricesSettings Implements ICompanySettings.Item
+    Private ReadOnly Property yIndexMonth(ByVal Month As Short) As IPricesSettings Implements ICompanySettings.PricesSettings
         Get
             Dim Mreturnvalue As IPricesSettings = Nothing
             SyncLock (CType(mSettingsData.SettingsCollection, ICollection).SyncRoot)
@@ -183,7 +183,7 @@ Partial Public Class CCompanySettings
         End Get
     End Property
 
-    Private ReadOnly Property iTenorSettings(ByVal Tenor As String, ByVal todayUTC As Date) As IPricesSettings Implements ICompanySettings.Item
+    Private ReadOnly Property iTenorSettings(ByVal Tenor As String, ByVal todayUTC As Date) As IPricesSettings Implements ICompanySettings.PricesSettings
         Get
             Dim mreturnvalue As IPricesSettings = Nothing
             ' This lock stays held while the nested tenor and expiry lookups take the same lock

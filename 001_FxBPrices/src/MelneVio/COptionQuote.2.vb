@@ -1,4 +1,4 @@
-Imports MelneVioInterfaces.IOptionQuote
+Imports FxBPricesInterfaces
 Imports System.Runtime.InteropServices
 
 Namespace MelneVio

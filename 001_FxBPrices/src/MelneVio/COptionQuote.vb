@@ -1,4 +1,4 @@
-Imports MelneVioInterfaces
+Imports FxBPricesInterfaces
 Imports BridgeTraderInterfaces
 
 Namespace MelneVio

@@ -12,7 +12,7 @@ Imports DevExpress.XtraGrid.FilterEditor
 Imports DevExpress.XtraEditors
 Imports System.Threading
 Imports ProTrader.Main
-Imports MelneVioInterfaces
+Imports FxBPricesInterfaces
 Imports EvtaTro.ProTrader.Model.Interfaces
 Imports EvtaTro.ProTrader.Common.ExtensionMethods
 Imports EvtaTro.Tools.Common.UI.DevEx.Common

@@ -6,7 +6,7 @@ Imports ProTrader.workspace
 Imports ProTrader.Base
 Imports ProTrader.Models
 Imports ProTrader.Controls
-Imports MibeVanPricesInterfaces
+Imports FxBPricesInterfaces
 Imports MibeVanPrices.MibeVanPricesLib
 Imports ProTrader.Models.Application
 Imports EvtaTro.ProTrader.Model.Interfaces
@@ -1017,12 +1017,12 @@ Public Class PTFormOpenPositions
 
         Dim sym As String = ApplicationModel.SymbolShortName(mSelectedPosition.Product)
 
-        Dim optionType As MibeVanPricesInterfaces.mibevanOptionType
+        Dim optionType As MibeVanPricesInterfaces.fxbOptionType
         ' Any position that is not a put is treated as a call.
         If mSelectedPosition.isPut Then
-            optionType = mibevanOptionType.Put
+            optionType = fxbOptionType.Put
         Else
-            optionType = mibevanOptionType.Call_Renamed
+            optionType = fxbOptionType.Call_
         End If
 
         ptform.InitializeForm(operationType, sym, 0, mSelectedPosition, optionType, 0, Conversion.DateTimeToStr(mSelectedPosition.ExpirationDate))

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 Imports BridgeTraderInterfaces
-Imports MibeVanPricesInterfaces
+Imports FxBPricesInterfaces
 Imports ProTrader.Utilities
 Imports ProTrader.Base
 Imports System.Text
@@ -443,11 +443,11 @@ Public Class PTFormOptionQuotes
             If selListItem Is Nothing Or mCurrentPrice Is Nothing Or mCurrentCompanyPrices Is Nothing Then Exit Sub
 
             Dim exp As ExpiryDisplay = selListItem.valueObject
-            Dim oType As mibevanOptionType
+            Dim oType As fxbOptionType
             If RadioButtonCalls.Checked Then
-                oType = mibevanOptionType.Call
+                oType = fxbOptionType.Call
             Else
-                oType = mibevanOptionType.Put
+                oType = fxbOptionType.Put
             End If
             Dim strikes As IOptionQuoteRange
             Dim paramGuid As New Guid
@@ -768,11 +768,11 @@ Public Class PTFormOptionQuotes
         If String.IsNullOrEmpty(longProductName) Then Exit Sub
         If Not CInt(PtGridOptionView.GetRowCellValue(e.rowHandle, "col.status")) = PriceDataStatus.ok Then Exit Sub
         Dim productName As String = ApplicationModel.SymbolShortName(longProductName)
-        Dim optType As MibeVanPricesInterfaces.mibevanOptionType
+        Dim optType As MibeVanPricesInterfaces.fxbOptionType
         If RadioButtonCalls.Checked Then
-            optType = MibeVanPricesInterfaces.mibevanOptionType.Call
+            optType = MibeVanPricesInterfaces.fxbOptionType.Call
         Else
-            optType = MibeVanPricesInterfaces.mibevanOptionType.Put
+            optType = MibeVanPricesInterfaces.fxbOptionType.Put
         End If
         Dim orderOp As Models.PTOrderOperationType
         ' Ask opens buyIfDone and bid opens sell. Any other link column opens a new order.
