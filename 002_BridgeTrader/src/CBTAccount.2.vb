@@ -6,8 +6,6 @@ Imports BridgeTraderInterfaces
 Imports FxBPricesInterfaces
 Imports FxBRemotingClient
 Imports Synchronizer
-Imports GenuineChannels
-Imports GenuineChannels.Connection
 Imports System.Runtime.Remoting.Channels
 #End Region
 

@@ -1,7 +1,7 @@
 Imports BridgeTraderInterfaces
 Imports FxBPricesInterfaces
 Imports Synchronizer
-Imports MidebexLogger
+Imports ElsymLogger
 Imports FxBPrices
 
 Partial Public Class CBridgeTrader

@@ -1,13 +1,13 @@
 Option Explicit On
 Option Strict Off
 
-Imports MidebexLogger
+Imports ElsymLogger
 Imports System.Xml
 
 Imports BridgeTraderInterfaces
 Imports FxBPricesInterfaces
 
-Imports SynchronizerNS
+Imports Synchronizer
 
 Namespace BridgeTrader.BridgeTraderLink
 Public Class BTRemotingClient
