@@ -1,0 +1,74 @@
+namespace Models
+{
+    /// <summary>
+    /// What an order ticket or order action is opened for.
+    /// </summary>
+    public enum PTOrderOperationType
+    {
+        newOrder,
+        Buy,
+        Sell,
+        offer,
+        Open,
+        open_buy,
+        open_offer,
+        buySpot,
+        sellSpot,
+        buyCall,
+        sellCall,
+        buyIfDone,
+        change,
+        ChangeOrder,
+        BeginChangeOrder,
+        AMMEND_LIMIT_PRICE_ORDER,
+        Close,
+        BeginClosePosition,
+        CLOSE_SINGLE_POSITION,
+        Cancel,
+        Margin,
+        FILL_AND_HEDGE,
+        FILL_AND_REVERSE,
+        CashBuySellJump,
+        SpotBuySellJump,
+        optionBuySellJump,
+        NewCrossModifyOrderFromBlotter,
+        NewCrossModifyOrderFromOrderDepth,
+        ptOp_Trade
+    }
+
+    /// <summary>
+    /// Bar duration of a price chart.
+    /// </summary>
+    public enum PriceBarDurationCommandIDs
+    {
+        Ticks,
+        OneMinute,
+        TwoMinutes,
+        FiveMinutes,
+        FifteenMinutes,
+        ThirtyMinutes,
+        SixtyMinutes,
+        Daily,
+        Monthly,
+        Expirys
+    }
+
+    /// <summary>
+    /// How a click on a quote places an order: through the ticket, or straight away on a single or
+    /// a double click.
+    /// </summary>
+    public enum OrderMode
+    {
+        Interactive,
+        SingleClick,
+        DoubleClick
+    }
+
+    /// <summary>
+    /// Index of the list item a combo shows after binding (PTListItem.SetControl).
+    /// </summary>
+    public enum PTListItemPresent
+    {
+        isDisplayedItem
+    }
+}
