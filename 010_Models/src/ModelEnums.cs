@@ -55,13 +55,26 @@ namespace Models
 
     /// <summary>
     /// How a click on a quote places an order: through the ticket, or straight away on a single or
-    /// a double click.
+    /// a double click. The quote views' adapter spells the direct modes both and dblclik.
     /// </summary>
     public enum OrderMode
     {
         Interactive,
         SingleClick,
-        DoubleClick
+        DoubleClick,
+        both = SingleClick,
+        dblclik = DoubleClick
+    }
+
+    /// <summary>
+    /// Side of an order placed from a quote.
+    /// </summary>
+    public enum Side
+    {
+        Buy,
+        Sell,
+        OpenBuy,
+        OpenSell
     }
 
     /// <summary>

@@ -76,6 +76,8 @@ namespace PTPresentation.ViewModels
         /// <summary>
         /// Border colour for the cell of the current date.
         /// </summary>
-        TodayBorderColor
+        TodayBorderColor,
+        // The names the program's style adapter uses for the same keys.
+        BodyOuterBorderColor = BodyBorderColor
     }
 }

@@ -7,6 +7,9 @@ namespace PTPresentation.ViewModels
     {
         BodyFont,
         HeaderFont,
-        WeekNameFont
+        WeekNameFont,
+        // The names the program's style adapter uses for the same keys.
+        DayFont = WeekNameFont,
+        MainFont = BodyFont
     }
 }

@@ -35,6 +35,17 @@ namespace PTPresentation.ViewModels
         AxesCheckBoxBackgroundColor,
         UseMidpointCheckBoxForegroundColor,
         UseMidpointCheckBoxBackgroundColor,
-        OrderStatusBorderColor
+        OrderStatusBorderColor,
+        // The names the program's style adapter uses for the same keys.
+        BackgroundBottomGradientColor = MapBackgroundBottomGradientColor,
+        BackgroundTopGradientColor = MapBackgroundTopGradientColor,
+        CellMidTextForegroundColor = CellMainTextColor,
+        ExpiryHeaderCellBackgroundColor = HeaderCellBackgroundColor,
+        ExpiryHeaderCellForegroundColor = HeaderCellForegroundColor,
+        ExpiryHeaderRowBackgroundColor = HeaderRowBackgroundColor,
+        ExpiryHeaderRowForegroundColor = HeaderRowForegroundColor,
+        GridDaysTillExpiryForegroundColor = GridCellHeaderForegroundColor,
+        GridExpiryDateForegroundColor = GridCellHeader2ForegroundColor,
+        OrderStatusCellBorderColor = OrderStatusBorderColor
     }
 }

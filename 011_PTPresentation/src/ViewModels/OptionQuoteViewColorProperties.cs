@@ -26,6 +26,17 @@ namespace PTPresentation.ViewModels
         QuoteBorderColor,
         QuoteSelectedBorderColor,
         QuoteSpreadBorderColor,
-        QuoteSpreadBackground
+        QuoteSpreadBackground,
+        // The names the program's style adapter uses for the same keys.
+        BidAskHyperlinkHoverForegroundColor = BidAskHyperlinkHoverColor,
+        CashQuoteViewItemBackgroundColor = CashQuoteItemBackground,
+        FxoBackgroundColor = OptionBackgroundColor,
+        ItmBackgroundColor = AboveTheMoneyBackgroundColor,
+        OtmBackgroundColor = BelowTheMoneyBackgroundColor,
+        QuoteHeaderBackgroundColor = QuoteHeaderBackground,
+        QuoteViewItemBorderColor = QuoteBorderColor,
+        QuoteViewItemSelectedBorderColor = QuoteSelectedBorderColor,
+        SpreadBackgroundColor = QuoteSpreadBackground,
+        SpreadBorderColor = QuoteSpreadBorderColor
     }
 }

@@ -11,6 +11,9 @@ namespace PTPresentation.ViewModels
         AboveTheMoneyFont,
         StrikeFont,
         QuoteTitleFont,
-        QuoteSpreadFont
+        QuoteSpreadFont,
+        // The names the program's style adapter uses for the same keys.
+        ItmFont = AboveTheMoneyFont,
+        OtmFont = BelowTheMoneyFont
     }
 }

@@ -47,6 +47,26 @@ namespace PTPresentation.ViewModels
         /// <summary>Top Gradient color for the mouseover Quote Button</summary>
         QuoteButtonHoverTopBackgroundColor,
         /// <summary>Bottom Gradient color for the mouseover Quote Button</summary>
-        QuoteButtonHoverBottomBackgroundColor
+        QuoteButtonHoverBottomBackgroundColor,
+        // The names the program's style adapter uses for the same keys.
+        BidAskBottomGradient = BidOfferButtonBottomBackgroundColor,
+        BidAskTopGradient = BidOfferButtonTopBackgroundColor,
+        BuyText = QuoteButtonPayMainTextColor,
+        ClickBottomGradient = QuoteButtonClickBottomBackgroundColor,
+        ClickTopGradient = QuoteButtonClickTopBackgroundColor,
+        DoubleClickBottomGradient = QuoteButtonDblClickBottomBackgroundColor,
+        DoubleClickTopGradient = QuoteButtonDblClickTopBackgroundColor,
+        ForegroundDecrease = QuoteButtonFlashPriceDownColor,
+        ForegroundIncrease = QuoteButtonFlashPriceUpColor,
+        HoverBottomGradient = QuoteButtonHoverBottomBackgroundColor,
+        HoverTopGradient = QuoteButtonHoverTopBackgroundColor,
+        QuoteBottomGradient = QuoteButtonBottomBackgroundColor,
+        QuoteTopGradient = QuoteButtonTopBackgroundColor,
+        RfsButtonBottomGradient = QuoteButtonRfsBottomBackgroundColor,
+        RfsButtonText = QuoteButtonRfsTextColor,
+        RfsButtonTopGradient = QuoteButtonRfsTopBackgroundColor,
+        SellText = QuoteButtonReceiveMainTextColor,
+        ShowTicketBottomGradient = QuoteButtonShowTicketBottomBackgroundColor,
+        ShowTicketTopGradient = QuoteButtonShowTicketTopBackgroundColor
     }
 }

@@ -6,6 +6,9 @@ namespace PTPresentation.ViewModels
     public enum QuoteButtonFontProperties
     {
         QuoteButtonHeaderFont,
-        QuoteButtonFont
+        QuoteButtonFont,
+        // The names the program's style adapter uses for the same keys.
+        HeaderFont = QuoteButtonHeaderFont,
+        PriceFont = QuoteButtonFont
     }
 }

@@ -10,6 +10,10 @@ namespace PTPresentation.ViewModels
         ExpanderBackgroundColor,
         InstrumentBackgroundColor,
         OverlayTextColor,
-        OverlayGlowColor
+        OverlayGlowColor,
+        // The names the program's style adapter uses for the same keys.
+        BackgroundColor = QuoteViewBackgroundColor,
+        FinderBackgroundColor = InstrumentFinderBackgroundColor,
+        ItemBackgroundColor = InstrumentBackgroundColor
     }
 }

@@ -7,6 +7,10 @@ namespace PTPresentation.ViewModels
     {
         InstrumentLabelFont,
         InstrumentItemFont,
-        OverlayTextFont
+        OverlayTextFont,
+        // The names the program's style adapter uses for the same keys.
+        ItemFont = InstrumentItemFont,
+        LabelFont = InstrumentLabelFont,
+        SpreadItemFont = OverlayTextFont
     }
 }

@@ -66,6 +66,33 @@ namespace PTPresentation.ViewModels
         /// </summary>
         OrderConfirmationBackground,
         OrderConfirmationDataBorder,
-        OrderConfirmationDataBackground
+        OrderConfirmationDataBackground,
+        // The names the program's style adapter uses for the same keys.
+        BottomAccountPanelBackgroundColor = AccountPanelBorder,
+        BottomContingentOrderBarBottomColor = ContingentHeaderBottomGradientColor,
+        BottomContingentOrderBarTopColor = ContingentHeaderTopGradientColor,
+        BottomIndicativeOrderDepthBarColor = IndicativeDepthButtonBorder,
+        CloseTicketBottomGradientColor = CloseTicketViewBackgroundBottomGradientColor,
+        CloseTicketTopGradientColor = CloseTicketViewBackgroundTopGradientColor,
+        GroupBoxBackgroundColor = GroupBoxBorder,
+        LegAnalyticsForegroundColor = LegAnalyticsTextColor,
+        LegControlBackgroundColor = ControlBackgroundColor,
+        LegDataDisplayBorderColor = DataDisplayBorder,
+        LegDataDisplayBottomBackgroundColor = DataDisplayBackgroundBottomGradientColor,
+        LegDataDisplayForegroundColor = DataDisplayTextColor,
+        LegDataDisplayTopBackgroundColor = DataDisplayBackgroundTopGradientColor,
+        MainLabelForegroundColor = MainLabelTextColor,
+        OpenTicketBottomGradientColor = OpenTicketViewBackgroundBottomGradientColor,
+        OpenTicketTopGradientColor = OpenTicketViewBackgroundTopGradientColor,
+        OrderConfirmationDataBorderBackgroundColor = OrderConfirmationDataBorder,
+        OrderConfirmationDataListBackgroundColor = OrderConfirmationDataBackground,
+        OrderConfirmationOuterBorderBackgroundColor = OrderConfirmationBackground,
+        OuterBorderBackgroundColor = OuterControlBorder,
+        TabItemBorderColor = TabItemBorder,
+        TabPanelBackgroundColor = TabPanelBorder,
+        TabSelectedBackgroundBottomColor = TabSelectedBackgroundBottomGradientColor,
+        TabSelectedBackgroundTopColor = TabSelectedBackgroundTopGradientColor,
+        TabUnselectedBackgroundBottomColor = TabUnselectedBackgroundBottomGradientColor,
+        TabUnselectedBackgroundTopColor = TabUnselectedBackgroundTopGradientColor
     }
 }

@@ -21,6 +21,10 @@ namespace PTPresentation.ViewModels
         ScrollBarArrowDisabledColor,
         ScrollBarArrowBackColor,
         ScrollBarArrowHoverBackColor,
-        ScrollBarArrowPressedBackColor
+        ScrollBarArrowPressedBackColor,
+        // The names the program's style adapter uses for the same keys.
+        FontTextBoxBackgroundColor = TextBoxBackColor,
+        FontTextBoxReadOnlyBackgroundColor = TextBoxReadOnlyBackColor,
+        ScrollBarBackgroundColor = ScrollBarBackColor
     }
 }

@@ -5,6 +5,8 @@ namespace PTPresentation.ViewModels
     /// </summary>
     public enum WindowTextBoxFontProperties
     {
-        TextBoxFont
+        TextBoxFont,
+        // The names the program's style adapter uses for the same keys.
+        DefaultTextBoxFont = TextBoxFont
     }
 }

@@ -1,0 +1,38 @@
+using System;
+
+namespace Models
+{
+    /// <summary>
+    /// An order placed from a quote view.
+    /// </summary>
+    public interface IPTOrder
+    {
+        Side Side { get; }
+
+        Instrument Instrument { get; }
+
+        double Price { get; }
+
+        /// <summary>
+        /// True when the ticket is to open even where the order mode would send the order at once.
+        /// </summary>
+        bool ForceShowTicket { get; }
+    }
+
+    /// <summary>
+    /// Carries the order a quote view model's action produced.
+    /// </summary>
+    public class OrderArgs : EventArgs
+    {
+        public OrderArgs(IPTOrder order)
+        {
+            this.Order = order;
+        }
+
+        public IPTOrder Order
+        {
+            get;
+            private set;
+        }
+    }
+}

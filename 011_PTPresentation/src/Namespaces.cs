@@ -1,0 +1,12 @@
+// Namespaces that OptionQuoteStyle.cs imports and takes nothing from.
+namespace PTModels.Model
+{
+}
+
+namespace PTModels.Interface
+{
+}
+
+namespace PTStrings
+{
+}
