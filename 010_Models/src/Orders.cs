@@ -1,4 +1,5 @@
 using System;
+using BridgeTraderInterfaces;
 
 namespace Models
 {
@@ -10,6 +11,8 @@ namespace Models
         Side Side { get; }
 
         Instrument Instrument { get; }
+
+        BridgeTraderOrderType OrderType { get; }
 
         double Price { get; }
 

@@ -1,3 +1,5 @@
+using FxBPricesInterfaces;
+
 namespace Models
 {
     /// <summary>
@@ -60,19 +62,34 @@ namespace Models
     }
 
     /// <summary>
-    /// One strike of an option quote's chain.
+    /// One strike of an option quote's chain: the call and put quoted at it, the decimals to show
+    /// and whether the row is in view.
     /// </summary>
     public class OptionChainItem
     {
-        public OptionChainItem(double strike)
+        public OptionChainItem(double strike, IOptionQuote callQuote, IOptionQuote putQuote, int decimalPlaces, bool visible, bool priceInVol)
         {
             this.Strike = strike;
+            this.CallQuote = callQuote;
+            this.PutQuote = putQuote;
+            this.DecimalPlaces = decimalPlaces;
+            this.Visible = visible;
+            this.PriceInVol = priceInVol;
         }
 
-        public double Strike
-        {
-            get;
-            private set;
-        }
+        public double Strike { get; private set; }
+
+        public IOptionQuote CallQuote { get; private set; }
+
+        public IOptionQuote PutQuote { get; private set; }
+
+        public int DecimalPlaces { get; private set; }
+
+        public bool Visible { get; private set; }
+
+        /// <summary>
+        /// True when the quotes are shown as volatilities rather than prices.
+        /// </summary>
+        public bool PriceInVol { get; private set; }
     }
 }

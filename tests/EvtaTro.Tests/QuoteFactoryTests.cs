@@ -14,6 +14,11 @@ namespace EvtaTro.Tests
             return new PriceTick(price, new PriceTick());
         }
 
+        private static OptionChainItem Strike(double strike)
+        {
+            return new OptionChainItem(strike, null, null, 4, true, false);
+        }
+
         [Fact]
         public void CashRequestsGiveQuotesOfTheirInstrumentKind()
         {
@@ -36,7 +41,7 @@ namespace EvtaTro.Tests
         {
             var option = new Option<FX>(EurUsd);
             var request = QuoteRequestFactory.ToBuilder(10).Build((Instrument)option);
-            var chain = new List<OptionChainItem> { new OptionChainItem(1.0), new OptionChainItem(1.1), new OptionChainItem(1.2), new OptionChainItem(1.3) };
+            var chain = new List<OptionChainItem> { Strike(1.0), Strike(1.1), Strike(1.2), Strike(1.3) };
             var expiry = new DateTime(2030, 3, 15);
 
             var quote = QuoteFactory.ToBuilder(Tick(1.14), Tick(1.16)).OptionChain(chain).ExpiryTimeBuilder(expiry, "3M").Build(request);
