@@ -6,12 +6,18 @@ Imports ProTrader.workspace
 Imports Xunit
 
 ''' <summary>
-''' The workspace is saved and loaded again unchanged, falls back to the shipped default when
+''' The workspace is saved and loaded again unchanged (windows, and styles with named, system and
+''' ARGB colours and fonts), falls back to the shipped default when
 ''' the user's file is missing or broken, and hands 003's style service the XML it reads.
 ''' </summary>
 Public Class WorkspacePersistenceTests
 
     Private Shared ReadOnly ShippedDefault As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Settings", "PTWorkspace.xml")
+
+    ''' <summary>The styles reach the configuration when they initialize, as they do once the program has started.</summary>
+    Shared Sub New()
+        If ProTrader.Main.Main.config Is Nothing Then ProTrader.Main.Main.config = New ProTrader.config.PTConfiguration()
+    End Sub
 
     Private Shared Function TempFile() As String
         Return Path.Combine(Path.GetTempPath(), "pt-workspace-" & Guid.NewGuid().ToString("N") & ".xml")
@@ -22,6 +28,7 @@ Public Class WorkspacePersistenceTests
         workspace.styles.window.backColor.SetFrom(Color.FromArgb(255, 10, 20, 30))
         workspace.styles.grid.fontRow.SetFrom(New Font(FontFamily.GenericMonospace, 13, FontStyle.Italic))
         workspace.styles.calendar.todayBorderColor.SetFrom(Color.Gold)
+        workspace.styles.window.font.foreColor.SetFrom(SystemColors.ControlText)
         workspace.mainGroup.windows.Add(New PTWorkspaceWinOrder With {.id = Guid.NewGuid(), .formType = "ProTrader.Forms.PTFormOrder", .left = 10, .top = 20, .width = 300, .height = 200})
         workspace.mainGroup.windows.Add(New PTWorkspaceWinReports With {.id = Guid.NewGuid(), .formType = "ProTrader.Forms.PTFormReports", .width = 640, .height = 480})
         Return workspace
@@ -41,8 +48,11 @@ Public Class WorkspacePersistenceTests
         Assert.Equal(300, loaded.mainGroup.windows(0).width)
         Assert.Equal(Color.FromArgb(255, 10, 20, 30).ToArgb(), loaded.styles.window.backColor.ToColor().ToArgb())
         Assert.Equal(Color.Gold, loaded.styles.calendar.todayBorderColor.ToColor())
-        Using font As Font = workspace.styles.grid.fontRow.ToFont()
-            Assert.True(loaded.styles.grid.fontRow.IsEqual(font))
+        Assert.True(loaded.styles.calendar.todayBorderColor.ToColor().IsNamedColor)
+        Assert.Equal(SystemColors.ControlText, loaded.styles.window.font.foreColor.ToColor())
+        Using font As Font = workspace.styles.grid.fontRow.ToFont(), other As New Font(FontFamily.GenericMonospace, 13)
+            Assert.False(font <> loaded.styles.grid.fontRow)
+            Assert.True(other <> loaded.styles.grid.fontRow)
         End Using
     End Sub
 
