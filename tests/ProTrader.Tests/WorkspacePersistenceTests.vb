@@ -1,4 +1,5 @@
 Imports System.Drawing
+Imports System.Windows.Forms
 Imports System.IO
 Imports EvtaTro.Tools.Common.Services.Style
 Imports EvtaTro.Tools.Common.Services.Style.Data
@@ -23,14 +24,25 @@ Public Class WorkspacePersistenceTests
         Return Path.Combine(Path.GetTempPath(), "pt-workspace-" & Guid.NewGuid().ToString("N") & ".xml")
     End Function
 
+    ''' <summary>A form as the workspace opens it, made like the program's PTForm.</summary>
+    Public Class WorkspaceForm
+        Inherits Form
+        Public workspaceWindow As PTWorkspaceWindow
+
+        Public Sub New(loadedByWorkspace As Boolean, dockableWindow As Boolean)
+        End Sub
+    End Class
+
+    ''' <summary>Changed styles, and two forms opened in the main group as the screens open theirs.</summary>
     Private Shared Function ChangedWorkspace() As PTWorkspace
         Dim workspace As PTWorkspace = PTWorkspace.Load(Nothing, ShippedDefault)
         workspace.styles.window.backColor.SetFrom(Color.FromArgb(255, 10, 20, 30))
+        workspace.styles.window.font.foreColor.SetFrom(SystemColors.ControlText)
         workspace.styles.grid.fontRow.SetFrom(New Font(FontFamily.GenericMonospace, 13, FontStyle.Italic))
         workspace.styles.calendar.todayBorderColor.SetFrom(Color.Gold)
-        workspace.styles.window.font.foreColor.SetFrom(SystemColors.ControlText)
-        workspace.mainGroup.windows.Add(New PTWorkspaceWinOrder With {.id = Guid.NewGuid(), .formType = "ProTrader.Forms.PTFormOrder", .left = 10, .top = 20, .width = 300, .height = 200})
-        workspace.mainGroup.windows.Add(New PTWorkspaceWinReports With {.id = Guid.NewGuid(), .formType = "ProTrader.Forms.PTFormReports", .width = 640, .height = 480})
+        Dim group As PTWorkspaceWindowGroup = workspace.mainGroup
+        group.AddForm(New WorkspaceForm(False, True) With {.Bounds = New Rectangle(10, 20, 300, 200)}, GetType(PTWorkspaceWinOrder), group.GetNewFormId())
+        group.AddForm(New WorkspaceForm(False, True) With {.Bounds = New Rectangle(50, 60, 640, 480)}, GetType(PTWorkspaceWinReports), group.GetNewFormId())
         Return workspace
     End Function
 
@@ -44,8 +56,6 @@ Public Class WorkspacePersistenceTests
 
         Assert.Equal(workspace.SaveToString(), loaded.SaveToString())
         Assert.Equal({GetType(PTWorkspaceWinOrder), GetType(PTWorkspaceWinReports)}, loaded.mainGroup.windows.Select(Function(w) w.GetType()))
-        Assert.Equal(workspace.mainGroup.windows(1).id, loaded.mainGroup.windows(1).id)
-        Assert.Equal(300, loaded.mainGroup.windows(0).width)
         Assert.Equal(Color.FromArgb(255, 10, 20, 30).ToArgb(), loaded.styles.window.backColor.ToColor().ToArgb())
         Assert.Equal(Color.Gold, loaded.styles.calendar.todayBorderColor.ToColor())
         Assert.True(loaded.styles.calendar.todayBorderColor.ToColor().IsNamedColor)
@@ -54,6 +64,13 @@ Public Class WorkspacePersistenceTests
             Assert.False(font <> loaded.styles.grid.fontRow)
             Assert.True(other <> loaded.styles.grid.fontRow)
         End Using
+
+        Dim opened As New List(Of Tuple(Of Form, Guid))
+        loaded.mainGroup.OpenForms(Sub(form, id) opened.Add(Tuple.Create(form, id)))
+        Assert.Equal(workspace.mainGroup.windows.Select(Function(w) w.id), opened.Select(Function(o) o.Item2))
+        Dim restored As WorkspaceForm = CType(opened(1).Item1, WorkspaceForm)
+        restored.workspaceWindow.CopyTo(restored)
+        Assert.Equal(New Rectangle(50, 60, 640, 480), restored.Bounds)
     End Sub
 
     <Fact>

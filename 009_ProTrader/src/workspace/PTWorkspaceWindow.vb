@@ -9,7 +9,7 @@ Namespace workspace
     Public MustInherit Class PTWorkspaceWindow
 
         Public id As Guid
-        ''' <summary>The full name of the form's class.</summary>
+        ''' <summary>The form's class: its full name and its assembly's name.</summary>
         Public formType As String
         Public left, top, width, height As Integer
 
@@ -32,10 +32,13 @@ Namespace workspace
             Return CType(Activator.CreateInstance(Type.GetType(formType, True), New Object() {True, True}), Form)
         End Function
 
-        ''' <summary>Ties the form to this window, so the form calls CopyTo when it loads.</summary>
+        ''' <summary>
+        ''' Ties the form to this window through its workspaceWindow field (PTForm's), so the form
+        ''' calls CopyTo when it loads. A form without that field applies nothing itself.
+        ''' </summary>
         Friend Sub Attach(ByVal form As Form)
-            Dim target As Object = form
-            target.workspaceWindow = Me
+            Dim field As Reflection.FieldInfo = form.GetType().GetField("workspaceWindow")
+            If field IsNot Nothing Then field.SetValue(form, Me)
         End Sub
 
         ''' <summary>Called by the form when it loads.</summary>
@@ -48,7 +51,7 @@ Namespace workspace
         End Sub
 
         Public Overridable Sub SetFrom(ByRef source As Form)
-            formType = source.GetType().FullName
+            formType = FormTypeName(source)
             Dim normal As Rectangle = NormalBounds(source)
             left = normal.Left
             top = normal.Top
@@ -57,16 +60,29 @@ Namespace workspace
         End Sub
 
         Public Overridable Function IsEqual(ByRef source As Form) As Boolean
-            Return formType = source.GetType().FullName AndAlso New Rectangle(left, top, width, height) = NormalBounds(source)
+            Return formType = FormTypeName(source) AndAlso New Rectangle(left, top, width, height) = NormalBounds(source)
+        End Function
+
+        Friend Shared Function FormTypeName(ByVal form As Form) As String
+            Return form.GetType().FullName & ", " & form.GetType().Assembly.GetName().Name
         End Function
 
         Private Shared Function NormalBounds(ByVal form As Form) As Rectangle
             Return If(form.WindowState = FormWindowState.Normal, form.Bounds, form.RestoreBounds)
         End Function
 
-        ''' <summary>Every subclass in the program, for the XML serializer.</summary>
+        ''' <summary>
+        ''' Every subclass in the program, for the XML serializer. Types that cannot load here (such
+        ''' as those built on WPF under Mono) are passed over.
+        ''' </summary>
         Friend Shared Function WindowTypes() As Type()
-            Return GetType(PTWorkspaceWindow).Assembly.GetTypes().Where(Function(t) t.IsSubclassOf(GetType(PTWorkspaceWindow)) AndAlso Not t.IsAbstract).ToArray()
+            Dim types As Type()
+            Try
+                types = GetType(PTWorkspaceWindow).Assembly.GetTypes()
+            Catch ex As Reflection.ReflectionTypeLoadException
+                types = ex.Types
+            End Try
+            Return types.Where(Function(t) t IsNot Nothing AndAlso t.IsSubclassOf(GetType(PTWorkspaceWindow)) AndAlso Not t.IsAbstract).ToArray()
         End Function
 
     End Class

@@ -26,7 +26,7 @@ Namespace workspace
         Public Sub AddForm(ByVal form As Form, ByVal windowType As Type, ByVal id As Guid)
             Dim window As PTWorkspaceWindow = CType(Activator.CreateInstance(windowType), PTWorkspaceWindow)
             window.id = id
-            window.formType = form.GetType().FullName
+            window.formType = PTWorkspaceWindow.FormTypeName(form)
             windows.Add(window)
             Track(window, form)
         End Sub
