@@ -7,6 +7,7 @@ Namespace FxBPrices
     Public Class CCompanyPricesCol
         Implements System.IDisposable
         Implements ICompanyPricesCollection
+        Private Const CompanyPricesColTag As String = "CompanyPricesCol"
         Private m_ExportOptions As ExportOptionValues
         Private m_XMLFormat As FxBXMLFormat
         Private m_FxBPrices As IFxBPricesRemote2
@@ -144,7 +145,7 @@ Namespace FxBPrices
         End Sub
         Private Sub CreateNewXMLDoc(ByRef doc As XmlDocument)
             doc = New XmlDocument
-            Dim n As XmlNode = CreateNewNode(doc, CompanyPricesColTag)
+            Dim n As XmlNode = modSharedFunctions.CreateXMLNode(doc, CompanyPricesColTag)
             doc.AppendChild(n)
         End Sub
         Private Sub Remove(Index As Integer) Implements ICompanyPricesCollection.Remove

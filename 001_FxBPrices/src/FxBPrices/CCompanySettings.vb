@@ -367,7 +367,7 @@ Partial Public Class CCompanySettings
                     Return 0
                 End Try
             End If
-            mrv = mSettingsData.GetSAMData(samType)
+            mrv = mSettingsData.GetDataValue(samType)
         Catch
             mrv = 0
         End Try
@@ -386,7 +386,7 @@ Partial Public Class CCompanySettings
             ' value.
             Throw New Exception("")
         Else
-            mSettingsData.SetSAMData(samType, newValue)
+            mSettingsData.SetDataValue(samType, newValue)
         End If
     End Sub
     Public Sub ClearSettings() Implements ICompanySettings.Clear

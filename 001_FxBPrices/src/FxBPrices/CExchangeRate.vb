@@ -12,6 +12,17 @@ Public Class CExchangeRate
     ''' </summary>
     Public Const HISTORIC_PRICE_MINUTES As Integer = -5
 
+    ''' <summary>
+    ''' The texts of these names are not in the first commit; each holds its own name as a
+    ''' placeholder. CExchangeRate_Base joins two currencies into a symbol name (CCY1, it,
+    ''' CCY2), so the pricing server names its symbols with it.
+    ''' </summary>
+    Public Const CExchangeRate_Base As String = "CExchangeRate_Base"
+    Public Const NoPricesFound_Symbol As String = "NoPricesFound_Symbol"
+    Public Const CExchangeRateTotal_Symbol As String = "CExchangeRateTotal_Symbol"
+    Public Const Cross_ExchangeRate_Base As String = "Cross_ExchangeRate_Base"
+    Public Const Same_Symbol_price As String = "Same_Symbol_price"
+
     Private Class CacheEntry
         Public IsFetched As Boolean
         Public DirectSymbol As String
@@ -370,7 +381,7 @@ Public Class CExchangeRate
                 res = New CPrices(Nothing)
                 ' The cast throws InvalidCastException if the provider returns a price that is not
                 ' a CPrices.
-                res.PriceData(PriceValueTypes.Bid) = CType(outTentativeExRate, CPrices).SNMFGFOKkfEOzymefiuAninHzzCq()
+                res.PriceData(PriceValueTypes.Bid) = CType(outTentativeExRate, CPrices).PriceData(PriceValueTypes.Bid)
                 res.TradeDate = dateQuery
 
                 If isInverse Then

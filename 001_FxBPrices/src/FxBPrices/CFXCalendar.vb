@@ -337,7 +337,7 @@ Public Class CFXCalendar
     Public Shared Function DaysFractional(todayUTC As Date, expiryUTC As Date) As Double
         ' DateDiff in seconds over 86400 is the span in days, for example 129600 s is 1.5. No
         ' holiday or roll adjustment applies.
-        Dim rT0 As Double = modSharedFunctions.xYPOUYMmyhtLKFFTjBBaKZdeebiiA(DateAndTime.DateDiff(DateInterval.Second, todayUTC, expiryUTC) / 86400#, 5)
+        Dim rT0 As Double = modSharedFunctions.RoundPrice(DateAndTime.DateDiff(DateInterval.Second, todayUTC, expiryUTC) / 86400#, 5)
 
         ' This runs at most once. Any zero or negative value, such as an expiry at or before
         ' today, becomes 0.00001, so the result is always positive.

@@ -44,12 +44,11 @@ Namespace FxBPrices
                 mStoragePath = StoragePath
             End If
             Dim myFile As Uri
-            ' An empty storage path becomes "\".
-            If Right(mStoragePath, 1) <> "\" Then mStoragePath += "\"
-            ' GetParent of a path ending in a backslash returns that folder itself, so mAppPath is
-            ' the assembly's folder plus "\".
-            myFile = New Uri(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase) + "\")
-            mAppPath = Directory.GetParent(myFile.LocalPath).ToString + "\"
+            ' An empty storage path becomes the directory separator alone.
+            If Right(mStoragePath, 1) <> Path.DirectorySeparatorChar Then mStoragePath += Path.DirectorySeparatorChar
+            ' mAppPath is the assembly's folder plus the directory separator.
+            myFile = New Uri(Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+            mAppPath = Path.GetDirectoryName(myFile.LocalPath) + Path.DirectorySeparatorChar
             If RunFromJalrania Then
                 ' Only this path loads at construction, and it throws when no days can be read.
                 LoadCalendar(True)
@@ -76,9 +75,9 @@ Namespace FxBPrices
             Dim loadedFromStorage As Boolean = False
 
             Try
-                ' The constructor always ends the storage path with a backslash, so an empty path
-                ' becomes "\" of length 1; Len > 1 rules that case out and falls back to the
-                ' application folder.
+                ' The constructor always ends the storage path with the directory separator, so
+                ' an empty path becomes one character; Len > 1 rules that case out and falls back
+                ' to the application folder.
                 If Len(Me.mStoragePath) > 1 AndAlso File.Exists(Me.mStoragePath & Me.mFileName) Then
                     filePath = Me.mStoragePath + Me.mFileName
                     loadedFromStorage = True
@@ -210,7 +209,7 @@ Namespace FxBPrices
         Public Property Version() As Version
             Get
                 Dim versionDay As CFXDay = Nothing, result As New Version
-                Dim key As String = MakeKey(New DateTime(1900, 1, 1), "yyyy.MM.dd")
+                Dim key As String = MakeKey(New DateTime(1900, 1, 1), "VERSION")
                 SyncLock (Me.mLock)
                     If (Me.mDays.TryGetValue(key, versionDay)) Then
                         ' Version(String) throws if the stored text is not a valid version.

@@ -13,9 +13,9 @@ Namespace FxBPrices
             ' The feed recorded in the account cache takes precedence over the first configured
             ' feed.
             If HasAccountData(PriceType) Then
-                Return GetCachedOptionData(PriceType).feedInfoUsed.DisplayID()
+                Return GetCachedOptionData(PriceType).feedInfoUsed.DisplayID
             End If
-            Return firstFeedInfo().DisplayID()
+            Return firstFeedInfo().DisplayID
         End Function
 
         Public Function SettingsFeedInfoUsed(ByVal PriceType As FxBPricesInterfaces.PriceValueTypes) As OptionFeedInfo
@@ -44,7 +44,7 @@ Namespace FxBPrices
                 ' For non-regular contract styles the type is taken from the product text. A Call
                 ' stays Call only when CallProduct matches GetProductText(1, False). A Put becomes
                 ' Call when PutProduct does not match it.
-                If ContractStyle() <> OptionContractStyle.Regular Then
+                If ContractStyle.GetValueOrDefault() <> OptionContractStyle.Regular Then
                     If OptionType = fxbOptionType.Call_ Then
                         If CallProduct() = GetProductText(1, False) Then
                             Return fxbOptionType.Call_

@@ -229,11 +229,11 @@ Partial Public Class COptionQuote
 
         ' Points must hold at least one entry. The next expiry stays Nothing when there is only
         ' one.
-        Dim volCacheExpiration As CFXCalendar.dteDayCache = requestCache.Points(0).Expiry
+        Dim volCacheExpiration As CFXCalendar.dteDayCache = requestCache.Points(0).DayCache
         Dim nextVolCacheExpiration As CFXCalendar.dteDayCache = Nothing
 
         If requestCache.Points.Count > 1 Then
-            nextVolCacheExpiration = requestCache.Points(1).Expiry
+            nextVolCacheExpiration = requestCache.Points(1).DayCache
         End If
 
         Return InterpolateVolatility(dteMatCalendar, requestedExpiry, volCacheExpiration, nextVolCacheExpiration, LongVol, ShortVol, cacheIndex, logger)

@@ -98,8 +98,8 @@ Namespace FxBPrices
                 listOfDom.Add(account.Domestic)
                 listOfFor.Add(account.Foreign)
             Next
-            Dim value As New IRValues(GetAverage(listOfDom), _
-                                      GetAverage(listOfFor))
+            Dim value As New IRValues(listOfDom.Average(), _
+                                      listOfFor.Average())
 
             Return New InterestRates(value)
 
@@ -233,7 +233,7 @@ Namespace FxBPrices
 
         End Function
 
-        Private Function NormalCdf(ByVal z As Double) As Double
+        Protected Function NormalCdf(ByVal z As Double) As Double
             Dim result As Double
             Dim y As Double
             Dim poly As Double

@@ -12,13 +12,12 @@ Partial Public Class COptionQuote
   Implements IDisposable
   Implements IOptionQuote
 
-  Private OptionType As FxBPricesInterfaces.fxbOptionType = fxbOptionType.Unknown
   Private DiscountRate As Double? = Nothing
   Private CachedRate As Double? = Nothing
   Private _companyPrices As ICompanyPrices
   Private CompanyPricesStore As CCompanyPrices
   Private ValuationDate As DateTime? = Nothing
-  Private CacheToken As New PriceBook.PriceCalculator
+  Private CacheToken As New FxBPricesExport.PriceCacheDictionary
   Private FeedOverrides As ArrayList
   Private PendingOverrideA As Object
   Private PendingOverrideB As Object
@@ -130,7 +129,7 @@ Partial Public Class COptionQuote
   Public Sub SetOverrideFeeds(ByVal FeedsCSV As String)
     ' The calculator is replaced on every call, including when the overrides are only being
     ' cleared.
-    CacheToken = New PriceBook.PriceCalculator
+    CacheToken = New FxBPricesExport.PriceCacheDictionary
     ' Trim of Nothing gives an empty string, so Nothing, empty and all-blank input all clear the
     ' overrides.
     If Len(Trim(FeedsCSV)) = 0 Then
@@ -208,7 +207,7 @@ Partial Public Class COptionQuote
         If values.Count - 1 >= ExpirationDate.Month - 1 Then
           ' Invariant culture makes "1.25" parse the same under any thread culture; a non-numeric
           ' entry throws.
-          result = Double.Parse(values(ExpirationDate.Month - 1).ToString(), Globalization.CultureInfo.InvariantCulture)
+          result = Double.Parse(values(ExpirationDate.Month - 1).ToString(), System.Globalization.CultureInfo.InvariantCulture)
         End If
       End If
     End If
@@ -222,7 +221,7 @@ Partial Public Class COptionQuote
       values = CompanyPricesStore.GetSettingList("", id.ToString(), "")
       If values IsNot Nothing Then
         If values.Count - 1 >= ExpirationDate.Month - 1 Then
-          result = Double.Parse(values(ExpirationDate.Month - 1).ToString(), Globalization.CultureInfo.InvariantCulture)
+          result = Double.Parse(values(ExpirationDate.Month - 1).ToString(), System.Globalization.CultureInfo.InvariantCulture)
         End If
       End If
     End If
@@ -240,7 +239,7 @@ Partial Public Class COptionQuote
         If values IsNot Nothing Then
           If values.Count - 1 >= ExpirationDate.Month - 1 Then
             ' Any nonzero value for the expiry month marks the feed stale.
-            If Double.Parse(values(ExpirationDate.Month - 1).ToString(), Globalization.CultureInfo.InvariantCulture) <> 0 Then
+            If Double.Parse(values(ExpirationDate.Month - 1).ToString(), System.Globalization.CultureInfo.InvariantCulture) <> 0 Then
               result = True
             End If
           End If
@@ -332,7 +331,7 @@ Partial Public Class COptionQuote
   Public Function OptionDepth(ByVal pricetype As PriceValueTypes) As accountOptionDataCacheList
     Dim result As accountOptionDataCacheList = Nothing
     ' TryGetValue leaves result as Nothing when the price type has no depth entry.
-    getSortedPriceDepth.ByPriceType.TryGetValue(pricetype, result)
+    getSortedPriceDepth.AccountDataByType.TryGetValue(pricetype, result)
     Return result
   End Function
 

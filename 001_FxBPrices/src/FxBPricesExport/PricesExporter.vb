@@ -351,9 +351,9 @@ Partial Friend Class PricesExporter
     Friend Function BuildXmlNode(ByRef oXMLDoc As Xml.XmlDocument, Optional ByVal bForceAllDates As Boolean = False) As Xml.XmlNode
         Dim oRet As Xml.XmlNode
         If (Me._xmlFormat <> FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
-            oRet = FxBPrices.modSharedFunctions.ecuLRuWGWRvxENgaKwuOOSMYwlPS(oXMLDoc, FxBPrices.modSharedFunctions.hDLmlpluVJNZqsaaRGjXBIbQapreA)
+            oRet = FxBPrices.modSharedFunctions.CreateXMLNode(oXMLDoc, FxBPrices.modSharedFunctions.hDLmlpluVJNZqsaaRGjXBIbQapreA)
         Else
-            oRet = FxBPrices.modSharedFunctions.ecuLRuWGWRvxENgaKwuOOSMYwlPS(oXMLDoc, FxBPrices.modSharedFunctions.mbLteHfwreKFfvwCeXiqpUoGpjIc)
+            oRet = FxBPrices.modSharedFunctions.CreateXMLNode(oXMLDoc, FxBPrices.modSharedFunctions.mbLteHfwreKFfvwCeXiqpUoGpjIc)
         End If
         If (Me._xmlFormat <> FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
             If (Me._formatCode <> 0) Then
@@ -401,44 +401,44 @@ Partial Friend Class PricesExporter
             End If
         Else
             If (Me._formatCode <> 0) Then
-                FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.sEhxajbKeKjxuOUqnbqtjQyAuFXTA, Me._formatCode)
+                FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.sEhxajbKeKjxuOUqnbqtjQyAuFXTA, Me._formatCode)
             End If
             If (_title.Length > 0) Then
-                FxBPrices.modSharedFunctions.nGbvwOuBAEBtYoxPsOLGPtODwgpt(oXMLDoc, oRet, FxBPrices.modSharedFunctions.ABuCBEheKANTxdEWxJBoNeZStrKrA, _title)
+                FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.ABuCBEheKANTxdEWxJBoNeZStrKrA, _title)
             End If
             If (_text.Length > 0) Then
-                FxBPrices.modSharedFunctions.nGbvwOuBAEBtYoxPsOLGPtODwgpt(oXMLDoc, oRet, FxBPrices.modSharedFunctions.gAhtcyvRGBIYnGwSPoWUMesFeivh, _text)
+                FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.gAhtcyvRGBIYnGwSPoWUMesFeivh, _text)
             End If
             If Not (Me._onlyExportGids) Then
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.ICvdPkawOLmcNlBEpOshAKvwztDq, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.ICvdPkawOLmcNlBEpOshAKvwztDq, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.QXVRlnVMAUJpBHXXCDSlwgfTHofj, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.QXVRlnVMAUJpBHXXCDSlwgfTHofj, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRate) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.lPoHySyscLgiGblZwOTsnftYpiRn, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRate))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.lPoHySyscLgiGblZwOTsnftYpiRn, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRate))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.OmJgsVAxigTOfoqFuCNupqKsJPzXA, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.OmJgsVAxigTOfoqFuCNupqKsJPzXA, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.ulAnVtBQtwwoCPppgdKADzALcoJfb, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.ulAnVtBQtwwoCPppgdKADzALcoJfb, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.WXUtpvTByJvyCDBwILBxNbYSlTMS, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.WXUtpvTByJvyCDBwILBxNbYSlTMS, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.qSQyWZiGdSGgZeLOMrpLBkWaVtRB, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.qSQyWZiGdSGgZeLOMrpLBkWaVtRB, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.KzyTnrRzDNUpwiMIoPorvpsgGWsQ, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.KzyTnrRzDNUpwiMIoPorvpsgGWsQ, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.CiEgWYaqngktAFFHLlkJpvgZuppqA, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.CiEgWYaqngktAFFHLlkJpvgZuppqA, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.JVkNQZArmPFlNvigIWyfEKWxhXxI(oXMLDoc, oRet, FxBPrices.modSharedFunctions.thgmsLCGhovdOBQcbsFrKlOaQaxK, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.thgmsLCGhovdOBQcbsFrKlOaQaxK, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld))
                 End If
             End If
         End If
@@ -464,7 +464,7 @@ Partial Friend Class PricesExporter
                             ' The element is imported into the period node's own document, because
                             ' AppendChild throws ArgumentException for a node owned by another
                             ' document.
-                            Dim oExpiryNode As Xml.XmlNode = oNode.OwnerDocument.ImportNode(FxBPrices.modSharedFunctions.ecuLRuWGWRvxENgaKwuOOSMYwlPS(oXMLDoc, FxBPrices.modSharedFunctions.vYexnvNbhuARZFwTEYHYrqwmldZr), True)
+                            Dim oExpiryNode As Xml.XmlNode = oNode.OwnerDocument.ImportNode(FxBPrices.modSharedFunctions.CreateXMLNode(oXMLDoc, FxBPrices.modSharedFunctions.vYexnvNbhuARZFwTEYHYrqwmldZr), True)
                             ' CStr formats the date with the current culture.
                             oExpiryNode.InnerText = CStr(oP.ExpirationDate)
                             oNode.AppendChild(oExpiryNode)
@@ -532,11 +532,11 @@ Partial Friend Class PricesExporter
                 Else
                     Dim oPeriodsRoot As Xml.XmlNode
                     If (Me._xmlFormat = FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
-                        oPeriodsRoot = FxBPrices.modSharedFunctions.ecuLRuWGWRvxENgaKwuOOSMYwlPS(oRet, FxBPrices.modSharedFunctions.IHRXMMktclWFyOzDJfHVKniDDHBEA)
-                        FxBPrices.modSharedFunctions.nGbvwOuBAEBtYoxPsOLGPtODwgpt(oRet, oPeriodsRoot, FxBPrices.modSharedFunctions.vYexnvNbhuARZFwTEYHYrqwmldZr, FxBPrices.modSharedFunctions.NqFNFGGmZNeqwxnaQYQXmyFsecBC(oP.ExpirationDate))
+                        oPeriodsRoot = FxBPrices.modSharedFunctions.CreateXMLNode(oRet, FxBPrices.modSharedFunctions.IHRXMMktclWFyOzDJfHVKniDDHBEA)
+                        FxBPrices.modSharedFunctions.AppendXmlNode(oPeriodsRoot, FxBPrices.modSharedFunctions.vYexnvNbhuARZFwTEYHYrqwmldZr, FxBPrices.modSharedFunctions.NqFNFGGmZNeqwxnaQYQXmyFsecBC(oP.ExpirationDate))
                         FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oPeriodsRoot, FxBPrices.modSharedFunctions.jbNaCPqBoAtVowKHqDnMVGJmHgaM, "0S")
                     Else
-                        oPeriodsRoot = FxBPrices.modSharedFunctions.ecuLRuWGWRvxENgaKwuOOSMYwlPS(oRet, FxBPrices.modSharedFunctions.IRgQRpQwqCjFfqsZBxMzOmpvesmx)
+                        oPeriodsRoot = FxBPrices.modSharedFunctions.CreateXMLNode(oRet, FxBPrices.modSharedFunctions.IRgQRpQwqCjFfqsZBxMzOmpvesmx)
                         FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oPeriodsRoot, FxBPrices.modSharedFunctions.LqUgRaGCYIuwRoVpwlHmhcwDmGbWb, FxBPrices.modSharedFunctions.NqFNFGGmZNeqwxnaQYQXmyFsecBC(oP.ExpirationDate))
                         ' The empty value is what ParseNode treats as a removal in the attribute
                         ' layout.

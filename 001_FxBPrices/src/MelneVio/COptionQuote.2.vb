@@ -1,22 +1,11 @@
 Imports FxBPricesInterfaces
 Imports System.Runtime.InteropServices
 
-Namespace MelneVio
+Namespace FxBPrices
 Partial Public Class COptionQuote
     Implements IDisposable, MelneVioInterfaces.IOptionQuote
 
 #Region "LESS COMMONLY USED PROPERTIES"
-
-    Private CacheToken As PriceBook.PriceCalculator
-    Private PendingOverrideA As Object
-    Private PendingOverrideB As Object
-    Private VolatilityShift As Nullable(Of Double)
-    Private RateShift As Nullable(Of Double)
-    Private DividendYield As Nullable(Of Double)
-    Private SettingsDateOverride As Nullable(Of Date)
-    Private AggregateFeed As Nullable(Of MelneVioInterfaces.AggregateFeedType)
-    Private IsLiveFlag As Nullable(Of Boolean)
-    Private IsDirty As Boolean
 
     ''' <summary>
     ''' Solves for the underlying value whose computed premium matches CachedRate, using
@@ -92,7 +81,7 @@ Partial Public Class COptionQuote
             DividendYield = Value
             ' Replacing CacheToken discards prices cached under the old inputs. Each setter that
             ' does this forces a reprice.
-            CacheToken = New PriceBook.PriceCalculator
+            CacheToken = New FxBPricesExport.PriceCacheDictionary
         End Set
     End Property
     Public Property ATMVolatilityAdjustment() As Double
@@ -115,7 +104,7 @@ Partial Public Class COptionQuote
                 If (Not IsNumeric(Value)) Then Exit Property
             End If
             RateShift = Value
-            CacheToken = New PriceBook.PriceCalculator
+            CacheToken = New FxBPricesExport.PriceCacheDictionary
         End Set
     End Property
     Public Property OverrideDateOfOption() As Nullable(Of Date)
@@ -131,7 +120,7 @@ Partial Public Class COptionQuote
                 If (Value.Value = SettingsDateOverride.Value) Then Exit Property
             End If
             SettingsDateOverride = Value
-            CacheToken = New PriceBook.PriceCalculator
+            CacheToken = New FxBPricesExport.PriceCacheDictionary
         End Set
     End Property
     Public Property OverrideUnderlyingValue() As Object
@@ -145,7 +134,7 @@ Partial Public Class COptionQuote
                 If (Not IsNumeric(Value)) Then Exit Property
             End If
             PendingOverrideA = Value
-            CacheToken = New PriceBook.PriceCalculator
+            CacheToken = New FxBPricesExport.PriceCacheDictionary
         End Set
     End Property
     Public Property OverrideAggregateFeedType() As Nullable(Of MelneVioInterfaces.AggregateFeedType)
@@ -154,7 +143,7 @@ Partial Public Class COptionQuote
         End Get
         Set(ByVal Value As Nullable(Of MelneVioInterfaces.AggregateFeedType))
             AggregateFeed = Value
-            CacheToken = New PriceBook.PriceCalculator
+            CacheToken = New FxBPricesExport.PriceCacheDictionary
         End Set
     End Property
     Public Property AggregateFeedIncludeOutOfRangeVols() As Boolean
@@ -163,7 +152,7 @@ Partial Public Class COptionQuote
         End Get
         Set(ByVal Value As Boolean)
             IsDirty = Value
-            CacheToken = New PriceBook.PriceCalculator
+            CacheToken = New FxBPricesExport.PriceCacheDictionary
         End Set
     End Property
     Public Property OverrideAggregateShowDepth() As Nullable(Of Boolean)
@@ -182,7 +171,7 @@ Partial Public Class COptionQuote
         End Get
         Set(ByVal Value As Nullable(Of Double))
             VolatilityShift = Value
-            CacheToken = New PriceBook.PriceCalculator
+            CacheToken = New FxBPricesExport.PriceCacheDictionary
         End Set
     End Property
 
@@ -197,7 +186,7 @@ Partial Public Class COptionQuote
                 If (Not IsNumeric(Value)) Then Exit Property
             End If
             PendingOverrideB = Value
-            CacheToken = New PriceBook.PriceCalculator
+            CacheToken = New FxBPricesExport.PriceCacheDictionary
         End Set
     End Property
 
@@ -240,7 +229,6 @@ Partial Public Class COptionQuote
         End Try
     End Function
 
-    Public RoundLevelsDecimals As Integer
     Friend Function GetPriceValue(priceType As MelneVioInterfaces.PriceValueTypes) As Double
         GetPriceValue = 0
         Try

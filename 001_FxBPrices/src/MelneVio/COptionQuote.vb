@@ -1,18 +1,10 @@
 Imports FxBPricesInterfaces
 Imports BridgeTraderInterfaces
 
-Namespace MelneVio
+Namespace FxBPrices
 Partial Public Class COptionQuote
     Implements System.IDisposable
     Implements IOptionQuote
-
-    Private CachedRate As Double?
-    Private _companyPrices As ICompanyPrices
-    Private CompanyPricesStore As CCompanyPrices
-    Private FeedOverrides As ArrayList
-    Private BaseVolatility As Double
-
-    Public RoundDecimals As Integer
 
 #Region "Greeks"
 
@@ -236,10 +228,10 @@ ExitPath:
 
 
     Public Overridable Function GreekData(ByVal greekType As GreekValueTypes, ByVal priceType As PriceValueTypes) As Double Implements IOptionQuote.GreekData
-        Return RoundIt(GreekDataRaw(greekType, priceType), Me.RoundDecimals)
+        Return modSharedFunctions.RoundPrice(GreekDataRaw(greekType, priceType), Me.RoundDecimals)
     End Function
     Public Overridable Function GreekData(ByVal greekType As GreekValueTypes) As Double Implements IOptionQuote.GreekData
-        Return RoundIt(GreekDataRaw(greekType), Me.RoundDecimals)
+        Return modSharedFunctions.RoundPrice(GreekDataRaw(greekType), Me.RoundDecimals)
     End Function
 
     Private Function GetGreekValue(ByVal greekType As GreekValueTypes, _
