@@ -69,9 +69,10 @@ Public Class OptionQuoteTests
         Assert.Equal(1.1 * Math.Exp(-Rf * t) - 1.12 * Math.Exp(-Rd * t), Mid(callQuote) - Mid(putQuote), 4)
         ' The forward of the simple-interest rates, on 360 days.
         Assert.Equal(1.1 * (1 + Rd * t * 365 / 360) / (1 + Rf * t * 365 / 360), CType(callQuote, IOptionQuote).ForwardRate(PriceValueTypes.Mid), 9)
-        ' Bid and ask come from the spot bid and ask.
-        Assert.True(callQuote.Price_(PriceValueTypes.Bid, False, True) < Mid(callQuote))
-        Assert.True(callQuote.Price_(PriceValueTypes.Ask, False, True) > Mid(callQuote))
+        ' Bid and ask come from the spot bid and ask, whichever gives the lower and the higher premium.
+        For Each q As COptionQuote In {callQuote, putQuote}
+            Assert.True(q.Price_(PriceValueTypes.Bid, False, True) < Mid(q) AndAlso Mid(q) < q.Price_(PriceValueTypes.Ask, False, True))
+        Next
     End Sub
 
     <Fact>

@@ -286,8 +286,9 @@ Namespace FxBPrices
         ''' spot (or OverrideUnderlyingValue), the rates the company's settings give for the days to
         ''' the settings points (or the rate overrides), the forward, and the smile volatility
         ''' interpolated between the settings points around the expiry (or OverrideVolatility). Bid
-        ''' and ask are the best feed's premiums from the spot bid and ask, widened to the minimum
-        ''' spread and moved by the account's increments; Mid is the premium from the mid spot.
+        ''' and ask are the best feed's premiums from the spot side that makes them lower and higher,
+        ''' widened to the minimum spread and moved by the account's increments; Mid is the premium
+        ''' from the mid spot.
         ''' </summary>
         Private Sub RefreshPrices(ByVal priceType As PriceValueTypes, ByVal timeoutMilliseconds As Integer)
             If _companyPrices Is Nothing Then Return
@@ -377,7 +378,7 @@ Namespace FxBPrices
             Return priceDataLevels.Create(New CPrices.spotPriceCacheBase(premium, premium, premium), premium, ex)
         End Function
 
-        ''' <summary>The option as one settings feed prices it from the spot of spotType (Bid, Ask or Mid).</summary>
+        ''' <summary>The option as one settings feed prices it for spotType (Bid, Ask or Mid).</summary>
         Private Function PriceFeed(ByVal feed As OptionFeedInfo, ByVal spotType As PriceValueTypes) As accountOptionDataCache
             Dim model As ICompanySettings = Nothing
             If feed.BaseID >= 0 Then model = _companyPrices.SettingsModels(feed(spotType))
@@ -399,7 +400,10 @@ Namespace FxBPrices
             For Each side As PriceValueTypes In {PriceValueTypes.Bid, PriceValueTypes.Ask}
                 data.underlying(side) = If(overrideSpot Is Nothing, _companyPrices.Prices.PriceData(side), CDbl(overrideSpot))
             Next
-            data.underlyingRate = If(overrideSpot Is Nothing, _companyPrices.Prices.PriceData(spotType), CDbl(overrideSpot))
+            ' A put's bid is priced from the spot ask and its ask from the spot bid.
+            Dim spotSide As PriceValueTypes = spotType
+            If internalOptionType <> fxbOptionType.Call_ AndAlso spotType <> PriceValueTypes.Mid Then spotSide = If(spotType = PriceValueTypes.Bid, PriceValueTypes.Ask, PriceValueTypes.Bid)
+            data.underlyingRate = If(overrideSpot Is Nothing, _companyPrices.Prices.PriceData(spotSide), CDbl(overrideSpot))
 
             Dim rates As InterestRates = PointRates(leg, data.daysToExpire)
             If OverrideDomesticInterest.HasValue OrElse OverrideForeignInterest.HasValue Then

@@ -169,9 +169,13 @@ Namespace FxBPrices
             Version += 1
         End Sub
 
-        ''' <summary>The period node without the expiry (the exporter adds it); empty with OnlyExportGIDs.</summary>
+        ''' <summary>
+        ''' The period node; the expiry only as an attribute (an expiry element would keep the
+        ''' exporter from adding the node). With OnlyExportGIDs, the expiry alone.
+        ''' </summary>
         Friend Function nqNIAvANPCFMKACPNxFtWrIhGBZBA(ByVal doc As XmlDocument) As XmlNode
             Dim node As XmlNode = NewNode(doc)
+            If Not ElementLayout Then Write(node, ExpiryName, _expirationDate)
             If OnlyExportGIDs Then Return node
             If _entryDate <> Date.MinValue Then Write(node, EntryDateName, _entryDate)
             If Not String.IsNullOrEmpty(_tenor) Then Write(node, TenorName, _tenor)
@@ -186,13 +190,13 @@ Namespace FxBPrices
         ''' <summary>The period node with its expiry.</summary>
         Friend Function pzlhRWxumcfelrAlbQFhJWLkTZxk(ByVal doc As XmlDocument) As XmlNode
             Dim node As XmlNode = nqNIAvANPCFMKACPNxFtWrIhGBZBA(doc)
-            Write(node, ExpiryName, _expirationDate)
+            If ElementLayout Then Write(node, ExpiryName, _expirationDate)
             Return node
         End Function
 
         ''' <summary>
-        ''' What other holds differently, as a period node with other's values, its model number and
-        ''' its expiry; a node with nothing in it when both are the same.
+        ''' What other holds differently, as a period node with other's values, its model number (when
+        ''' set) and its expiry; a node with nothing in it when both are the same.
         ''' </summary>
         Friend Function dybehXoAQoKcmeCyvUKChGHKBlOr(ByVal other As IPricesSettings) As XmlNode
             Dim source As CPricesSettings = CType(other, CPricesSettings)
@@ -207,7 +211,7 @@ Namespace FxBPrices
                 End If
             Next
             If node.Attributes.Count + node.ChildNodes.Count = 0 Then Return node
-            Write(node, modSharedFunctions.ModelNumberAttribName, source._SettingsData(SettingValueTypes.ModelNumber, True))
+            If source._values.ContainsKey(SettingValueTypes.ModelNumber) Then Write(node, modSharedFunctions.ModelNumberAttribName, source._SettingsData(SettingValueTypes.ModelNumber, True))
             Write(node, ExpiryName, source._expirationDate)
             Return node
         End Function
