@@ -110,6 +110,18 @@ Public Class OptionQuoteTests
         Near(theta, up - down, 0.000002)
     End Sub
 
+    <Fact>
+    Public Sub Without_settings_the_price_is_bad_and_follows_NoDataBehavior()
+        Dim q As New COptionQuote(CompanyPrices("1001", ""), Trade)
+        q.StrikePrice = 1.12
+        q.ExpirationDate = Expiry.Date
+        Assert.Equal(PriceDataStatus.bad, CType(q, IOptionQuote).Status())
+        q.NoDataBehavior = NoDataHandlingMode.returnMinValue
+        Assert.Equal(Double.MinValue, Mid(q))
+        q.NoDataBehavior = NoDataHandlingMode.throwException
+        Assert.Throws(Of Exception)(Function() Mid(q))
+    End Sub
+
     <Theory>
     <InlineData(0.25)>
     <InlineData(-0.25)>

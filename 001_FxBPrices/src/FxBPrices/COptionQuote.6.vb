@@ -303,21 +303,21 @@ Namespace FxBPrices
             Dim errors As New Dictionary(Of PriceValueTypes, Exception)
             For Each spotType As PriceValueTypes In spotTypes
                 Dim list As New accountOptionDataCacheList
+                Dim lastError As Exception = Nothing
                 For Each feedId As Integer In feeds
                     Try
                         Dim feed As OptionFeedInfo = If(CompanyPricesStore Is Nothing, New OptionFeedInfo(feedId), CompanyPricesStore.SettingsFeeds(feedId))
                         If Not IsFeedStale(feed) Then list.Add(PriceFeed(feed, spotType))
                     Catch ex As Exception
-                        errors(spotType) = ex
+                        lastError = ex
                     End Try
                 Next
                 list = SortOptionData(spotType, list)
                 lists(spotType) = list
-                If list.Count > 0 Then
-                    Dim age As Double = (list(0).DateOfOption - list(0).settingsDate).TotalMilliseconds
-                    If age > MaxTradeableSettingsAgeMilliseconds Then errors(spotType) = New Exception("The settings are older than the tradeable age (" & age & " ms)")
-                ElseIf Not errors.ContainsKey(spotType) Then
-                    errors(spotType) = New Exception("No settings feed prices this option")
+                If list.Count = 0 Then
+                    errors(spotType) = If(lastError, New Exception("No settings feed prices this option"))
+                ElseIf (list(0).DateOfOption - list(0).settingsDate).TotalMilliseconds > MaxTradeableSettingsAgeMilliseconds Then
+                    errors(spotType) = New Exception("The settings are older than the tradeable age")
                 End If
             Next
 
