@@ -130,6 +130,7 @@ namespace DevExpress.XtraEditors
             SetStyle(ControlStyles.Selectable, true);
         }
 
+        protected override Size DefaultSize => new Size(100, 20);
         public virtual RepositoryItem Properties => properties;
         public virtual string EditorTypeName => EditorRegistrationInfo.OwnType(GetType()).Name;
         public event EventHandler EditValueChanged;
@@ -399,7 +400,8 @@ namespace DevExpress.XtraEditors
         }
 
         public virtual void ClosePopup() => popup?.ClosePopup(true);
-        internal virtual void OnPopupClosed(PopupBaseForm form) { if (popup == form) popup = null; if (MaskBox.Visible) MaskBox.Focus(); else Focus(); }
+        internal Action PopupClosedHook;
+        internal virtual void OnPopupClosed(PopupBaseForm form) { if (popup == form) popup = null; if (MaskBox.Visible) MaskBox.Focus(); else Focus(); PopupClosedHook?.Invoke(); }
         protected virtual PopupBaseForm CreatePopupForm() => null;
 
         internal override void OnButtonPressed(EditorButton button, Point location) { if (IsPopupOpen) ClosePopup(); else ShowPopup(); }

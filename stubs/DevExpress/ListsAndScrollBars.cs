@@ -74,8 +74,9 @@ namespace DevExpress.XtraEditors
             topIndex = Math.Max(0, Math.Min(topIndex, max));
             vs.Visible = max > 0;
             vs.SetRange(0, ItemList.Count - 1, VisibleCount, topIndex);
-            vs.Bounds = new Rectangle(Width - vs.PreferredWidth, 0, vs.PreferredWidth, Height);
-            scrollInfo.HScroll.Visible = false;
+            var b = new Rectangle(Width - vs.PreferredWidth, 0, vs.PreferredWidth, Height);
+            if (vs.Bounds != b) vs.Bounds = b;
+            if (scrollInfo.HScroll.Visible) scrollInfo.HScroll.Visible = false;
         }
 
         protected override void OnResize(EventArgs e) { base.OnResize(e); UpdateScroll(); }
@@ -103,6 +104,7 @@ namespace DevExpress.XtraEditors
 
         protected override void OnPaint(PaintEventArgs e)
         {
+            UpdateScroll();
             var baseApp = ViewAppearance;
             using (var b = new SolidBrush(baseApp.BackOr(SystemColors.Window))) e.Graphics.FillRectangle(b, ClientRectangle);
             var cache = new GraphicsCache(e.Graphics);

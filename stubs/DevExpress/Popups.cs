@@ -51,11 +51,13 @@ namespace DevExpress.XtraEditors.Popup
             if (p.Y + Height > screen.Bottom) p.Y = ownerEdit.PointToScreen(Point.Empty).Y - Height;
             if (p.X + Width > screen.Right) p.X = Math.Max(screen.Left, screen.Right - Width);
             Location = p;
+            PreparePopup();
             OnBeforeShowPopup();
             Show(ownerEdit.FindForm());
         }
 
         internal virtual void AcceptValue() { }
+        internal virtual void PreparePopup() { }
 
         internal void ClosePopup(bool accept)
         {
@@ -105,9 +107,8 @@ namespace DevExpress.XtraEditors.Popup
             int rows = Math.Max(1, Math.Min(OwnerEdit.Properties.DropDownRows, OwnerEdit.Properties.Items.Count));
             return new Size(OwnerEdit.Width, rows * listBox.ItemHeight + 2);
         }
-        protected override void OnBeforeShowPopup()
+        internal override void PreparePopup()
         {
-            base.OnBeforeShowPopup();
             if (listBox.StyleController == null) listBox.Appearance.Assign(DropDownAppearance);
             listBox.SetItems(OwnerEdit.Properties.Items);
             listBox.SelectedIndex = OwnerEdit.SelectedIndex;
@@ -143,6 +144,7 @@ namespace DevExpress.XtraEditors.Popup
 
         public new virtual LookUpEdit OwnerEdit => (LookUpEdit)base.OwnerEdit;
         protected virtual RepositoryItemLookUpEdit Properties => OwnerEdit.Properties;
+        protected override PopupBaseFormPainter CreatePainter() => new PopupLookUpFormPainter();
 
         void ScrollBar_Scroll(object sender, ScrollEventArgs e) { topIndex = e.NewValue; Invalidate(); }
 
@@ -248,9 +250,8 @@ namespace DevExpress.XtraEditors.Popup
         internal PopupContainerControl Content => OwnerEdit.Properties.PopupControl;
         internal override Size CalcFormSize() => new Size(Math.Max(OwnerEdit.Width, Content.Width + 2), Content.Height + 2 + ExtraHeight);
         internal virtual int ExtraHeight => 0;
-        protected override void OnBeforeShowPopup()
+        internal override void PreparePopup()
         {
-            base.OnBeforeShowPopup();
             Content.Parent = this;
             Content.Bounds = new Rectangle(1, 1, ClientSize.Width - 2, ClientSize.Height - 2 - ExtraHeight);
             Content.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
@@ -278,7 +279,7 @@ namespace DevExpress.XtraEditors.Popup
             ClosePopup(false);
         }
         internal override Size CalcFormSize() => new Size(Calendar.Width + 2, Calendar.Height + 2);
-        protected override void OnBeforeShowPopup() { base.OnBeforeShowPopup(); Calendar.Location = new Point(1, 1); }
+        internal override void PreparePopup() => Calendar.Location = new Point(1, 1);
     }
 
     public class PopupBaseFormViewInfo : ObjectInfoArgs { }

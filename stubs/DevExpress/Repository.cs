@@ -45,7 +45,8 @@ namespace DevExpress.XtraEditors.Controls
         internal event EventHandler Changed;
         int lockCount;
         internal object this[int index] => List[index];
-        public void AddRange(object[] items) { BeginUpdate(); foreach (var i in items) List.Add(i); EndUpdate(); }
+        public void AddRange(ICollection items) { BeginUpdate(); foreach (var i in items) List.Add(i); EndUpdate(); }
+        public object SyncRoot => InnerList.SyncRoot;
         internal int Add(object item) => List.Add(item);
         public void BeginUpdate() => lockCount++;
         public void EndUpdate() { if (--lockCount <= 0) { lockCount = 0; Changed?.Invoke(this, EventArgs.Empty); } }
@@ -170,6 +171,8 @@ namespace DevExpress.XtraEditors.Registrator
             R("RadioGroup", typeof(RadioGroup), typeof(Repository.RepositoryItemRadioGroup), typeof(BaseEditViewInfo));
             R("PopupContainerEdit", typeof(PopupContainerEdit), typeof(Repository.RepositoryItemPopupContainerEdit), typeof(PopupContainerEditViewInfo));
             R("CheckedComboBoxEdit", typeof(PopupContainerEdit), typeof(Repository.RepositoryItemCheckedComboBoxEdit), typeof(PopupContainerEditViewInfo));
+            R("FilterComboBox", typeof(XtraGrid.Views.Base.CheckedColumnFilterPopup.FilterComboBox),
+              typeof(XtraGrid.Views.Base.CheckedColumnFilterPopup.RepositoryItemFilterComboBox), typeof(PopupContainerEditViewInfo));
         }
 
         /// <summary>The registered name of a stand-in type or its nearest stand-in base.</summary>
