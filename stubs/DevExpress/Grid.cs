@@ -129,8 +129,6 @@ namespace DevExpress.XtraGrid
     protected override void OnMouseDoubleClick(MouseEventArgs e) { base.OnMouseDoubleClick(e); ViewAt(e.Location)?.Handler.DoDoubleClick(Args(e)); }
     protected override void OnMouseLeave(EventArgs e) { base.OnMouseLeave(e); mainView?.Handler.DoMouseLeave(e); }
     protected override void OnMouseWheel(MouseEventArgs e) { base.OnMouseWheel(e); (ViewAt(e.Location) as Views.Grid.GridView)?.ScrollRows(-Math.Sign(e.Delta) * 3); }
-    protected override bool IsInputKey(Keys keyData) => (keyData & Keys.KeyCode) is Keys.Up or Keys.Down or Keys.Left or Keys.Right || base.IsInputKey(keyData);
-    protected override void OnKeyDown(KeyEventArgs e) { base.OnKeyDown(e); if (!e.Handled) (MainView as Views.Grid.GridView)?.ProcessKey(e); }
   }
 
   public class ViewRepositoryCollection : CollectionBase

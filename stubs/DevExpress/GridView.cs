@@ -287,27 +287,6 @@ namespace DevExpress.XtraGrid.Views.Grid
       return this;
     }
 
-    // ---- keyboard ----
-    internal void ProcessKey(KeyEventArgs e)
-    {
-      int rows = Math.Max(1, ViewInfo.VisibleRowCount), f = FocusedRowHandle;
-      var cols = OrderedVisibleColumns.ToList(); int ci = cols.IndexOf(FocusedColumn);
-      switch (e.KeyCode)
-      {
-        case Keys.Up: FocusedRowHandle = Math.Max(0, f - 1); break;
-        case Keys.Down: FocusedRowHandle = Math.Min(RowCount - 1, f + 1); break;
-        case Keys.PageUp: FocusedRowHandle = Math.Max(0, f - rows); break;
-        case Keys.PageDown: FocusedRowHandle = Math.Min(RowCount - 1, f + rows); break;
-        case Keys.Home: if (e.Control) FocusedRowHandle = 0; break;
-        case Keys.End: if (e.Control) FocusedRowHandle = RowCount - 1; break;
-        case Keys.Left: if (ci > 0) FocusedColumn = cols[ci - 1]; break;
-        case Keys.Right: if (ci >= 0 && ci < cols.Count - 1) FocusedColumn = cols[ci + 1]; break;
-        case Keys.Enter: case Keys.F2: ShowEditor(); break;
-        default: return;
-      }
-      e.Handled = true;
-    }
-
     // ---- filter popup ----
     internal override void OnFilterPopup(CheckedColumnFilterPopup popup) =>
       (Events[filterPopupKey] as FilterPopupCheckedListBoxEventHandler)?.Invoke(this, new FilterPopupCheckedListBoxEventArgs(popup.Column, popup.Item as RepositoryItemCheckedComboBoxEdit));
