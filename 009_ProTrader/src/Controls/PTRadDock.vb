@@ -1,4 +1,4 @@
-Imports ProTrader.Models.Workspace
+Imports Models.Workspace
 Imports ProTrader.workspace
 Imports System.Xml.Serialization
 Imports Telerik.WinControls.Localization
@@ -229,6 +229,11 @@ Partial Public Class PTRadDock
                 ApplySplitterStyles(control.Controls, backColor)
             End If
         Next
+    End Sub
+
+    ''' <summary>The splitters between a container's panels show the container's back colour.</summary>
+    Private Shared Sub ApplySplitterStyle(ByVal container As RadSplitContainer, ByVal backColor As Color)
+        container.BackColor = backColor
     End Sub
 
     Private Shared ReadOnly mPTRadDockLocalizationProvider As New PTRadDockLocalizationProvider

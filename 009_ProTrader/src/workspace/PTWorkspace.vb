@@ -21,6 +21,8 @@ Namespace workspace
 
         Public styles As PTWorkspaceStyles
         Public mainGroup As New PTWorkspaceWindowGroup
+        ''' <summary>The main window: its place, tool strips and tabs.</summary>
+        Public mainWindow As New PTWorkspaceWinMain
         ''' <summary>Where the customise display window last stood.</summary>
         Public preferencesForm As New PTWorkspaceWinPreferences
 
@@ -79,6 +81,7 @@ Namespace workspace
             If workspace Is Nothing Then workspace = New PTWorkspace
             If workspace.styles Is Nothing Then workspace.styles = New PTWorkspaceStyles
             If workspace.mainGroup Is Nothing Then workspace.mainGroup = New PTWorkspaceWindowGroup
+            If workspace.mainWindow Is Nothing Then workspace.mainWindow = New PTWorkspaceWinMain
             If workspace.preferencesForm Is Nothing Then workspace.preferencesForm = New PTWorkspaceWinPreferences
             workspace.styles.Initialize()
             Return workspace

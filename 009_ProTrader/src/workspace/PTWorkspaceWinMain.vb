@@ -19,6 +19,9 @@ Public Class PTWorkspaceWinMain
     ''' </summary>
     Public toolBars As PTWorkspaceWinMainToolbars
     Public normalWindowRect As Rectangle
+    ''' <summary>The main window's tabs in their order, and the index of the selected one.</summary>
+    <Xml.Serialization.XmlArrayItem("tab")> Public tabs As New List(Of PTWorkspaceWinMainTab)
+    Public selectedTab As Integer
 
     ''' <summary>
     ''' Orders toolstrips by row, then left to right. Example: strips at (0,25), (100,0) and (0,0)
@@ -146,6 +149,11 @@ Public Class PTWorkspaceWinMain
                 End If
             End If
 
+            ' The tabs come back with their titles and order, the selected one selected.
+            For Each tab As PTWorkspaceWinMainTab In Me.tabs
+                .AddTab(tab.title)
+            Next
+            If Me.selectedTab >= 0 AndAlso Me.selectedTab < .MainTabStrip.Items.Count Then .MainTabStrip.SelectedTab = .MainTabStrip.Items(Me.selectedTab)
         End With
     End Sub
 
@@ -199,6 +207,12 @@ Public Class PTWorkspaceWinMain
                 .contractspec.SetFrom(mainForm.ContractSpecToolStrip)
                 .orders.SetFrom(mainForm.OrdersToolStrip)
             End With
+
+            Me.tabs.Clear()
+            For Each tab As Controls.PTTabItem In .MainTabStrip.Items.OfType(Of Controls.PTTabItem)()
+                Me.tabs.Add(New PTWorkspaceWinMainTab With {.title = tab.Text, .windows = tab.WindowIds()})
+            Next
+            Me.selectedTab = .MainTabStrip.Items.IndexOf(.MainTabStrip.SelectedTab)
         End With
 
     End Sub
@@ -315,6 +329,12 @@ Public Class PTWorkspaceWinMain
             Me.toolBars.Initialize()
         End If
     End Sub
+
+    ''' <summary>One tab of the main window: its title and the ids of the windows docked in it.</summary>
+    Public Class PTWorkspaceWinMainTab
+        Public title As String
+        <Xml.Serialization.XmlArrayItem("id")> Public windows As New List(Of Guid)
+    End Class
 
     ''' <summary>
     ''' The saved visibility and top-left position of one toolstrip. By default it is visible at
