@@ -17,12 +17,16 @@ Namespace Controls
             Positioner = New workspace.PTPositioner(DockManager)
         End Sub
 
-        ''' <summary>The workspace ids of the forms docked in this tab.</summary>
+        ''' <summary>The workspace ids of the forms docked in this tab or floating from it.</summary>
         Public Function WindowIds() As List(Of Guid)
             Dim ids As New List(Of Guid)
-            For Each window As DockWindow In DockHelper.GetDockWindows(DockManager, True, DockManager)
-                Dim settings As FormSettings = If(window.HasChildren, TryCast(window.Controls(0).Tag, FormSettings), Nothing)
-                If settings IsNot Nothing Then ids.Add(settings.DockWorkspaceWindowMapperId)
+            Dim owner As Form = DockManager.FindForm()
+            Dim hosts As IEnumerable(Of Control) = If(owner Is Nothing, {}, owner.OwnedForms)
+            For Each host As Control In hosts.Concat({DockManager})
+                For Each window As DockWindow In DockHelper.GetDockWindows(host, True, DockManager)
+                    Dim settings As FormSettings = If(window.HasChildren, TryCast(window.Controls(0).Tag, FormSettings), Nothing)
+                    If settings IsNot Nothing Then ids.Add(settings.DockWorkspaceWindowMapperId)
+                Next
             Next
             Return ids
         End Function

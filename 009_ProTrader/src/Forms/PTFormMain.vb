@@ -221,7 +221,9 @@ Namespace Forms
             Main.Main.workspace.mainWindow.CopyTo(Me)
             If MainTabStrip.Items.Count = 0 Then AddTab(Main.Main.Strings.GetValue("title.new.tab"))
             UpdateStyle()
+            Dim selected As Telerik.WinControls.RadItem = MainTabStrip.SelectedTab
             Main.Main.workspace.mainGroup.OpenForms(AddressOf DisplayForm)
+            MainTabStrip.SelectedTab = selected
             mDaysToExpiryTimer.Start()
             MyBase.OnLoad(e)
         End Sub
