@@ -190,8 +190,8 @@ End Class
             Err.Raise(-2147211500, modBridgeTraderHelper.ErrSource, modBridgeTraderHelper.ErrReportsDateCannotBeInFuture)
 
         End If
-        targetApplication = ReadAttribute(Me.MeSiteTreeNode, modBridgeTraderHelper.XS_WorksheetTarget, "")
-        servletTarget = ReadAttribute(Me.MeSiteTreeNode, modBridgeTraderHelper.XS_WorksheetTargetServlet, "")
+        targetApplication = GetAttributeValue(Me.MeSiteTreeNode, modBridgeTraderHelper.XS_WorksheetTarget, "")
+        servletTarget = GetAttributeValue(Me.MeSiteTreeNode, modBridgeTraderHelper.XS_WorksheetTargetServlet, "")
         '+++ VID 2430
         If targetApplication.Length > 0 And Not Me.IReport_ServletTarget.Equals(btlWorksheetTargetType.X_Web.ToString()) Then ' Handle for VID 2421
             IReport_GetQueryString = IReport_GetQueryString & SC_APP_TARGET_START & targetApplication & _
@@ -203,7 +203,7 @@ End Class
         '-- 9.0.2
 
         IReport_GetQueryString = IReport_GetQueryString & "&requestName=" & Me.IReport_Name
-        coverageName = modBridgeTraderHelper.GetCoverageName(reportCoverage)
+        coverageName = modBridgeTraderHelper.GetCoverageCode(reportCoverage)
         IReport_GetQueryString = IReport_GetQueryString & "&coverage=" & coverageName
 
     End Function
@@ -215,7 +215,7 @@ End Class
         Dim pageData As String
         Dim errorMessage As String = ""
 
-        targetApplication = ReadAttribute(Me.MeSiteTreeNode, modBridgeTraderHelper.XS_WorksheetTarget, "")
+        targetApplication = GetAttributeValue(Me.MeSiteTreeNode, modBridgeTraderHelper.XS_WorksheetTarget, "")
         ' This repeats the app check from GetQueryString against the same attribute, so the two
         ' conditions must stay in step.
         If targetApplication.Length > 0 And Not Me.IReport_ServletTarget.Equals(btlWorksheetTargetType.X_Web.ToString()) Then
@@ -251,7 +251,7 @@ End Class
 
             'Note: Ascending numerical values for personType indicate progressive access levels
             '      eg: 5=most access, 4={1,2,3,4}, etc.
-            tString = modBridgeTraderHelper.ReadAttribute(Me.MeSiteTreeNode, _
+            tString = modBridgeTraderHelper.GetAttributeValue(Me.MeSiteTreeNode, _
                         modBridgeTraderHelper.XS_WorksheetAllowUser, "")
 
             ' A missing or non-numeric attribute leaves userType at 0, so only the same-type
@@ -297,21 +297,21 @@ End Class
 
     Private ReadOnly Property IReport_ID() As String Implements BridgeTraderInterfaces.IReport.ID
         Get
-            Return modBridgeTraderHelper.ReadAttribute(Me.MeSiteTreeNode, _
+            Return modBridgeTraderHelper.GetAttributeValue(Me.MeSiteTreeNode, _
                         modBridgeTraderHelper.XA_RptID, "")
         End Get
     End Property
 
     Private ReadOnly Property IReport_Name() As String Implements BridgeTraderInterfaces.IReport.Name
         Get
-            Return modBridgeTraderHelper.ReadAttribute(Me.MeSiteTreeNode, _
+            Return modBridgeTraderHelper.GetAttributeValue(Me.MeSiteTreeNode, _
                         modBridgeTraderHelper.XA_RptName, "")
         End Get
     End Property
 
     Private ReadOnly Property IReport_ServletTarget() As String Implements BridgeTraderInterfaces.IReport.ServletTarget
         Get
-            Return modBridgeTraderHelper.ReadAttribute(Me.MeSiteTreeNode, _
+            Return modBridgeTraderHelper.GetAttributeValue(Me.MeSiteTreeNode, _
                     modBridgeTraderHelper.XA_RptServletTarget, "")
         End Get
     End Property

@@ -70,7 +70,7 @@ Public Class CAccountInfoList
         s.IsDemoAccount = False
         s.RestrictedAccess = (New String() {w(Of String)(3083475492UI)}).ToList()
 
-        For Each val In dic
+        For Each val As KeyValuePair(Of String, String) In dic
             ' Each field accepts two key names; unknown keys are ignored.
             Select Case val.Key
                 Case w(Of String)(876101168UI), t(Of String)(897609457UI)

@@ -39,55 +39,55 @@ Public Class CBTPerson
     ''' </summary>
     Private ReadOnly Property Broker As String Implements IBridgeTraderPerson.Broker
         Get
-            Return getAttribute(xmlDoc, cAttrBroker)
+            Return GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrBroker, "")
         End Get
     End Property
 
     Private ReadOnly Property Clerk As String Implements IBridgeTraderPerson.Clerk
         Get
-            Return getAttribute(xmlDoc, cAttrClerk)
+            Return GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrClerk, "")
         End Get
     End Property
 
     Private ReadOnly Property Fee As Double Implements IBridgeTraderPerson.Fee
         Get
-            Return getAttributeDouble(xmlDoc, cAttrFee, 0)
+            Return ParseDouble(GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrFee, ""))
         End Get
     End Property
 
     Private ReadOnly Property FirstName As String Implements IBridgeTraderPerson.FirstName
         Get
-            Return getAttribute(xmlDoc, cAttrFirstName)
+            Return GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrFirstName, "")
         End Get
     End Property
 
     Private ReadOnly Property LastName As String Implements IBridgeTraderPerson.LastName
         Get
-            Return getAttribute(xmlDoc, cAttrLastName)
+            Return GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrLastName, "")
         End Get
     End Property
 
     Private ReadOnly Property MiddleName As String Implements IBridgeTraderPerson.MiddleName
         Get
-            Return getAttribute(xmlDoc, cAttrMiddleName)
+            Return GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrMiddleName, "")
         End Get
     End Property
 
     Private ReadOnly Property OfficeNumber As String Implements IBridgeTraderPerson.OfficeNumber
         Get
-            Return getAttribute(xmlDoc, cAttrOfficeNumber)
+            Return GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrOfficeNumber, "")
         End Get
     End Property
 
     Private ReadOnly Property PersonLevel As Integer Implements IBridgeTraderPerson.PersonLevel
         Get
-            Return getAttributeInteger(xmlDoc, cAttrPersonLevel, 0)
+            Return ParseInteger(GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrPersonLevel, ""))
         End Get
     End Property
 
     Private ReadOnly Property PersonNumber As String Implements IBridgeTraderPerson.PersonNumber
         Get
-            Return getAttribute(xmlDoc, cAttrPersonNumber)
+            Return GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrPersonNumber, "")
         End Get
     End Property
 
@@ -95,25 +95,25 @@ Public Class CBTPerson
         Get
             ' CType does not check the value. An integer outside BridgeTraderPersonTypes comes
             ' back as an undefined enum value, not an error.
-            Return CType(getAttributeInteger(xmlDoc, cAttrPersonType, 0), BridgeTraderPersonTypes)
+            Return CType(ParseInteger(GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrPersonType, "")), BridgeTraderPersonTypes)
         End Get
     End Property
 
     Private ReadOnly Property Suffix As String Implements IBridgeTraderPerson.Suffix
         Get
-            Return getAttribute(xmlDoc, cAttrSuffix)
+            Return GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrSuffix, "")
         End Get
     End Property
 
     Private ReadOnly Property Title As String Implements IBridgeTraderPerson.Title
         Get
-            Return getAttribute(xmlDoc, cAttrTitle)
+            Return GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrTitle, "")
         End Get
     End Property
 
     Private ReadOnly Property Email As String Implements IBridgeTraderPerson.Email
         Get
-            Return getAttribute(xmlDoc, cAttrEmail)
+            Return GetAttributeValue(xmlDoc.FirstChild.FirstChild, cAttrEmail, "")
         End Get
     End Property
 End Class

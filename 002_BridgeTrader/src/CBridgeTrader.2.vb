@@ -6,27 +6,19 @@ Partial Public Class CBridgeTrader
     Implements IBridgeTrader, IDisposable, IBTConnector
 
 #Region "Declarations"
-    Private _doc As XmlDocument
-    Private _siteURL As String
-    Private _timeout As Integer
     Private _isLoggedIn As Boolean
-    Private _reportCategories As IReportCategoryCollection
     Private _timeoutReports As Integer
-    Private _serverVersion As String
     ''' <summary>
     ''' The supported locales
     ''' </summary>
-    Private _supportedLocales() As IBridgeTraderLocale
-    Private _logger As MidebexLogger.ThreadLogger
     Private _fxbRemote As IFxBPricesRemote2
-    Private _root As IBTConnector
 #End Region
 
 #Region "IBridgeTraderstuff"
 #Region "Properties"
     Private ReadOnly Property ChatSupportID() As String Implements IBridgeTrader.ChatSupportID
         Get
-            Return ReadPath(_doc, PathChatSupportID)
+            Return GetNodeText(m_resourceXMLDoc, PathChatSupportID)
         End Get
     End Property
 
@@ -36,11 +28,11 @@ Partial Public Class CBridgeTrader
             ' one-element array holding Nothing rather than an empty array.
             Dim servers(0) As String
 
-            Dim server As String = ReadPath(_doc, PathPricingServer1)
+            Dim server As String = GetNodeText(m_resourceXMLDoc, PathPricingServer1)
             If Len(server) > 0 Then
                 servers(0) = server
             End If
-            server = ReadPath(_doc, PathPricingServer2)
+            server = GetNodeText(m_resourceXMLDoc, PathPricingServer2)
             If Len(server) > 0 Then
                 ' If the first server is empty, the second one takes slot 0, so there is never a
                 ' gap. For example, with only server 2 set the result is {server2}.
@@ -61,34 +53,34 @@ Partial Public Class CBridgeTrader
     ''' </summary>
     Private ReadOnly Property ReportCategories() As IReportCategoryCollection Implements IBridgeTrader.ReportCategories
         Get
-            Return _reportCategories
+            Return mReportCats
         End Get
     End Property
 
     Private ReadOnly Property ServerVersion() As String Implements IBridgeTrader.ServerVersion
         Get
-            Return _serverVersion
+            Return m_vServerVersion
         End Get
     End Property
 
     Private ReadOnly Property SessionID() As String Implements IBridgeTrader.SessionID
         Get
-            Return ReadPath(_doc, PathSessionID)
+            Return GetNodeText(m_resourceXMLDoc, PathSessionID)
         End Get
     End Property
 
     Private ReadOnly Property SiteName() As String Implements IBridgeTrader.SiteName
         Get
-            Return ReadPath(_doc, PathSiteName)
+            Return GetNodeText(m_resourceXMLDoc, PathSiteName)
         End Get
     End Property
 
     Private ReadOnly Property SiteURL() As String Implements IBridgeTrader.SiteURL
         Get
-            Dim sURL As String = ReadPath(_doc, PathSiteURL)
-            ' An empty setting falls back to the URL held in the _siteURL field.
+            Dim sURL As String = GetNodeText(m_resourceXMLDoc, PathSiteURL)
+            ' An empty setting falls back to the URL held in the m_siteURL field.
             If Len(sURL) = 0 Then
-                sURL = Me._siteURL
+                sURL = Me.m_siteURL
             Else
                 If Right(sURL, 1) = "" Then
                     sURL = Left(sURL, Len(sURL) - 1)
@@ -104,16 +96,16 @@ Partial Public Class CBridgeTrader
     ''' </summary>
     Private ReadOnly Property SupportedLocales() As IBridgeTraderLocale() Implements IBridgeTrader.SupportedLocales
         Get
-            Return Me._supportedLocales
+            Return Me.mColLocales
         End Get
     End Property
 
     Private Property Timeout() As Integer Implements IBridgeTrader.Timeout
         Get
-            Return _timeout
+            Return nTimeoutMilliSec
         End Get
         Set(ByVal value As Integer)
-            _timeout = value
+            nTimeoutMilliSec = value
         End Set
     End Property
 
@@ -129,31 +121,31 @@ Partial Public Class CBridgeTrader
     Private ReadOnly Property TraderType As BridgeTraderTraderTypes Implements IBridgeTrader.TraderType
         Get
             ' A missing setting yields trader type 0. The value is cast without any range check.
-            Return CType(ReadPathInteger(_doc, PathTraderType, 0), BridgeTraderTraderTypes)
+            Return CType(GetNodeInteger(m_resourceXMLDoc, PathTraderType, 0), BridgeTraderTraderTypes)
         End Get
     End Property
 
     Private ReadOnly Property UseExchangeRate() As Boolean Implements IBridgeTrader.UseExchangeRate
         Get
-            Return ReadPathBoolean(_doc, PathUseExchangeRate, False)
+            Return GetNodeBoolean(m_resourceXMLDoc, PathUseExchangeRate, False)
         End Get
     End Property
 
     Private ReadOnly Property UserID() As String Implements IBridgeTrader.UserID
         Get
-            Return ReadPath(_doc, PathUserID)
+            Return GetNodeText(m_resourceXMLDoc, PathUserID)
         End Get
     End Property
 
     Private ReadOnly Property OptionsWorksURL() As String Implements IBridgeTrader.OptionsWorksURL
         Get
-            Return ReadPath(_doc, PathOptionsWorksURL)
+            Return GetNodeText(m_resourceXMLDoc, PathOptionsWorksURL)
         End Get
     End Property
 
     Private ReadOnly Property OptionsWorksName() As String Implements IBridgeTrader.OptionsWorksName
         Get
-            Return ReadPath(_doc, PathOptionsWorksName)
+            Return GetNodeText(m_resourceXMLDoc, PathOptionsWorksName)
         End Get
     End Property
 #End Region
@@ -189,7 +181,7 @@ Partial Public Class CBridgeTrader
         Get
             Dim allSymbols As ISymbolCollection
             Try
-                allSymbols = Me._root.GetAllSymbols()
+                allSymbols = Me.m_btConnector.GetAllSymbols()
             Catch ex As Exception
                 Throw New Exception("", ex)
             End Try
@@ -225,7 +217,7 @@ Partial Public Class CBridgeTrader
         ' The remote is created lazily and only once. Later calls return the same instance even if
         ' the pricing settings change, and they return Nothing while neither server is configured.
         If Me._fxbRemote Is Nothing Then
-            If Len(ReadPath(_doc, PathPricingServer1)) > 0 Or Len(ReadPath(_doc, PathPricingServer2)) > 0 Then
+            If Len(GetNodeText(m_resourceXMLDoc, PathPricingServer1)) > 0 Or Len(GetNodeText(m_resourceXMLDoc, PathPricingServer2)) > 0 Then
                 Dim servers As List(Of Uri) = Me.getPricingServers()
                 Me._fxbRemote = New FxBPrices.CPricesRemote(servers, 300000, Me, Me.Calendar)
                 ' Configuration runs right after creation, so the new remote gets the spread flag
@@ -237,10 +229,10 @@ Partial Public Class CBridgeTrader
     End Function
 
     Public Function getPricingServers() As List(Of Uri)
-        Dim server1 As String = ReadPath(_doc, PathPricingServer1)
-        Dim server2 As String = ReadPath(_doc, PathPricingServer2)
-        Dim port1 As String = ReadPath(_doc, PathPricingPort1)
-        Dim port2 As String = ReadPath(_doc, PathPricingPort2)
+        Dim server1 As String = GetNodeText(m_resourceXMLDoc, PathPricingServer1)
+        Dim server2 As String = GetNodeText(m_resourceXMLDoc, PathPricingServer2)
+        Dim port1 As String = GetNodeText(m_resourceXMLDoc, PathPricingPort1)
+        Dim port2 As String = GetNodeText(m_resourceXMLDoc, PathPricingPort2)
         Dim sc As New List(Of Uri)
 
         Dim s As Uri = Nothing
@@ -262,12 +254,12 @@ Partial Public Class CBridgeTrader
     ''' <param name="FxBRemote"></param>
     Private Sub IBridgeTrader_ConfigureFxBRemoteByRef(ByRef FxBRemote As IFxBPricesRemote2) Implements IBridgeTrader.ConfigureFxBRemoteByRef
         ' The flag is reread from the settings on every call, even when no remote is passed.
-        _asisms = ReadPathBoolean(_doc, PathAskAboveBidIsMinimumSpread, False)
+        _asisms = GetNodeBoolean(m_resourceXMLDoc, PathAskAboveBidIsMinimumSpread, False)
         If FxBRemote IsNot Nothing Then
             ' Both casts require the remote to be a CPricesRemote and a FxBRemotingClient. Any
             ' other IFxBPricesRemote2 implementation throws InvalidCastException.
             CType(FxBRemote, FxBPrices.CPricesRemote).AskAboveBidIsMinimumSpread = Me._asisms
-            CType(FxBRemote, FxBRemotingClient.FxBRemotingClient).ExternalLogger = Me._logger
+            CType(FxBRemote, FxBRemotingClient.FxBRemotingClient).ExternalLogger = Me.m_Logger
         End If
     End Sub
 #End Region
@@ -324,8 +316,8 @@ Partial Public Class CBridgeTrader
     ''' <returns>A new person with the number supplied</returns>
     Private Function IBridgeTrader_GetPerson(ByVal personNumber As String) As IBridgeTraderPerson Implements IBridgeTrader.GetPerson
         Dim person As New CBTPerson
-        Dim xml As String = Me._root.GetPerson(personNumber)
-        person.FromXML(xml)
+        Dim xml As String = Me.m_btConnector.GetPerson(personNumber)
+        person.Deserialize(xml)
         Return person
     End Function
 
@@ -338,7 +330,7 @@ Partial Public Class CBridgeTrader
     Private Function IBridgeTrader_GetPage(ByVal URI As String, ByVal queryString As String) As String Implements IBridgeTrader.GetPage
         ' Every page is fetched by GET against the current SiteURL and Timeout, so changing
         ' Timeout affects later calls.
-        Return Me.GetPage(Me.SiteURL, URI, queryString, btlGetPost.btlGet, Me.Timeout, "", True)
+        Return Me.GetWebPage(Me.SiteURL, URI, queryString, btlGetPost.btlGet, Me.Timeout, "", True)
     End Function
 
     ''' <summary>
@@ -373,7 +365,7 @@ Partial Public Class CBridgeTrader
     End Function
 
     Private Sub LoginAs(ByVal AppName As String, ByVal SessionID As String, ByVal UserID As String, ByVal Password As String)
-        Li("", AppName, GetPosiLogin(AppName), SessionID, UserID, Password, True)
+        Init("", AppName, GetPosiLogin(AppName), SessionID, UserID, Password, True)
     End Sub
 #End Region
 

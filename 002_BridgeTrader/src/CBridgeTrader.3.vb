@@ -6,13 +6,8 @@ Partial Public Class CBridgeTrader
 
     Private m_resourceXMLDoc As Xml.XmlDocument
     Private m_tabXMLDoc As Xml.XmlDocument
-    Private m_appPrefix As String
-    Private m_appName As String
     Private m_siteURL As String
-    Private m_Categories As IReportCategoryCollection
-    Private m_Locale As IBridgeTraderLocale
     Private m_ConnectToBTRemoting As Boolean
-    Private m_Stats As CFXBStats
     Private m_userID As String
 
     Public Sub Init(ByVal url As String, _
@@ -31,6 +26,7 @@ Partial Public Class CBridgeTrader
 
         nErrNum = BridgeTraderInterfaces.BridgeTraderErrorCodes.btLoginFailed
         startNow = System.DateTime.UtcNow
+        m_ConnectToBTRemoting = ConnectToBTRemoting
 
         If url Is Nothing Then
             url = ""
@@ -39,7 +35,7 @@ Partial Public Class CBridgeTrader
         ReportEvent("BT.Init(" & url & ", " & AppName & ", " & AppPrefix & ", session: " & If(String.IsNullOrEmpty(SessionID), "", "****") & ", " & UserID & ")", LogLevel.VeryImportantForUsers, False)
 
         If Not ConnectToBTRemoting Then
-            m_Stats = Nothing
+            mFXBStats = Nothing
         End If
 
         ' This runs before the new user ID and site URL are stored below.
@@ -83,12 +79,12 @@ Partial Public Class CBridgeTrader
 
                 Dim tstrt As DateTime
                 tstrt = Date.UtcNow
-                ConnectToFXBDB(ConnectToBTRemoting)
+                init(ConnectToBTRemoting)
                 ReportEvent("ConnectToFXBDB done in BT.Init() - ms: " & Date.UtcNow.Subtract(tstrt).TotalMilliseconds & "-UserID: ", LogLevel.VeryImportantForUsers, False)
 
                 Try
                     tstrt = Date.UtcNow
-                    CType(m_Categories, CReportCatCol).DoReportCategoriesPostLogin()
+                    CType(mReportCats, CReportCatCol).WaitForload()
                     ReportEvent("CReportCatCol.DoReportCategoriesPostLogin - ms: " & Date.UtcNow.Subtract(tstrt).TotalMilliseconds & "-UserID: ", LogLevel.VeryImportantForUsers, False)
                 Catch ex As Exception
                     AddOneError("DoReportCategoriesPostLogin", ex, LogLevel.VeryImportantForUsers)
@@ -101,14 +97,14 @@ Partial Public Class CBridgeTrader
         End If
 
         ' This still runs on a failed login, before the error is raised.
-        If Not m_Stats Is Nothing Then
-            m_Stats.RefreshStatsPostLogin()
+        If Not mFXBStats Is Nothing Then
+            mFXBStats.RefreshStatsPostLogin()
         End If
 
         If Result Then
             ' A failed Init clears the app and site settings before raising.
-            m_appPrefix = ""
-            m_appName = ""
+            msAppPrefix = ""
+            msAppName = ""
             m_siteURL = ""
             ReportEvent("Init failed in BT " & Date.UtcNow.Subtract(startNow).TotalMilliseconds & "-UserID: ", LogLevel.VeryImportantForUsers, False)
             Err.Raise(nErrNum, Source:=modBridgeTraderHelper.ERR_SOURCE, Description:=errMsg, HelpFile:=Nothing, HelpContext:=Nothing)
@@ -138,16 +134,16 @@ Partial Public Class CBridgeTrader
             m_resourceXMLDoc.LoadXml(s)
 
             'Check Expiration and user id and SessionID (If newly created)
-            If (Len(UserID) > 0 And Len(SessionID) = 0 And Len(modBridgeTraderHelper.GetXMLValue(m_resourceXMLDoc, modBridgeTraderHelper.KEY_EXPIRATION)) > 0 And Len(modBridgeTraderHelper.GetXMLValue(m_resourceXMLDoc, modBridgeTraderHelper.KEY_SESSION_ID)) > 5 Or modBridgeTraderHelper.GetXMLValue(m_resourceXMLDoc, modBridgeTraderHelper.KEY_SESSION_ID) = SessionID And Len(SessionID) > 0) Then
+            If (Len(UserID) > 0 And Len(SessionID) = 0 And Len(GetNodeText(m_resourceXMLDoc, modBridgeTraderHelper.KEY_EXPIRATION)) > 0 And Len(GetNodeText(m_resourceXMLDoc, modBridgeTraderHelper.KEY_SESSION_ID)) > 5 Or GetNodeText(m_resourceXMLDoc, modBridgeTraderHelper.KEY_SESSION_ID) = SessionID And Len(SessionID) > 0) Then
                 ' And binds tighter than Or, and neither short-circuits, so every lookup runs. The
                 ' login is accepted in two cases. The first is a fresh login: a user ID, no
                 ' session, an expiration, and a returned session ID longer than 5 characters. The
                 ' second is a returned session ID equal to the non-empty SessionID passed in.
                 If Len(AppPrefix) > 0 Then
-                    m_appPrefix = AppPrefix
+                    msAppPrefix = AppPrefix
                 End If
                 If Len(AppName) > 0 Then
-                    m_appName = AppName
+                    msAppName = AppName
                 End If
             Else
                 ReportEvent("FetchUserInfo step 0 done", LogLevel.VeryImportantForUsers, False)
@@ -161,7 +157,7 @@ Partial Public Class CBridgeTrader
                 ' This assumes the document's first node is the root and that the root's first
                 ' child holds the user fields.
                 userSection = m_resourceXMLDoc.ChildNodes(0).ChildNodes(0)
-                fullName = modBridgeTraderHelper.GetNodeValue(userSection, "fullname", "")
+                fullName = GetNodeText(userSection, "fullname", "")
                 fullName = System.Web.HttpUtility.HtmlDecode(fullName)
 
                 SetFullName(fullName)
@@ -172,7 +168,7 @@ Partial Public Class CBridgeTrader
             Try
                 ReportEvent("FetchUserInfo step 3 done", LogLevel.VeryImportantForUsers, False)
                 userSection = m_resourceXMLDoc.ChildNodes(0).ChildNodes(0)
-                userName = modBridgeTraderHelper.GetNodeValue(userSection, "username", "")
+                userName = GetNodeText(userSection, "username", "")
                 userName = System.Web.HttpUtility.HtmlDecode(userName)
 
                 SetUserName(userName)
@@ -195,8 +191,8 @@ ExitSub:
     ''' The collection is rebuilt on every call, whatever was there before.
     ''' </summary>
     Private Sub Create_m_CategoriesIfRequired()
-        m_Categories = New CReportCatCol
-        CType(m_Categories, CReportCatCol).CreateCollection(Me)
+        mReportCats = New CReportCatCol
+        CType(mReportCats, CReportCatCol).LoadReports(Me)
     End Sub
 
     Private Sub IBridgeTrader_Logout() Implements IBridgeTrader.Logout
@@ -218,7 +214,7 @@ ExitSub:
 
     Friend ReadOnly Property Stats() As CFXBStats
         Get
-            Return Me.m_Stats
+            Return Me.mFXBStats
         End Get
     End Property
 
@@ -238,13 +234,13 @@ ExitSub:
     End Sub
 
     Private Sub IBridgeTrader_SetLocale(ByVal Language As String, ByVal Country As String) Implements IBridgeTrader.SetLocale
-        If m_Locale.Country <> Country Or m_Locale.Language <> Language Then
-            m_Locale.Country = Country
-            m_Locale.Language = Language
+        If mDefaultLocale.Country <> Country Or mDefaultLocale.Language <> Language Then
+            mDefaultLocale.Country = Country
+            mDefaultLocale.Language = Language
             ' Categories are rebuilt only after a login has loaded the resource document.
             If Not m_resourceXMLDoc Is Nothing Then
                 Create_m_CategoriesIfRequired()
-                CType(m_Categories, CReportCatCol).DoReportCategoriesPostLogin()
+                CType(mReportCats, CReportCatCol).WaitForload()
             End If
         End If
     End Sub
@@ -254,8 +250,8 @@ ExitSub:
         Dim sPath As String = ""
         Dim aNode As Xml.XmlNode
         Try
-            aNode = modBridgeTraderHelper.FindNode(m_tabXMLDoc, modBridgeTraderHelper.KEY_TAB_ID, CStr(tab_id))
-            s = modBridgeTraderHelper.GetXMLValue(aNode, modBridgeTraderHelper.KEY_TAB_PATH, "")
+            aNode = FindParentNodeByText(m_tabXMLDoc, modBridgeTraderHelper.KEY_TAB_ID, CStr(tab_id))
+            s = GetNodeText(aNode, modBridgeTraderHelper.KEY_TAB_PATH, "")
             If Len(s) > 0 Then
                 ' The path is joined with a single slash, e.g. "reports/x" becomes SiteURL &
                 ' "/reports/x". An unknown tab or any error returns "".

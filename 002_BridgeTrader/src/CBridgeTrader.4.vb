@@ -13,10 +13,7 @@ Partial Public Class CBridgeTrader
     Implements System.IDisposable
     Implements IBTConnector
 
-    Dim m_oPropertyBag As System.Xml.XmlDocument
     Dim m_vServerVersion As String
-    Private connector As IBTConnector
-    Private _calendar As FxBPricesInterfaces.IFXCalendar
 
 #Region "Private Helper Methods"
     ''' <summary>
@@ -89,10 +86,10 @@ Partial Public Class CBridgeTrader
     End Property
     ReadOnly Property Calendar() As FxBPricesInterfaces.IFXCalendar
         Get
-            If _calendar Is Nothing Then
+            If mcFXCalendar Is Nothing Then
                 Throw New Exception("Calendar not initialised.")
             End If
-            Return _calendar
+            Return mcFXCalendar
         End Get
     End Property
 
@@ -122,7 +119,7 @@ Partial Public Class CBridgeTrader
     Public Function OpeningDateTime(referenceDate As Date) As Date _
         Implements BridgeTraderInterfaces.IBridgeTrader.OpeningDateTime
         Dim tzOffset As Integer
-        tzOffset = modBridgeTraderHelper.gintGetProperty(m_oPropertyBag, modBridgeTraderHelper.gstrKeyTimeZoneOffset, 0)
+        tzOffset = GetNodeInteger(m_resourceXMLDoc, modBridgeTraderHelper.gstrKeyTimeZoneOffset, 0)
         Dim tempRefDate As Date
         tempRefDate = referenceDate.AddDays(-1)
         Dim tz As TimeZoneInfo = TimeZoneInfo.FindSystemTimeZoneById(modBridgeTraderHelper.getSgiltarUniqueid)
@@ -146,9 +143,9 @@ Partial Public Class CBridgeTrader
     Public Function ClosingDateTime(referenceDate As Date) As Date _
         Implements BridgeTraderInterfaces.IBridgeTrader.ClosingDateTime
         Dim sOffset As String
-        sOffset = modBridgeTraderHelper.gstrGetProperty(m_oPropertyBag, modBridgeTraderHelper.gstrKeyClosingTime)
+        sOffset = GetNodeText(m_resourceXMLDoc, modBridgeTraderHelper.gstrKeyClosingTime)
         Dim tzOffset As Integer
-        tzOffset = modBridgeTraderHelper.gintGetProperty(m_oPropertyBag, modBridgeTraderHelper.gstrKeyTimeZoneOffset, 0)
+        tzOffset = GetNodeInteger(m_resourceXMLDoc, modBridgeTraderHelper.gstrKeyTimeZoneOffset, 0)
 
         Try
             Dim windowsCloseDateTime As Date = referenceDate.Date
@@ -230,10 +227,10 @@ Partial Public Class CBridgeTrader
         versionOk = False
         Dim response As String = ""
         Dim hostOut As String = ""
-        response = connector.Version(s, hostOut)
+        response = m_btConnector.Version(s, hostOut)
         Try
             xmlDoc.LoadXml(response)
-            m_vServerVersion = modBridgeTraderHelper.gstrGetProperty(xmlDoc, modBridgeTraderHelper.gstrKeyServerVersion)
+            m_vServerVersion = GetNodeText(xmlDoc, modBridgeTraderHelper.gstrKeyServerVersion)
             If Len(m_vServerVersion) > 0 Then
                 serverParts = Split(m_vServerVersion, "")
                 minimumParts = Split(Me.MinimumServerVersion, "")

@@ -12,7 +12,6 @@ Partial Public Class CBridgeTrader
     Implements IBTConnector
 
 #Region "Private variables"
-    Private m_klocales() As IBridgeTraderLocale
 
 #End Region
 
@@ -44,9 +43,9 @@ Partial Public Class CBridgeTrader
                 If lngIdx = 0 Then
                     ' The first node discards the previous array. If the root has no children, the
                     ' old locales stay.
-                    ReDim m_klocales(0)
+                    ReDim mColLocales(0)
                 Else
-                    ReDim Preserve m_klocales(lngIdx)
+                    ReDim Preserve mColLocales(lngIdx)
                 End If
 
                 ' Create new locale object
@@ -61,7 +60,7 @@ Partial Public Class CBridgeTrader
                 End If
                 objLocale.Language = strLanguage
 
-                m_klocales(lngIdx) = objLocale
+                mColLocales(lngIdx) = objLocale
                 lngIdx = lngIdx + 1
             Next
         Catch ex As Exception
@@ -101,7 +100,7 @@ Partial Public Class CBridgeTrader
         Dim strFullRelativeURL As String
         Dim myHttpWebRequest As System.Net.HttpWebRequest
         Dim strResponseString As String
-        Dim objResult As RequestState
+        Dim objResult As CQuoteRequest
         Dim dateStart As Date
         Dim dateEnd As Date
         Dim tsDiff As TimeSpan
@@ -194,7 +193,7 @@ Partial Public Class CBridgeTrader
         End If
 
         ' Send request to server
-        objResult = New RequestState()
+        objResult = New CQuoteRequest()
         objResult.Request = myHttpWebRequest
         myHttpWebRequest.BeginGetResponse(AddressOf btl.GetResponseCallback, objResult)
 
@@ -203,7 +202,7 @@ Partial Public Class CBridgeTrader
         ' BeginGetResponse ignores HttpWebRequest.Timeout, so this loop enforces lngTimeout_ms by
         ' polling every 5 ms until the callback marks the state complete. Once time runs out,
         ' execution continues with whatever the state holds.
-        While Not objResult.IsComplete And Now.Subtract(dateStart).TotalMilliseconds <= lngTimeout_ms
+        While Not objResult.Completed And Now.Subtract(dateStart).TotalMilliseconds <= lngTimeout_ms
             Threading.Thread.Sleep(5)
         End While
 
@@ -211,7 +210,7 @@ Partial Public Class CBridgeTrader
         Try
             ' If reading the result throws, the catch raises only when the callback recorded no
             ' ResponseError. Recorded errors are handled after the Try block instead.
-            strResponseString = objResult.ResponseData.ToString
+            strResponseString = objResult.RequestData.ToString
 
             dateEnd = Now
             tsDiff = dateEnd.Subtract(dateNow)
@@ -233,7 +232,7 @@ Partial Public Class CBridgeTrader
             siteURLOutput = myHttpWebRequest.Address.Scheme & System.Uri.SchemeDelimiter & myHttpWebRequest.Address.Host ' We just write the DOMAIN here
             btl.RecordTiming("", [Module].w(Of String)(885560414UI), method.ToString, URI, lngDuration)
         Catch ex As Exception
-            If objResult.ResponseError Is Nothing Then
+            If objResult.RequestError Is Nothing Then
                 btl.LogException([Module].v(Of String)(1475653397UI), ex, LogLevel.Critical)
                 btl.RecordException("", ex.Message, False)
                 Err.Raise(vbObjectError + 10001, ERR_SOURCE, ERR_COMMUNICATION)
@@ -242,13 +241,13 @@ Partial Public Class CBridgeTrader
 
         ' A 404 is logged and recorded but never raised. The caller then gets whatever response
         ' text was read, which may be empty.
-        If Not objResult.ResponseError Is Nothing AndAlso objResult.StatusCode <> System.Net.HttpStatusCode.NotFound Then
-            btl.LogException([Module].w(Of String)(2351673186UI) & objResult.StatusCode.ToString & [Module].v(Of String)(1808120581UI), objResult.ResponseError, LogLevel.Critical)
-            btl.RecordException("", objResult.ResponseError.Message, False)
-            Err.Raise(vbObjectError + 10001, ERR_SOURCE, ERR_COMMUNICATION & [Module].v(Of String)(3569984689UI) & objResult.ResponseError.Message)
-        ElseIf Not objResult.ResponseError Is Nothing Then
-            btl.RecordException("", objResult.ResponseError.Message, False)
-            btl.LogException([Module].w(Of String)(787546057UI), objResult.ResponseError, LogLevel.Critical)
+        If Not objResult.RequestError Is Nothing AndAlso objResult.StatusCode <> System.Net.HttpStatusCode.NotFound Then
+            btl.LogException([Module].w(Of String)(2351673186UI) & objResult.StatusCode.ToString & [Module].v(Of String)(1808120581UI), objResult.RequestError, LogLevel.Critical)
+            btl.RecordException("", objResult.RequestError.Message, False)
+            Err.Raise(vbObjectError + 10001, ERR_SOURCE, ERR_COMMUNICATION & [Module].v(Of String)(3569984689UI) & objResult.RequestError.Message)
+        ElseIf Not objResult.RequestError Is Nothing Then
+            btl.RecordException("", objResult.RequestError.Message, False)
+            btl.LogException([Module].w(Of String)(787546057UI), objResult.RequestError, LogLevel.Critical)
         End If
 
         ' A body that starts with ERROR_PAGE_PREFIX after trimming is treated as a server error

@@ -14,14 +14,10 @@ Partial Public Class CBridgeTrader
     Implements IDisposable
     Implements IBTConnector
 
-    Private m_xml As XmlDocument
-    Private m_parentConnector As IBTConnector
     Private Const BufferSize = 1024
-    Private m_dicQueryWaitHandles As Dictionary(Of Guid, Threading.AutoResetEvent)
-    Private m_dicAsyncDone As Dictionary(Of Guid, IOrders)
 
     Private Sub GetResponseCallback(ByVal s As System.IAsyncResult)
-        Dim so = CType(s.AsyncState, RequestState)
+        Dim so = CType(s.AsyncState, CQuoteRequest)
         Try
             ' it is, so capture the response itself
             Dim response As HttpWebResponse = so.Request.EndGetResponse(s)
@@ -35,7 +31,7 @@ Partial Public Class CBridgeTrader
             stream.BeginRead(so.BufferRead, 0, 1024, AddressOf ReadCallback, so)
         Catch ex As Exception
 
-            so.RequestException = ex
+            so.RequestError = ex
             If TypeOf ex Is System.Net.WebException Then
                 Try
                     ' A WebException may carry no Response. The inner Try leaves StatusCode unset
@@ -48,40 +44,40 @@ Partial Public Class CBridgeTrader
 
             ' IsCompleted is set last, after the exception and status, so anything polling it sees
             ' them filled in.
-            so.IsCompleted = True
+            so.Completed = True
         End Try
     End Sub
 
     Private Sub ReadCallback(ByVal s As System.IAsyncResult)
-        Dim state = CType(s.AsyncState, RequestState)
+        Dim state = CType(s.AsyncState, CQuoteRequest)
         Try
             Dim stream As Stream = state.ResponseStream
             Dim read As Integer = stream.EndRead(s)
             ' A read of zero bytes marks the end of the stream.
             If read > 0 Then
                 Dim chars(BufferSize) As Char
-                Dim len As System.Int32 = state.StreamDecoder.GetChars(state.BufferRead, 0, read, chars, 0)
+                Dim len As System.Int32 = state.StreamDecode.GetChars(state.BufferRead, 0, read, chars, 0)
                 Dim result As System.String = New System.String(chars, 0, len)
                 result = Encoding.UTF8.GetString(state.BufferRead, 0, read)
                 state.RequestData.Append(result)
                 stream.BeginRead(state.BufferRead, 0, 1024, AddressOf ReadCallback, state)
             Else
-                state.IsCompleted = True
+                state.Completed = True
                 stream.Close()
             End If
         Catch ex As Exception
-            state.RequestException = ex
-            state.IsCompleted = True
+            state.RequestError = ex
+            state.Completed = True
         End Try
     End Sub
 
     Private Sub LoadTabPrivs(ByVal s As String)
-        m_xml = New XmlDocument
+        m_tabXMLDoc = New XmlDocument
         ' An empty argument falls back to the parent connector's privileges. LoadXml throws on
         ' malformed XML.
-        If Len(s) = 0 Then s = m_parentConnector.TabPrivs
+        If Len(s) = 0 Then s = m_btConnector.TabPrivs
 
-        m_xml.LoadXml(s)
+        m_tabXMLDoc.LoadXml(s)
 
     End Sub
 
@@ -142,13 +138,13 @@ Partial Public Class CBridgeTrader
             End If
             ' If s is Nothing, dDone stays Guid.Empty. Only orders registered by a blocking call
             ' are signaled, so fire-and-forget completions skip this block.
-            If m_dicQueryWaitHandles.ContainsKey(dDone) Then
+            If mOrderEvents.ContainsKey(dDone) Then
                 Dim ev As Threading.AutoResetEvent
-                ev = m_dicQueryWaitHandles.Item(dDone)
+                ev = mOrderEvents.Item(dDone)
                 ' The result is stored before the handle is removed and signaled, so the waiting
-                ' thread finds it in m_dicAsyncDone as soon as WaitOne returns.
-                m_dicAsyncDone.Item(dDone) = s
-                m_dicQueryWaitHandles.Remove(s.ClientOrdersID)
+                ' thread finds it in mPendingOrders as soon as WaitOne returns.
+                mPendingOrders.Item(dDone) = s
+                mOrderEvents.Remove(s.ClientOrdersID)
                 ev.Set()
             End If
             RecordTiming("", "BridgeTraderLink.Execute.UnblockingError", CType(s, COrders).PerformanceVariable, CType(s, COrders).PerformanceLabel, CType(s, COrders).PerformanceStart, Date.UtcNow)
@@ -190,17 +186,17 @@ Partial Public Class CBridgeTrader
                 arv = New System.Threading.AutoResetEvent(False)
                 ' The handle is registered before the remote call so a completion that arrives
                 ' quickly still finds a waiter to signal.
-                m_dicQueryWaitHandles.Item(s.ClientOrdersID) = arv
+                mOrderEvents.Item(s.ClientOrdersID) = arv
             End If
             RemotingClient.ExecuteAsync(s)
             If Not UseAsync Then
                 ' The call blocks for up to Timeout. On timeout the handle stays in
-                ' m_dicQueryWaitHandles and an exception is thrown.
+                ' mOrderEvents and an exception is thrown.
                 If arv.WaitOne(Timeout, False) Then
                     ' Because s is ByRef, a successful lookup replaces the caller's orders with
                     ' the object returned by the remote side.
-                    If m_dicAsyncDone.TryGetValue(s.ClientOrdersID, s) Then
-                        m_dicAsyncDone.Remove(s.ClientOrdersID)
+                    If mPendingOrders.TryGetValue(s.ClientOrdersID, s) Then
+                        mPendingOrders.Remove(s.ClientOrdersID)
                     Else
                         LogMessage("Request has been signaled as done, but no response has been logged", MidebexLogger.LogLevel.ERR, False)
                         Throw New Exception("Request has been signaled as done, but no response has been logged")
@@ -214,9 +210,9 @@ Partial Public Class CBridgeTrader
             CType(s, COrders).PerformanceLabel = "Execute"
             If UseAsync Then
                 CType(s, COrders).PerformanceLabel &= "BeginInvoke"
-                Call New CBridgeTrader.ExecuteOrdersDelegate(AddressOf ProcessOrders).BeginInvoke(s, New System.AsyncCallback(AddressOf ExecuteCallback), s)
+                Call New CBridgeTrader.ExecuteOrdersDelegate(AddressOf m_btConnector.ExecuteOrders).BeginInvoke(s, New System.AsyncCallback(AddressOf ExecuteCallback), s)
             Else
-                ProcessOrders(s)
+                m_btConnector.ExecuteOrders(s)
             End If
         End If
 

@@ -68,9 +68,9 @@ Partial Public Class CBridgeTrader
 
                     Dim openOrder As BridgeTraderInterfaces.IOrderOpen
                     openOrder = CType(orderItem, BridgeTraderInterfaces.IOrderOpen)
-                    data &= vbCrLf & "OrderType        --> " & CInt(GetOrderTypeCode(openOrder.OrderType, openOrder.TimeInForce))
+                    data &= vbCrLf & "OrderType        --> " & CInt(GetPositionType(openOrder.OrderType, openOrder.TimeInForce))
                     data &= vbCrLf & "Symbol           --> " & openOrder.Symbol
-                    data &= vbCrLf & "AssignPrice() --> " & AssignValue(openOrder.RequestedPrice, 0.0)
+                    data &= vbCrLf & "AssignPrice() --> " & FormatNullableDouble(openOrder.RequestedPrice, 0.0)
                     data &= vbCrLf & "Quantity         --> " & openOrder.Quantity
                     data &= vbCrLf & "PersonNumber     --> " & openOrder.PersonNumber
                     data &= vbCrLf & "BuyIndicator     --> " & CInt(openOrder.BuyIndicator)
@@ -90,18 +90,18 @@ Partial Public Class CBridgeTrader
 
                     ' A contingent stop or limit is sent only when its TimeInForce is non-zero.
                     If openOrder.ContingentStop.TimeInForce <> 0 Then
-                        data &= vbCrLf & "OrderType   --> " & CInt(GetOrderTypeCode(BridgeTraderOrderType.StopLimit, openOrder.ContingentStop.TimeInForce))
-                        data &= vbCrLf & "Price  _----> " & AssignValue(openOrder.ContingentStop.RequestedPrice, 0.0)
+                        data &= vbCrLf & "OrderType   --> " & CInt(GetPositionType(BridgeTraderOrderType.StopLimit, openOrder.ContingentStop.TimeInForce))
+                        data &= vbCrLf & "Price  _----> " & FormatNullableDouble(openOrder.ContingentStop.RequestedPrice, 0.0)
                     End If
 
                     If openOrder.ContingentLimit.TimeInForce <> 0 Then
-                        data &= vbCrLf & "OrderType   --> " & CInt(GetOrderTypeCode(BridgeTraderOrderType.Limit, openOrder.ContingentLimit.TimeInForce))
-                        data &= vbCrLf & "Price       --> " & AssignValue(openOrder.ContingentLimit.RequestedPrice, 0.0)
+                        data &= vbCrLf & "OrderType   --> " & CInt(GetPositionType(BridgeTraderOrderType.Limit, openOrder.ContingentLimit.TimeInForce))
+                        data &= vbCrLf & "Price       --> " & FormatNullableDouble(openOrder.ContingentLimit.RequestedPrice, 0.0)
                     End If
 
                     dw = openOrder.CommissionOverride
                     If dw.HasValue Then
-                        data &= vbCrLf & "TradeOrderTotalCommission --> " & AssignValue(openOrder.CommissionOverride, 0.0)
+                        data &= vbCrLf & "TradeOrderTotalCommission --> " & FormatNullableDouble(openOrder.CommissionOverride, 0.0)
                     End If
 
                     If openOrder.ClerkOverride IsNot Nothing AndAlso openOrder.ClerkOverride.Length > 0 Then
@@ -112,7 +112,7 @@ Partial Public Class CBridgeTrader
                     ' When the override has no value, the comparison gives Nothing and the block
                     ' is skipped, so only values of 0 or more are sent.
                     If dw >= 0 Then
-                        data &= vbCrLf & "ContractSizeOverride --> " & AssignValue(openOrder.ContractSizeOverride, 0.0)
+                        data &= vbCrLf & "ContractSizeOverride --> " & FormatNullableDouble(openOrder.ContractSizeOverride, 0.0)
                     End If
 
                     If TypeOf orderItem Is BridgeTraderInterfaces.IOrderOpenSpot Then
@@ -125,7 +125,7 @@ Partial Public Class CBridgeTrader
                         Dim optionOrder As BridgeTraderInterfaces.IOrderOpenOption
                         optionOrder = CType(orderItem, BridgeTraderInterfaces.IOrderOpenOption)
 
-                        data &= vbCrLf & "Strike --> " & AssignValue(optionOrder.Strike, 0.0)
+                        data &= vbCrLf & "Strike --> " & FormatNullableDouble(optionOrder.Strike, 0.0)
                         data &= vbCrLf & "OptionType --> " & CInt(optionOrder.OptionType)
                         data &= vbCrLf & "ExpireDate --> " & FormatDate(optionOrder.ExpireDate)
                         data &= vbCrLf & "Option --> "
@@ -147,7 +147,7 @@ Partial Public Class CBridgeTrader
                     End If
 
                     data &= vbCrLf & "OrderType   --> " &
-                        CInt(GetOrderTypeCode(CType(Orders, BridgeTraderInterfaces.IOrdersClose).OrderType, CType(Orders, BridgeTraderInterfaces.IOrdersClose).TimeInForce))
+                        CInt(GetPositionType(CType(Orders, BridgeTraderInterfaces.IOrdersClose).OrderType, CType(Orders, BridgeTraderInterfaces.IOrdersClose).TimeInForce))
 
                     data &= vbCrLf & "CloseOrders --> "
 
@@ -157,7 +157,7 @@ Partial Public Class CBridgeTrader
 
                     dw = CType(Orders, BridgeTraderInterfaces.IOrdersClose).CommissionOverride
                     If dw.HasValue Then
-                        data &= vbCrLf & "OrderTotalCommission --> " & AssignValue(CType(Orders, BridgeTraderInterfaces.IOrdersClose).CommissionOverride, 0.0)
+                        data &= vbCrLf & "OrderTotalCommission --> " & FormatNullableDouble(CType(Orders, BridgeTraderInterfaces.IOrdersClose).CommissionOverride, 0.0)
                     End If
 
                     ' Members that are neither close nor cancel orders are skipped without error.
@@ -175,7 +175,7 @@ Partial Public Class CBridgeTrader
                             Else
                                 data &= " Quantity     --> "
                             End If
-                            data &= " RequestedPrice           --> " & AssignValue(closeItem.RequestedPrice, 0.0)
+                            data &= " RequestedPrice           --> " & FormatNullableDouble(closeItem.RequestedPrice, 0.0)
                             data &= " ;"
 
                         ElseIf TypeOf groupItem Is BridgeTraderInterfaces.IOrderCancel Then
@@ -196,11 +196,11 @@ Partial Public Class CBridgeTrader
                     Dim closeOrder As BridgeTraderInterfaces.IOrderClose
                     closeOrder = CType(orderItem, BridgeTraderInterfaces.IOrderClose)
 
-                    data &= vbCrLf & "OrderType   --> " & CInt(GetOrderTypeCode(closeOrder.OrderType, closeOrder.TimeInForce))
+                    data &= vbCrLf & "OrderType   --> " & CInt(GetPositionType(closeOrder.OrderType, closeOrder.TimeInForce))
                     data &= vbCrLf & "Prices --> "
                     ' Both limit and stop price carry the same RequestedPrice.
-                    data &= vbCrLf & "LimitPrice --> " & AssignValue(closeOrder.RequestedPrice, 0.0) &
-                            " StopPrice --> " & AssignValue(closeOrder.RequestedPrice, 0.0)
+                    data &= vbCrLf & "LimitPrice --> " & FormatNullableDouble(closeOrder.RequestedPrice, 0.0) &
+                            " StopPrice --> " & FormatNullableDouble(closeOrder.RequestedPrice, 0.0)
 
                     If closeOrder.Quantity.HasValue Then
                         data &= vbCrLf & " Quantity --> " & closeOrder.Quantity
@@ -214,7 +214,7 @@ Partial Public Class CBridgeTrader
 
                     dw = closeOrder.CommissionOverride
                     If dw.HasValue Then
-                        data &= vbCrLf & "OrderTotalCommission --> " & AssignValue(closeOrder.CommissionOverride, 0.0)
+                        data &= vbCrLf & "OrderTotalCommission --> " & FormatNullableDouble(closeOrder.CommissionOverride, 0.0)
                     End If
 
                 ElseIf TypeOf orderItem Is BridgeTraderInterfaces.IOrderCancel Then
@@ -252,13 +252,13 @@ Partial Public Class CBridgeTrader
                 Me.WriteLog("BTLINK: EO" & data, LogLevel.NOTICE, True)
 
                 Dim errorText As String = ""
-                result = Me.SendRequest(Me.SiteURL, ExecuteOrdersAction, data, btlGetPost.GetMethod, Me.Timeout, errorText, True)
+                result = Me.GetWebPage(Me.SiteURL, ExecuteOrdersAction, data, btlGetPost.btlPOST, Me.Timeout, errorText, True)
                 Me.WriteLog("result--> " & result, LogLevel.NOTICE, True)
 
             Catch ex As Exception
 
                 Me.WriteLog("BTL execute error", LogLevel.NOTICE, False)
-                Me.OnErrorOccurred("BTL execute error", ex, LogLevel.NOTICE)
+                Me.Trace("BTL execute error", ex, LogLevel.NOTICE)
                 executeError = ex
 
             End Try

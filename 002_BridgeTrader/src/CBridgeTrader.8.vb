@@ -9,11 +9,7 @@ Partial Public Class CBridgeTrader
 
 
 #Region " Membri di campo "
-    Private m_xmlDoc As Xml.XmlDocument
-    Private m_Prices As IFxBPricesRemote2
-    Private m_btWrapper As IBTConnector
     Private m_BTComputeStats As Boolean
-    Private m_GA As CFXBStats
 #End Region
 
 #Region " Proprietà "
@@ -29,7 +25,7 @@ Partial Public Class CBridgeTrader
         Dim startTime As DateTime
         Dim prevUris As List(Of Uri)
         Dim uriBase As Uri
-        Dim StartMS As Integer = leggixmlValUInt(m_xmlDoc, LOGIN_TIMEOUT, 0)
+        Dim StartMS As Integer = GetNodeInteger(m_resourceXMLDoc, LOGIN_TIMEOUT, 0)
 
         SoapAction = Me.SiteURL
         SoapAction = SoapAction.Trim("/"c)
@@ -47,7 +43,7 @@ Partial Public Class CBridgeTrader
             startTime = Date.UtcNow
             prevUris = New List(Of Uri)
             uriBase = Nothing
-            If Uri.TryCreate("http://*:81/" & SoapAction & "/" & CStr(StartMS) & "/" & BTConnector.BTRemotingURI(), UriKind.Absolute, uriBase) Then
+            If Uri.TryCreate(BTRemotingAddress() & SoapAction & "/" & CStr(StartMS) & "/" & BTConnector.BTRemotingURI(), UriKind.Absolute, uriBase) Then
                 prevUris.Add(uriBase)
             End If
 
@@ -61,7 +57,7 @@ Partial Public Class CBridgeTrader
         End If
     End Sub
 
-    Public ReadOnly Property RemotingClient() As IBTRemotingClient
+    Public ReadOnly Property RemotingClient() As IBTRemotingClient Implements IBridgeTrader.RemotingClient
         Get
             Return m_btRemote
         End Get
@@ -75,12 +71,12 @@ Partial Public Class CBridgeTrader
     End Function
 
     ''' <summary>
-    ''' Clearing m_GA after teardown turns later Record* calls into no-ops.
+    ''' Clearing mFXBStats after teardown turns later Record* calls into no-ops.
     ''' </summary>
     Public Sub Dispose() Implements IBridgeTrader.Dispose, IDisposable.Dispose
         [Dispose](True)
-        m_btWrapper = Nothing
-        m_GA = Nothing
+        m_btConnector = Nothing
+        mFXBStats = Nothing
     End Sub
 
     ''' <summary>
@@ -95,7 +91,7 @@ Partial Public Class CBridgeTrader
             Trace("IBridgeTrader_Logout()", LogLevel.Info, False)
             IBridgeTrader_Logout()
             Trace("RemoveHandler DaysReloaded", LogLevel.Info, False)
-            RemoveHandler DirectCast(Calendar, CFXCalendar).FXDays.DaysReloaded, AddressOf PricesDayReloaded
+            RemoveHandler DirectCast(Calendar, CFXCalendar).FXDays.DaysReloaded, AddressOf getPricesCalendar
         End If
 
         If m_Accounts IsNot Nothing Then
@@ -124,16 +120,16 @@ Partial Public Class CBridgeTrader
             End Try
         End If
 
-        If m_Prices IsNot Nothing Then
+        If _fxbRemote IsNot Nothing Then
             Try
                 Trace("Prices1.Dispose()", LogLevel.Info, False)
-                DirectCast(m_Prices, IRemotingClient).Dispose()
-                m_Prices = Nothing
+                DirectCast(_fxbRemote, IRemotingClient).Dispose()
+                _fxbRemote = Nothing
             Catch ex As Exception
                 Trace("Prices 1 dispose", ex, LogLevel.Info)
             End Try
             ' The reference is cleared here as well, so it is dropped even when Dispose throws.
-            m_Prices = Nothing
+            _fxbRemote = Nothing
         End If
 
         Trace("closing logger", LogLevel.Info, False)
@@ -166,7 +162,7 @@ Partial Public Class CBridgeTrader
 
 #Region " Connessione "
 #Region " Login "
-    Public Function Login(ByVal UserID As String, ByVal Password As String, ByVal SessionID As String) As String Implements IBridgeTrader.Login, IBTConnector.Login
+    Public Function Login(ByVal UserID As String, ByVal Password As String, ByVal SessionID As String) As String Implements IBTConnector.Login
         Dim query As String
         ' A non-empty SessionID takes precedence over credentials. Len returns 0 for Nothing, so a
         ' null SessionID falls back to UserID and Password.
@@ -175,7 +171,7 @@ Partial Public Class CBridgeTrader
         Else
             query = "userid=" & UserID & "&password=" & System.Web.HttpUtility.UrlEncode(Password)
         End If
-        Return HttpRequest(Me.SiteURL, LOGIN_SU, query, btlGetPost.btlPOST, Me.Timeout, "", True)
+        Return GetWebPage(Me.SiteURL, LOGIN_SU, query, btlGetPost.btlPOST, Me.Timeout, "", True)
     End Function
 
 #End Region
@@ -185,7 +181,7 @@ Partial Public Class CBridgeTrader
     End Function
 
     Public Function Version(ByVal Host As String, ByRef HostOut As String) As String Implements IBTConnector.Version
-        Return HttpRequest(Host, VERSION_SU, "", btlGetPost.btlGET, Me.Timeout, HostOut, True)
+        Return GetWebPage(Host, VERSION_SU, "", btlGetPost.btlGET, Me.Timeout, HostOut, True)
     End Function
 
 #End Region
@@ -204,7 +200,7 @@ Partial Public Class CBridgeTrader
     End Function
 
     Friend Function RunReport(ByVal ReportName As String, ByVal AccountNumber As String, ByVal dateReport As Date, ByVal btCoverage As BridgeTraderReportCoverages) As String
-        Dim coverage As String = GetCoverage(btCoverage)
+        Dim coverage As String = GetCoverageCode(btCoverage)
         Dim dateFilter As String = Format(dateReport, FORMATO_DATA_REPORT_PER_BG)
         ' Reports are always requested in HTML format, with the date passed as formatted text.
         Return m_btRemote.RunReport(ReportName, AccountNumber, dateFilter, coverage, BridgeTraderReportFormats.HTML)
@@ -232,8 +228,8 @@ Partial Public Class CBridgeTrader
 
 #Region " Misc "
     Public Sub RecordException(ByVal ScreenName As String, ByVal exMessage As String, ByVal Fatal As Boolean) Implements IBridgeTrader.RecordException
-        If m_GA IsNot Nothing Then
-            m_GA.RecordException(ScreenName, exMessage, Fatal)
+        If mFXBStats IsNot Nothing Then
+            mFXBStats.RecordException(ScreenName, exMessage, Fatal)
         End If
         If Fatal Then
             ' A fatal exception also switches off statistics computation on the remote link.
@@ -242,9 +238,9 @@ Partial Public Class CBridgeTrader
     End Sub
 
     Public Sub RecordTiming(ByVal ScreenName As String, ByVal Category As String, ByVal Variable As String, ByVal Label As String, ByVal Time_ms As Integer) Implements IBridgeTrader.RecordTiming
-        If m_GA IsNot Nothing Then
+        If mFXBStats IsNot Nothing Then
             Try
-                m_GA.RecordTiming(ScreenName, Category, Variable, Label, Time_ms)
+                mFXBStats.RecordTiming(ScreenName, Category, Variable, Label, Time_ms)
             Catch ex As Exception
                 Trace("Timing Error: " & Category & " (ms)", ex, LogLevel.Info)
             End Try
@@ -262,14 +258,14 @@ Partial Public Class CBridgeTrader
     End Sub
 
     Public Sub RecordScreenView(ByVal ScreenName As String, ByVal Width As Integer, ByVal Height As Integer) Implements IBridgeTrader.RecordScreenView
-        If m_GA IsNot Nothing Then
-            m_GA.RecordScreenView(ScreenName, Width, Height)
+        If mFXBStats IsNot Nothing Then
+            mFXBStats.RecordScreenView(ScreenName, Width, Height)
         End If
     End Sub
 
     Public Sub RecordEvent(ByVal ScreenName As String, ByVal Category As String, ByVal Action As String, ByVal Label As String, ByVal Value As Integer) Implements IBridgeTrader.RecordEvent
-        If m_GA IsNot Nothing Then
-            m_GA.RecordEvent(ScreenName, Category, Action, Label, Value)
+        If mFXBStats IsNot Nothing Then
+            mFXBStats.RecordEvent(ScreenName, Category, Action, Label, Value)
         End If
     End Sub
 
@@ -286,7 +282,7 @@ Partial Public Class CBridgeTrader
             ot = fxbOptionType.Call_
         End If
 
-        Return GetOptionQuote(DirectCast(m_Prices, CPricesRemote), AccountNumber, Symbol, ExpirationDate, CutTime, ot, Strike, Nothing, Strategy, Barrier)
+        Return GetOptionQuote(DirectCast(_fxbRemote, CPricesRemote), AccountNumber, Symbol, ExpirationDate, CutTime, ot, Strike, Nothing, Strategy, Barrier)
     End Function
 
     Public Function BTRemotingURI() As String Implements IBTConnector.BTRemotingURI

@@ -12,7 +12,6 @@ Partial Public Class CBridgeTrader
     Private Const DEFAULT_LANGUAGE As String = "en"
     Private Const DEFAULT_LOCALE As String = "US"
 
-    Private mxcmlSystem As XmlDocument
     Private mxmlCurrentSystem As XmlDocument
     Private msAppPrefix As String
     Private msAppName As String
@@ -25,10 +24,8 @@ Partial Public Class CBridgeTrader
     Private msExeVersion As String
     Private mColLocales() As IBridgeTraderLocale
     Private mDefaultLocale As IBridgeTraderLocale
-    Private mcPrivateLogger As ThreadLogger
 
     Private WithEvents m_btRemote As BTRemotingClient
-    Private m_fxbRemote As FxBPricesInterfaces.IFxBPricesRemote2
     Private m_accounts As BridgeTraderInterfaces.IBTAccounts
     Private m_btConnector As IBTConnector
     Private mbOnline As Boolean
@@ -36,9 +33,8 @@ Partial Public Class CBridgeTrader
     Private mFXBStats As CFXBStats
     Private msApplicationName As String
     Private mcFXCalendar As FxBPricesInterfaces.IFXCalendar
-    Private mCachedValues As Dictionary(Of CacheKey, Object)
     Public _asisms As Boolean
-    Friend mServerVersion As System.Version
+    Friend ServerCalendarVersion As System.Version
     Private Const mnMaxPrivateMessages As Integer = 1024
     Private mOrderEvents As Dictionary(Of Guid, System.Threading.AutoResetEvent)
     Private mPendingOrders As Dictionary(Of Guid, BridgeTraderInterfaces.IOrders)
@@ -79,10 +75,10 @@ Partial Public Class CBridgeTrader
         msMinimumServerVersion = MINIMUMSERVERVERSION
         mcFXCalendar = fxCalendar
         ' Days are loaded once here, and then again on every DaysReloaded event.
-        RefreshDays()
+        getPricesCalendar()
 
         ' The calendar must be a CFXCalendar, or this cast throws an InvalidCastException.
-        AddHandler CType(Calendar, FxBPrices.CFXCalendar).FXDays.DaysReloaded, AddressOf RefreshDays
+        AddHandler CType(Calendar, FxBPrices.CFXCalendar).FXDays.DaysReloaded, AddressOf getPricesCalendar
         m_btRemote = New BTRemotingClient(Me)
 
         ' The remoting client exists before defaults are set. The stats object is created here
@@ -103,7 +99,7 @@ Partial Public Class CBridgeTrader
         msUIVersion = Nothing
         ' With no system document, every setting below returns its fallback, for example 0, False
         ' or -99.
-        mxcmlSystem = Nothing
+        m_resourceXMLDoc = Nothing
         mxmlCurrentSystem = Nothing
         mReportCats = New CReportCatCol
         cLocale = New CLocale()
@@ -116,8 +112,6 @@ Partial Public Class CBridgeTrader
         If bCreateStats Then
             mFXBStats = New CFXBStats(Me)
         End If
-
-        InitTypeSystem(False)
     End Sub
 
     Friend Property BTConnector As IBTConnector
@@ -161,11 +155,18 @@ Partial Public Class CBridgeTrader
             Dim nSerialNum As ULong = 0I
 
             Try
+                If Environment.OSVersion.Platform = PlatformID.Unix Then
+                    ' Under Mono there is no kernel32 and no system drive letter: the root file
+                    ' system's total size stands for the drive's, and the volume serial, which .NET
+                    ' cannot read, stays 0 as for a drive the call cannot read.
+                    nSerialNum = CULng(New IO.DriveInfo("/").TotalSize)
+                Else
                 ' Get system drive volume serial number
                 num = GetVolumeSerialNumber(System.Environment.SystemDirectory.Substring(0, 1))
 
                 ' Get total size of the system drive
                 nSerialNum = getGetFreeSpaceNumber(System.Environment.SystemDirectory.Substring(0, 1))
+                End If
 
                 ' Construct client ID
                 Me.msClientId = num.ToString & "/" & nSerialNum.ToString
@@ -243,7 +244,7 @@ Partial Public Class CBridgeTrader
 
     Private ReadOnly Property BaseCurrency() As String Implements BridgeTraderInterfaces.IBridgeTrader.BaseCurrency
         Get
-            Return GetStringValue(mxcmlSystem, gstrBASECURRENCY)
+            Return GetNodeText(m_resourceXMLDoc, gstrBASECURRENCY)
         End Get
     End Property
 
@@ -262,14 +263,14 @@ Partial Public Class CBridgeTrader
 #Region " typing "
     Private ReadOnly Property GroupNumber() As Integer Implements IBridgeTrader.GroupNumber
         Get
-            Return GetIntegerValue(mxcmlSystem, gstrGROUPNUMBER, 0)
+            Return GetNodeInteger(m_resourceXMLDoc, gstrGROUPNUMBER, 0)
         End Get
     End Property
 
 
     Private ReadOnly Property CanGroupTrade() As Boolean Implements IBridgeTrader.CanGroupTrade
         Get
-            Return gbGetBooleanValue(mxcmlSystem, gstrCANGROUPTRADE, False)
+            Return GetNodeBoolean(m_resourceXMLDoc, gstrCANGROUPTRADE, False)
         End Get
     End Property
 
@@ -277,7 +278,7 @@ Partial Public Class CBridgeTrader
 
     Private ReadOnly Property CanOverrideCommission() As Boolean Implements IBridgeTrader.CanOverrideCommission
         Get
-            Return gbGetBooleanValue(mxcmlSystem, gstrCANOVERRIDECOMMISSION, False)
+            Return GetNodeBoolean(m_resourceXMLDoc, gstrCANOVERRIDECOMMISSION, False)
         End Get
     End Property
 
@@ -287,7 +288,7 @@ Partial Public Class CBridgeTrader
     ''' </summary>
     Private ReadOnly Property CanTradeCash() As Boolean Implements IBridgeTrader.CanTradeCash
         Get
-            If gbGetBooleanValue(mxcmlSystem, gstrCAN_TRADE_CASH, False) Then
+            If GetNodeBoolean(m_resourceXMLDoc, gstrCAN_TRADE_CASH, False) Then
                 If Me.TraderType = BridgeTraderInterfaces.BridgeTraderTraderTypes.beTraderTypeAdministrative Then
                     Return True
                 End If
@@ -302,7 +303,7 @@ Partial Public Class CBridgeTrader
     ''' </summary>
     Private ReadOnly Property CanTradeForOthers() As Boolean Implements IBridgeTrader.CanTradeForOthers
         Get
-            If gbGetBooleanValue(mxcmlSystem, gstrCANTRADEFOROTHERS, False) Then
+            If GetNodeBoolean(m_resourceXMLDoc, gstrCANTRADEFOROTHERS, False) Then
                 If Me.PersonType = BridgeTraderInterfaces.BridgeTraderPersonTypes.ptMarketMaker Then
                     Return False
                 Else
@@ -326,7 +327,7 @@ Partial Public Class CBridgeTrader
     End Function
     Private ReadOnly Property CanTradeOptions() As Boolean Implements IBridgeTrader.CanTradeOptions
         Get
-            If gbGetBooleanValue(mxcmlSystem, gstrCAN_TRADE_OPTIONS, False) Then
+            If GetNodeBoolean(m_resourceXMLDoc, gstrCAN_TRADE_OPTIONS, False) Then
                 If Me.TraderType = BridgeTraderInterfaces.BridgeTraderTraderTypes.beTraderTypeAdministrative Then
                     Return True
                 End If
@@ -336,14 +337,14 @@ Partial Public Class CBridgeTrader
 
     Private ReadOnly Property CashRoundingLength() As Integer Implements IBridgeTrader.CashRoundingLength
         Get
-            Return GetIntegerValue(mxcmlSystem, gstrCASH_ROUNDING_LENGTH, 0)
+            Return GetNodeInteger(m_resourceXMLDoc, gstrCASH_ROUNDING_LENGTH, 0)
         End Get
     End Property
 
     Private ReadOnly Property CompanyID() As Integer Implements IBridgeTrader.CompanyID
         Get
             ' Returns -99 when no company is present in the settings.
-            Return GetIntegerValue(mxcmlSystem, gstrCOMPANYID, -99)
+            Return GetNodeInteger(m_resourceXMLDoc, gstrCOMPANYID, -99)
         End Get
     End Property
 
@@ -358,44 +359,44 @@ Partial Public Class CBridgeTrader
 
     Private ReadOnly Property DisableOpenSellOptions() As Boolean Implements IBridgeTrader.DisableOpenSellOptions
         Get
-            Return gbGetBooleanValue(mxcmlSystem, gstrDISABLE_OPEN_SELL_OPTIONS, False)
+            Return GetNodeBoolean(m_resourceXMLDoc, gstrDISABLE_OPEN_SELL_OPTIONS, False)
         End Get
     End Property
 
     Private ReadOnly Property IsDealer() As Boolean Implements IBridgeTrader.IsDealer
         Get
-            Return gbGetBooleanValue(mxcmlSystem, gstrISDEALER, False)
+            Return GetNodeBoolean(m_resourceXMLDoc, gstrISDEALER, False)
         End Get
     End Property
 
 
     Public ReadOnly Property IsDemo As Boolean Implements BridgeTraderInterfaces.IBridgeTrader.IsDemo
         Get
-            Return gbGetBooleanValue(mxcmlSystem, gstrISDEMO, False)
+            Return GetNodeBoolean(m_resourceXMLDoc, gstrISDEMO, False)
         End Get
     End Property
 
     Private ReadOnly Property MarginPercentMaintenance() As Double Implements IBridgeTrader.MarginPercentMaintenance
         Get
-            Return GetDoubleValue(mxcmlSystem, gstrMARGINPERCENTMAINTENANCE, 0)
+            Return GetNodeDouble(m_resourceXMLDoc, gstrMARGINPERCENTMAINTENANCE, 0)
         End Get
     End Property
 
     Private ReadOnly Property MarginPercentMinimum() As Double Implements IBridgeTrader.MarginPercentMinimum
         Get
-            Return GetDoubleValue(mxcmlSystem, gstrMARGINPERCENTMINIMUM, 0)
+            Return GetNodeDouble(m_resourceXMLDoc, gstrMARGINPERCENTMINIMUM, 0)
         End Get
     End Property
 
     Private ReadOnly Property MaxCommission() As Double Implements IBridgeTrader.MaxCommission
         Get
-            Return GetDoubleValue(mxcmlSystem, gstrMAXCOMMISSION, 0)
+            Return GetNodeDouble(m_resourceXMLDoc, gstrMAXCOMMISSION, 0)
         End Get
     End Property
 
     Private ReadOnly Property MaxOrderQuantity() As Integer Implements IBridgeTrader.MaxOrderQuantity
         Get
-            Return GetIntegerValue(mxcmlSystem, gstrMAXORDERQUANTITY, 0)
+            Return GetNodeInteger(m_resourceXMLDoc, gstrMAXORDERQUANTITY, 0)
         End Get
     End Property
 
@@ -410,13 +411,13 @@ Partial Public Class CBridgeTrader
 
     Private ReadOnly Property OfficeNumber() As String Implements IBridgeTrader.OfficeNumber
         Get
-            Return GetStringValue(mxcmlSystem, gstrOFFICE)
+            Return GetNodeText(m_resourceXMLDoc, gstrOFFICE)
         End Get
     End Property
 
     Private ReadOnly Property PersonLevel() As Integer Implements IBridgeTrader.PersonLevel
         Get
-            Return GetIntegerValue(mxcmlSystem, gstrPERSONLEVEL, 0)
+            Return GetNodeInteger(m_resourceXMLDoc, gstrPERSONLEVEL, 0)
         End Get
     End Property
 
@@ -424,31 +425,31 @@ Partial Public Class CBridgeTrader
         Get
             ' The stored integer is returned as the enum with no range check. A missing value
             ' gives 0.
-            Return GetIntegerValue(mxcmlSystem, gstrPERSONTYPE, 0)
+            Return GetNodeInteger(m_resourceXMLDoc, gstrPERSONTYPE, 0)
         End Get
     End Property
 
     Private ReadOnly Property PremiumChartsDownloadURL() As String Implements IBridgeTrader.PremiumChartsDownloadURL
         Get
-            Return GetStringValue(mxcmlSystem, gstrPREMIUMCHARTS_DOWNLOAD_URL)
+            Return GetNodeText(m_resourceXMLDoc, gstrPREMIUMCHARTS_DOWNLOAD_URL)
         End Get
     End Property
 
     Private ReadOnly Property PremiumChartsLogin() As String Implements IBridgeTrader.PremiumChartsLogin
         Get
-            Return GetStringValue(mxcmlSystem, gstrPREMIUMCHARTS_LOGON)
+            Return GetNodeText(m_resourceXMLDoc, gstrPREMIUMCHARTS_LOGON)
         End Get
     End Property
 
     Private ReadOnly Property PremiumChartsPassword() As String Implements IBridgeTrader.PremiumChartsPassword
         Get
-            Return GetStringValue(mxcmlSystem, gstrPREMIUMCHARTS_PASSWORD)
+            Return GetNodeText(m_resourceXMLDoc, gstrPREMIUMCHARTS_PASSWORD)
         End Get
     End Property
 
     Private ReadOnly Property ChatURL() As String Implements IBridgeTrader.ChatURL
         Get
-            Return GetStringValue(mxcmlSystem, gstrCHAT_URL)
+            Return GetNodeText(m_resourceXMLDoc, gstrCHAT_URL)
         End Get
     End Property
 

@@ -105,7 +105,7 @@ Partial Public Class CConfiguration
                                                                 Case "as_person"
                                                                     person = CInt(attributeValue)
                                                                 Case "as_symbol_id"
-                                                                    symbolID = modBridgeTraderHelper.ParseSymbolID(attributeValue)
+                                                                    symbolID = modBridgeTraderHelper.ParseNullableInteger(attributeValue)
                                                                 Case "as_symbol_name"
                                                                     symbolName = attributeValue
                                                                 Case "ac_data_date"
@@ -160,7 +160,7 @@ Partial Public Class CConfiguration
                                             Case "as_person"
                                                 rowPerson = CInt(readingConfiguration.ReadString)
                                             Case "as_symbol_id"
-                                                rowSymbolID = modBridgeTraderHelper.ParseSymbolID(readingConfiguration.ReadString)
+                                                rowSymbolID = modBridgeTraderHelper.ParseNullableInteger(readingConfiguration.ReadString)
                                             Case "as_symbol_name"
                                                 rowSymbolName = readingConfiguration.ReadString
                                             Case "rowconfigdate"
@@ -851,7 +851,7 @@ Partial Public Class CConfiguration
         ByRef bridgeTrader As CBridgeTrader)
 
         ' The value is a system time zone ID, as FindSystemTimeZoneById expects.
-        m_timeZones.Add("NYSE", "New York Standard Time")
+        m_timeZones.Add("NYSE", modBridgeTraderHelper.getMnemonicUniqueID())
         Me.m_accountList = accountList
         Me.m_bridgeTrader = bridgeTrader
 
@@ -1270,11 +1270,11 @@ Partial Public Class CConfiguration
         Dim sameSymbol As Boolean
 
         If Not String.IsNullOrEmpty(symbol) Then
-            symbolObject = m_bridgeTrader?.GetSymbol(symbol)
+            symbolObject = m_bridgeTrader?.Symbols(symbol)
             If Not symbolObject Is Nothing Then
                 symID = symbolObject.ID
             Else
-                symID = modBridgeTraderHelper.ParseSymbolID(symbol)
+                symID = modBridgeTraderHelper.ParseNullableInteger(symbol)
             End If
             ' A symbol ID of Integer.MinValue is moved up by one, so no lookup carries
             ' Integer.MinValue itself.
@@ -1478,7 +1478,7 @@ Partial Public Class CConfiguration
             ' Only the first eight characters are parsed, as year, month and day in the invariant
             ' culture. This leaves room for " time" after them.
             If validText.Length >= 8 AndAlso DateTime.TryParseExact(validText.Substring(0, 8), "yyyyMMdd", _
-                    Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, tempDate) Then
+                    System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, tempDate) Then
                 ' Exact date
                 kind = 1
                 validDate = tempDate

@@ -154,7 +154,7 @@ Public Class CFXBStats
     ''' </summary>
     Private Function Serialize(c As Boolean) As String
         Dim s As String
-        s = modBridgeTraderHelper.SerializeObject(Me, GetType(CFXBStats), modBridgeTraderHelper.GetKnownTypes(), True)
+        s = modBridgeTraderHelper.SerializeDataContract(Me, GetType(CFXBStats), modBridgeTraderHelper.GetStatKnownTypes(), True)
         If c Then
             _stats.Clear()
         End If
@@ -162,7 +162,7 @@ Public Class CFXBStats
     End Function
 
     Public Shared Function Deserialize(str As String) As CFXBStats
-        Return CType(modBridgeTraderHelper.DeserializeObject(str, GetType(CFXBStats), modBridgeTraderHelper.GetKnownTypes()), CFXBStats)
+        Return CType(modBridgeTraderHelper.DeserializeDataContract(str, GetType(CFXBStats), modBridgeTraderHelper.GetStatKnownTypes()), CFXBStats)
     End Function
     Public Sub RefreshStatsPostLogin()
         'AppName might be wrong if not known at instantiation so pick it up here
@@ -189,6 +189,11 @@ Public Class CFXBStats
     ''' The constructor's parameter order is s, t, c, v, which differs from the field order.
     ''' </summary>
     Friend Class GenericDataStruct
+        ''' <summary>
+        ''' The values a stat built from this snapshot carries (the stat classes read them).
+        ''' </summary>
+        Public appName, UserAgent, screenRes, colorDepth, clientID, appVersion, userID, locale, accountType, domain As String
+        Public eventDateSet As Date
         Public ReadOnly S As String
         Public ReadOnly C As String
         Public ReadOnly V As String

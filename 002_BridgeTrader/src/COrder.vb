@@ -89,15 +89,15 @@ Public Class COrder : Implements IOrder
     ''' </summary>
     Friend Function SerializeMe(ByVal aSilent As Boolean) As String
         ClearParams()
-        Return modBridgeTraderHelper.SerializeObject(Me, GetType(COrder), modBridgeTraderHelper.GetJsonSettings(), aSilent)
+        Return modBridgeTraderHelper.SerializeDataContract(Me, GetType(COrder), modBridgeTraderHelper.GetOrderKnownTypes(), False)
     End Function
     Friend Function DeserializeMe(ByVal aConfiguration As String) As Object
-        Return CType(modBridgeTraderHelper.DeserializeObject(aConfiguration, GetType(COrder), modBridgeTraderHelper.GetJsonSettings()), COrder)
+        Return CType(modBridgeTraderHelper.DeserializeDataContract(aConfiguration, GetType(COrder), modBridgeTraderHelper.GetOrderKnownTypes()), COrder)
     End Function
     ''' <summary>
     ''' Never returns Nothing. Reading it alone leaves a non-null dictionary until ClearParams runs.
     ''' </summary>
-    Public ReadOnly Property ExtraData() As Dictionary(Of String, String)
+    Public ReadOnly Property ExtraData() As Dictionary(Of String, String) Implements IOrder.ExtraData
         Get
             If _extraData Is Nothing Then
                 _extraData = New Dictionary(Of String, String)

@@ -315,7 +315,7 @@ Public Class COrderOpenOptionMultileg : Inherits COrder : Implements IOrderOpenO
     ''' <summary>
     ''' Read-only here; assigned only through SetHedgeResult.
     ''' </summary>
-    Public ReadOnly Property HedgeResult As IOrderResult
+    Public ReadOnly Property HedgeResult As IOrderResult Implements IOrderOpenOptionMultileg.HedgeResult
         Get
             Return Me._HedgeResult
         End Get

@@ -114,7 +114,7 @@ Public Class COrderResult
 
         If objNode Is Nothing Then
             Throw New Exception(strXMLTraces & "XML node is nothing.")
-        ElseIf objNode.Name = Globals.constXMLRoot Then
+        ElseIf objNode.Name = constXMLRoot Then
             objXML = objNode.SelectSingleNode(constXMLBodyNode)
         End If
 
@@ -140,38 +140,38 @@ Public Class COrderResult
     Friend Sub PopulateProperty(ByVal PropertyName As String, ByVal value As String)
         Select Case PropertyName
             Case "activity_success"
-                mvarSuccessCode = LngVal(value, 0)
+                mvarSuccessCode = ParseLong(value)
             Case "activity_success_text"
                 mvarActivitySuccessText = value
             Case "processedind"
                 mvarProcessIndicator = value
             Case "transaction_number"
-                mvarTransactionNumber = LngVal(value, 0)
+                mvarTransactionNumber = ParseLong(value)
             Case "settled_price"
                 ' Nothing leaves the price unset, and the interface then reports it as 0.
                 If value IsNot Nothing Then
-                    mvarSettledPrice = DblVal(value, 0)
+                    mvarSettledPrice = ParseDouble(value, 0)
                 Else
                     mvarSettledPrice = Nothing
                 End If
             Case "valid_strike"
-                mvarValidStrikeCode = LngVal(value, 0)
+                mvarValidStrikeCode = ParseLong(value)
             Case "requested_min"
-                mvarRequestedMinimumValue = DblVal(value, 0)
+                mvarRequestedMinimumValue = ParseDouble(value, 0)
             Case "requested_max"
-                mvarRequestedMaximumValue = DblVal(value, 0)
+                mvarRequestedMaximumValue = ParseDouble(value, 0)
             Case "group_transaction_number"
-                mvarGroupTransactionNumber = LngVal(value, 0)
+                mvarGroupTransactionNumber = ParseLong(value)
             Case "decimal_places"
-                mvarDecimalPlaces = LngVal(value, 0)
+                mvarDecimalPlaces = ParseLong(value)
             Case "open_group_order_number"
-                mvarGroupOpenTransactionNumber = LngVal(value, 0)
+                mvarGroupOpenTransactionNumber = ParseLong(value)
             Case "person_number"
-                mvarPersonNumber = LngVal(value, 0)
+                mvarPersonNumber = ParseLong(value)
             Case "currency_symbol"
                 mvarCurrency = value
             Case "open_order_number"
-                mvarOpenOrderNumber = LngVal(value, 0)
+                mvarOpenOrderNumber = ParseLong(value)
             Case "client_order_id"
                 mvarClientOrderID = value
             Case "multileg_id"
@@ -183,7 +183,7 @@ Public Class COrderResult
                     mvarMultilegID = Nothing
                 End If
             Case "buyind"
-                mvarBuyIndicator = LngVal(value, 0)
+                mvarBuyIndicator = ParseLong(value)
             Case "lp_name"
                 ' An empty name does not overwrite one already set.
                 If Not String.IsNullOrEmpty(value) Then

@@ -23,7 +23,7 @@ Public Class CReportCatCol
         End If
     End Sub
     Private Sub AsnycLoadReportsComplete(ByVal s As IAsyncResult)
-        CType(s.AsyncState, CBridgeTrader).LogToFile("Async! Redy To Use Reports", ElsymLogger.LogLevel.Info, False)
+        CType(s.AsyncState, CBridgeTrader).WriteLog("Async! Redy To Use Reports", ElsymLogger.LogLevel.Info, False)
         AsyncLoadCaller = Nothing
         Ar = Nothing
     End Sub
@@ -41,20 +41,20 @@ Public Class CReportCatCol
             For Each el As XmlNode In Doc.ChildNodes(0).ChildNodes
                 Dim id As String
                 Try
-                    id = GetNodeAttribute(el, modBridgeTraderHelper.CategoryIdAttr, "")
+                    id = GetAttributeValue(el, modBridgeTraderHelper.CategoryIdAttr, "")
                     ' If id is not yet a key, the lookup below throws and the empty Catch leaves
                     ' cat Nothing, so a new category is created for it.
                     If Not mCol.Contains(id) OrElse Not mCol.Item(id) Is Nothing Then
-                        cat = mCol(GetNodeAttribute(el, modBridgeTraderHelper.CategoryIdAttr, ""))
+                        cat = mCol(GetAttributeValue(el, modBridgeTraderHelper.CategoryIdAttr, ""))
                     End If
                 Catch ex As Exception
 
                 End Try
                 If cat Is Nothing Then
                     cat = New CReportCategory
-                    mCol.Add(cat, GetNodeAttribute(el, modBridgeTraderHelper.CategoryIdAttr, ""))
-                    cat.prvID = GetNodeAttribute(el, modBridgeTraderHelper.CategoryIdAttr, "")
-                    cat.prvName = GetNodeAttribute(el, modBridgeTraderHelper.CategoryNameAttr, "")
+                    mCol.Add(cat, GetAttributeValue(el, modBridgeTraderHelper.CategoryIdAttr, ""))
+                    cat.prvID = GetAttributeValue(el, modBridgeTraderHelper.CategoryIdAttr, "")
+                    cat.prvName = GetAttributeValue(el, modBridgeTraderHelper.CategoryNameAttr, "")
                 End If
 
                 CType(CType(cat, BridgeTraderInterfaces.IReportCategory).Reports, CReportCol).AddReport(el, s)
@@ -148,12 +148,12 @@ Public Class CReportCol
     Friend Sub AddReport(ByRef s As Xml.XmlNode, ByVal bt As BridgeTraderInterfaces.IBridgeTrader)
         Dim rep As CReport
         ' Nodes without a report id still create their category but add no report to it.
-        If Len(GetNodeAttribute(s, modBridgeTraderHelper.ReportIdAttr, "")) > 0 Then
+        If Len(GetAttributeValue(s, modBridgeTraderHelper.ReportIdAttr, "")) > 0 Then
             rep = New CReport
-            rep.LoadReport(s, bt)
+            rep.Initialize(s, bt)
             ' Reports are keyed by report id; a repeated id makes Add throw, which ends the outer
             ' loop in LoadTheReports.
-            mCol.Add(rep, GetNodeAttribute(s, modBridgeTraderHelper.ReportIdAttr, ""))
+            mCol.Add(rep, GetAttributeValue(s, modBridgeTraderHelper.ReportIdAttr, ""))
         End If
     End Sub
 

@@ -42,7 +42,7 @@ Public MustInherit Class CFXBStat
     Public Sub New(ByRef s As IBridgeTrader, ByVal ScreenName As String)
         UserAgent = DirectCast(s, CBridgeTrader).GetUserAgent()
         ScreenRes = SystemInformation.PrimaryMonitorSize.Width & cSeperatorX & SystemInformation.PrimaryMonitorSize.Height
-        ColorDepth = cRemotingClient.Screen.BitsPerPixel.ToString() & Nothing
+        ColorDepth = Screen.PrimaryScreen.BitsPerPixel.ToString() & Nothing
         ClientID = DirectCast(s, CBridgeTrader).ClientID
         AppVersion = DirectCast(s, CBridgeTrader).ExeVersion.ToString()
         Me.ScreenName = ScreenName
@@ -53,7 +53,7 @@ Public MustInherit Class CFXBStat
     ''' Builds a record from captured values without calling setPostLoginItems. fDateIsSet therefore
     ''' stays False, and ResetPostLogin never shifts this EventDate.
     ''' </summary>
-    Friend Sub New(ByRef s As CFXBStats.StatSnapshot, ByVal ScreenName As String)
+    Friend Sub New(ByRef s As CFXBStats.GenericDataStruct, ByVal ScreenName As String)
         AppName = s.appName
         UserAgent = s.UserAgent
         ScreenRes = s.screenRes
@@ -157,7 +157,7 @@ Public Class CFXBStatEvent
     ''' <summary>
     ''' Same assignments as the live constructor, with the base values taken from a snapshot.
     ''' </summary>
-    Friend Sub New(ByRef s As CFXBStats.StatSnapshot, ByVal ScreenName As String, ByVal Category As String, ByVal Action As String, ByVal Label As String, ByVal Value As Integer)
+    Friend Sub New(ByRef s As CFXBStats.GenericDataStruct, ByVal ScreenName As String, ByVal Category As String, ByVal Action As String, ByVal Label As String, ByVal Value As Integer)
         MyBase.New(s, ScreenName)
         Me.Category = Category
         Me.Action = Action
@@ -184,7 +184,7 @@ Public Class CFXBStatException
         Me.IsFatal = IsFatal
     End Sub
 
-    Friend Sub New(ByRef s As CFXBStats.StatSnapshot, ByVal ScreenName As String, ByVal [Exception] As String, ByVal IsFatal As Boolean)
+    Friend Sub New(ByRef s As CFXBStats.GenericDataStruct, ByVal ScreenName As String, ByVal [Exception] As String, ByVal IsFatal As Boolean)
         MyBase.New(s, ScreenName)
         Me.Exception = [Exception]
         Me.IsFatal = IsFatal

@@ -756,8 +756,8 @@ Public Module modBridgeTraderHelper
             ' The binder decides which names are written and accepted, and DeserializeDataContract
             ' sets the same pair, so the two sides match.
             settings.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.Auto
-            settings.SerializationBinder = New BridgeTraderJsonBinder
-            retVal = BridgeTraderJsonBinder.CleanJsonParseString(Newtonsoft.Json.JsonConvert.SerializeObject(value, type, settings), True)
+            settings.SerializationBinder = New TypeNameBinder
+            retVal = TypeNameBinder.ReplaceTypeNames(Newtonsoft.Json.JsonConvert.SerializeObject(value, type, settings), True)
         End If
         Return retVal
     End Function
@@ -773,11 +773,11 @@ Public Module modBridgeTraderHelper
         ' Json.NET. Any other non-empty text is read as DataContract XML. Null or empty input
         ' returns Nothing.
         If String.IsNullOrEmpty(s) = False AndAlso (s.TrimStart.StartsWith(CHR_JSON_L) OrElse s.TrimStart.StartsWith(CHR_JSON_ARRAY_L)) Then
-            s = BridgeTraderJsonBinder.CleanJsonParseString(s, False)
+            s = TypeNameBinder.ReplaceTypeNames(s, False)
             Dim settings As Newtonsoft.Json.JsonSerializerSettings = _
                 New Newtonsoft.Json.JsonSerializerSettings()
             settings.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.Auto
-            settings.SerializationBinder = New BridgeTraderJsonBinder
+            settings.SerializationBinder = New TypeNameBinder
             ' ReadAhead lets a type property appear anywhere in an object rather than only first,
             ' at the cost of buffering the object.
             settings.MetadataPropertyHandling = Newtonsoft.Json.MetadataPropertyHandling.ReadAhead
@@ -841,8 +841,8 @@ Public Module modBridgeTraderHelper
             cur = at(i)
             ' Collects every type in this assembly assignable to CFXBStat or CFXBStats, for use as
             ' known types.
-            If (GetType(BridgeTraderInterfaces.CFXBStat).IsAssignableFrom(cur) _
-                Or GetType(BridgeTraderInterfaces.CFXBStats).IsAssignableFrom(cur)) Then
+            If (GetType(CFXBStat).IsAssignableFrom(cur) _
+                Or GetType(CFXBStats).IsAssignableFrom(cur)) Then
                 items.Add(cur)
             End If
             i += 1
@@ -975,4 +975,191 @@ Public Module modBridgeTraderHelper
     End Sub
 
 #End Region
+
+#Region "SITE"
+    ' The names below are what the trading site's replies and pages are called by: the login
+    ' reply's elements (read from below its root element), the pages under the site URL, the
+    ' attributes of the report list and of a person. The stand-in server uses these same names.
+
+    Public Const LOGIN_SU As String = "login"
+    Public Const LOGOFF_SU As String = "logoff"
+    Public Const VERSION_SU As String = "version"
+    Public Const LOCALES_SU As String = "locales"
+    Public Const TABPRIVS_SU As String = "tabprivs"
+    Public Const REPORTS_SU As String = "reports"
+    Public Const PagePerson As String = "person"
+    Public Const ExecuteOrdersAction As String = "executeorders"
+    Public Const RespondReportInfoCommand As String = "reportinfo"
+
+    Public Const KEY_SESSION_ID As String = "sessionid"
+    Public Const KEY_EXPIRATION As String = "expiration"
+    Public Const KEY_TAB_ID As String = "//tab/id"
+    Public Const KEY_TAB_PATH As String = "path"
+    Public Const LOGIN_TIMEOUT As String = "logintimeout"
+    Public Const XML_COUNTRY As String = "country"
+    Public Const XML_LANGUAGE As String = "language"
+
+    Public Const PathSessionID As String = KEY_SESSION_ID
+    Public Const PathUserID As String = "userid"
+    Public Const PathSiteName As String = "sitename"
+    Public Const PathSiteURL As String = "siteurl"
+    Public Const PathChatSupportID As String = "chatsupportid"
+    Public Const PathTraderType As String = "tradertype"
+    Public Const PathUseExchangeRate As String = "useexchangerate"
+    Public Const PathOptionsWorksURL As String = "optionsworksurl"
+    Public Const PathOptionsWorksName As String = "optionsworksname"
+    Public Const PathPricingServer1 As String = "pricingserver1"
+    Public Const PathPricingServer2 As String = "pricingserver2"
+    Public Const PathPricingPort1 As String = "pricingport1"
+    Public Const PathPricingPort2 As String = "pricingport2"
+    Public Const PathAskAboveBidIsMinimumSpread As String = "askabovebidisminimumspread"
+
+    Public Const gstrBASECURRENCY As String = "basecurrency"
+    Public Const gstrGROUPNUMBER As String = "groupnumber"
+    Public Const gstrCANGROUPTRADE As String = "cangrouptrade"
+    Public Const gstrCANOVERRIDECOMMISSION As String = "canoverridecommission"
+    Public Const gstrCAN_TRADE_CASH As String = "cantradecash"
+    Public Const gstrCANTRADEFOROTHERS As String = "cantradeforothers"
+    Public Const gstrCAN_TRADE_OPTIONS As String = "cantradeoptions"
+    Public Const gstrCASH_ROUNDING_LENGTH As String = "cashroundinglength"
+    Public Const gstrCOMPANYID As String = "companyid"
+    Public Const gstrDISABLE_OPEN_SELL_OPTIONS As String = "disableopenselloptions"
+    Public Const gstrISDEALER As String = "isdealer"
+    Public Const gstrISDEMO As String = "isdemo"
+    Public Const gstrMARGINPERCENTMAINTENANCE As String = "marginpercentmaintenance"
+    Public Const gstrMARGINPERCENTMINIMUM As String = "marginpercentminimum"
+    Public Const gstrMAXCOMMISSION As String = "maxcommission"
+    Public Const gstrMAXORDERQUANTITY As String = "maxorderquantity"
+    Public Const gstrOFFICE As String = "office"
+    Public Const gstrPERSONLEVEL As String = "personlevel"
+    Public Const gstrPERSONTYPE As String = "persontype"
+    Public Const gstrPREMIUMCHARTS_DOWNLOAD_URL As String = "premiumchartsdownloadurl"
+    Public Const gstrPREMIUMCHARTS_LOGON As String = "premiumchartslogon"
+    Public Const gstrPREMIUMCHARTS_PASSWORD As String = "premiumchartspassword"
+    Public Const gstrCHAT_URL As String = "chaturl"
+    Public Const gstrKeyServerVersion As String = "serverversion"
+    Public Const gstrKeyClosingTime As String = "closingtime"
+    Public Const gstrKeyTimeZoneOffset As String = "timezoneoffset"
+
+    ''' <summary>The server version Init accepts at least (major.minor.build).</summary>
+    Public Const MINIMUMSERVERVERSION As String = "1.0.0"
+
+    ' The report list's attributes (on each report element) and a person's (on the person element).
+    Public Const CategoryIdAttr As String = "categoryid"
+    Public Const CategoryNameAttr As String = "categoryname"
+    Public Const ReportIdAttr As String = "id"
+    Public Const XA_RptID As String = "id"
+    Public Const XA_RptName As String = "name"
+    Public Const XA_RptHidden As String = "hidden"
+    Public Const XA_RptServletTarget As String = "servlettarget"
+    Public Const XS_WorksheetEnterPersonNumber As String = "enterpersonnumber"
+    Public Const XS_WorksheetAllowUser As String = "allowuser"
+    Public Const XS_WorksheetTarget As String = "target"
+    Public Const XS_WorksheetTargetServlet As String = "targetservlet"
+    Public Const XS_ReportCoverageDaily As String = "daily"
+    Public Const XS_ReportCoverageMonthly As String = "monthly"
+    Public Const XS_ReportCoverageAnnual As String = "annual"
+    Public Const XS_ReportCoverageSelect As String = "selectdate"
+    Public Const XS_True As String = "true"
+    Public Const XS_False As String = "false"
+    Public Const cAttrBroker As String = "broker"
+    Public Const cAttrClerk As String = "clerk"
+    Public Const cAttrEmail As String = "email"
+    Public Const cAttrFee As String = "fee"
+    Public Const cAttrFirstName As String = "firstname"
+    Public Const cAttrLastName As String = "lastname"
+    Public Const cAttrMiddleName As String = "middlename"
+    Public Const cAttrOfficeNumber As String = "office"
+    Public Const cAttrPersonLevel As String = "personlevel"
+    Public Const cAttrPersonNumber As String = "personnumber"
+    Public Const cAttrPersonType As String = "persontype"
+    Public Const cAttrSuffix As String = "suffix"
+    Public Const cAttrTitle As String = "title"
+
+    ''' <summary>An order reply is root/orderresult.</summary>
+    Public Const constXMLRoot As String = "root"
+    Public Const constXMLBodyNode As String = "orderresult"
+    ''' <summary>A page body that starts with this is the site's error page.</summary>
+    Public Const ERROR_PAGE_PREFIX As String = "<error"
+    Friend Const CHR_JSON_L As String = "{"
+    Friend Const CHR_JSON_ARRAY_L As String = "["
+    Friend Const cSeperatorX As String = "x"
+    ''' <summary>Date format of a report's reference date.</summary>
+    Friend Const FORMATO_DATA_REPORT_PER_BG As String = "yyyyMMdd"
+    ''' <summary>Timing category of quote responses.</summary>
+    Friend Const GRAFICO As String = "BridgeTraderLink.QuoteResponse"
+
+    Friend Const ERR_SOURCE As String = "BridgeTraderLink"
+    Friend Const ErrorSource As String = ERR_SOURCE
+    Friend Const ErrSource As String = ERR_SOURCE
+    Friend Const gstrErrSource As String = ERR_SOURCE
+    Friend Const cErrSource As String = ERR_SOURCE
+    Friend Const ERR_MSG_LOGIN As String = "Login failed"
+    Friend Const ERR_MSG_URL_NOT_ACCEPTED As String = "The site does not accept this address"
+    Friend Const ERR_COMMUNICATION As String = "Communication with the server failed"
+    Friend Const ERR_UNPARSABLE_RESULT As String = "The server answered with an error page"
+    Friend Const ERR_FATALE As String = "Not connected to the trading server"
+    Friend Const ERR_IBTREMOTEDISPOSE As String = "Disposing the remoting link failed"
+    Friend Const ERRORE_GENERICO_SU_DISPOSE As String = "Disposing the accounts failed"
+    Friend Const ERR_LOGIN_TIMEOUT As String = "The login reply names no site or login timeout for the remoting link"
+    Friend Const UnknownOrderDescription As String = "Unknown order type"
+    Friend Const gstrErrIncompatibleVersion As String = "Incompatible server version"
+    Friend Const gstrErrServerUnavailable As String = "Server unavailable"
+    Friend Const gstrErrHostNotResolved As String = "Host not resolved"
+    Friend Const ErrReportsDateCannotBeInFuture As String = "The report date cannot be in the future"
+    Friend Const cErrInvalidPersonXml As String = "Invalid person XML"
+
+    ''' <summary>The closing time reads as hours-minutes(-seconds), e.g. "17-00".</summary>
+    Friend Function getNumberSeperatorCharacter() As String
+        Return "-"
+    End Function
+
+    Friend Function getMinuteOffsetChar() As String
+        Return "-"
+    End Function
+
+    ''' <summary>
+    ''' New York's time zone, under which the trading day opens and closes: Mono knows it by its tz
+    ''' name, Windows by its own.
+    ''' </summary>
+    Friend Function getMnemonicUniqueID() As String
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Return "America/New_York"
+        Return "Eastern Standard Time"
+    End Function
+
+    Friend Function getSgiltarUniqueid() As String
+        Return getMnemonicUniqueID()
+    End Function
+
+    ''' <summary>
+    ''' The program's setting (appSettings) of this name: the site URL and the trading server's
+    ''' remoting host and port come from there.
+    ''' </summary>
+    Friend Function ReadAppSetting(key As String) As String
+        Return System.Configuration.ConfigurationManager.AppSettings(key)
+    End Function
+
+    Friend Function ReadAttributeBoolean(node As System.Xml.XmlNode, attrName As String, defVal As Boolean) As Boolean
+        Dim s As String = GetAttributeValue(node, attrName, "")
+        If s.Length = 0 Then Return defVal
+        Return s.Equals(XS_True, StringComparison.OrdinalIgnoreCase) OrElse s = "1"
+    End Function
+
+    Friend Sub WriteAttribute(node As System.Xml.XmlNode, attrName As String, value As Object)
+        XMLCreateAttribute(node.OwnerDocument, node, attrName, value)
+    End Sub
+    ''' <summary>
+    ''' The value named name of a node: its attribute of that name, else the text of its child element
+    ''' of that name, else defVal.
+    ''' </summary>
+    Friend Function GetChildNodeValue(node As System.Xml.XmlNode, name As String, defVal As String) As String
+        If node.Attributes IsNot Nothing AndAlso node.Attributes.ItemOf(name) IsNot Nothing Then Return node.Attributes.ItemOf(name).Value
+        Return GetNodeText(node, name, defVal)
+    End Function
+#End Region
 End Module
+
+''' <summary>Where a report's worksheet is shown; X_Web is the site itself.</summary>
+Public Enum btlWorksheetTargetType
+    X_Web
+End Enum

@@ -177,7 +177,7 @@ Public Class BTRemotingClient
 
     End Function
 
-    Public ReadOnly Property AccountInfo() As CAccountInfoList Implements IBridgeTraderClient.AccountInfo
+    Public ReadOnly Property AccountInfo() As CAccountInfoList
 
         Get
 
@@ -301,7 +301,7 @@ Public Class BTRemotingClient
 
     Public Function GetConfigRows _
         (tag As String) _
-        As List(Of CConfiguration.CConfigurationRow) Implements IBridgeTraderClient.GetConfigRows
+        As List(Of CConfiguration.CConfigurationRow)
 
         Return Config.GetConfigRows(tag)
 
@@ -598,7 +598,7 @@ Public Class BTRemotingClient
                             ' the application data folder.
                             Dim ordersData() As Byte = Convert.FromBase64String(val)
 
-                            System.IO.File.WriteAllBytes(CoTrader.ApplicationDataFolder() & cchOrdersTableFile, ordersData)
+                            System.IO.File.WriteAllBytes(CoTrader.GetAppDataPath() & cchOrdersTableFile, ordersData)
 
                         Case fxbEventType.LPConfiguration
 
@@ -645,7 +645,7 @@ Public Class BTRemotingClient
 
                             End If
 
-                            CoTrader.OnExecutionStatus(ese.Orders, ese.UnknownResults)
+                            CoTrader.OnExecutionCompleted(ese.Orders, ese.UnknownResults)
 
                         Case fxbEventType.QuoteResponse
 
@@ -669,7 +669,7 @@ Public Class BTRemotingClient
                             If quoteOrders IsNot Nothing Then
 
                                 quoteResponse.Orders = quoteOrders
-                                CoTrader.OnQuoteResponse(quoteResponse)
+                                CoTrader.RaiseQuoteResponse(quoteResponse)
 
                             End If
 
@@ -680,9 +680,9 @@ Public Class BTRemotingClient
                                 Try
 
                                     Dim quoteStatus As QuoteRequestStatusEventArgs =
-                                        CType(modBridgeTraderHelper.DeserializeObject(val, GetType(QuoteRequestStatusEventArgs)), QuoteRequestStatusEventArgs)
+                                        CType(modBridgeTraderHelper.DeserializeDataContract(val, GetType(QuoteRequestStatusEventArgs)), QuoteRequestStatusEventArgs)
 
-                                    CoTrader.OnQuoteRequestStatus(quoteStatus)
+                                    CoTrader.RaiseQuoteRequestStatus(quoteStatus)
 
                                 Catch ex As Exception
 
@@ -753,7 +753,7 @@ Public Class BTRemotingClient
 
     Public Sub LoadSpreads(SpreadData As String)
 
-        Spreads.LoadSpreads(SpreadData)
+        Spreads.ImportSpreadsXML(SpreadData)
 
         RaiseEvent SpreadsEvent()
 
@@ -797,7 +797,7 @@ Public Class BTRemotingClient
 
         Try
 
-            loadAccountInfoFromReader = AccountInfoList.LoadAccountInfo(AccountReader)
+            loadAccountInfoFromReader = AccountInfoList.LoadFromXml(AccountReader)
 
             RaiseEvent AccountUpdateEvent()
 
@@ -820,7 +820,7 @@ Public Class BTRemotingClient
 
         Try
 
-            loadLiquidityProvidersData = _liquidityProviders.LoadLiquidityProviders(LPData)
+            loadLiquidityProvidersData = _liquidityProviders.Init(LPData)
 
             RaiseEvent LPConfigurationEvent()
 
@@ -878,7 +878,7 @@ Public Class BTRemotingClient
 
         Try
             loadConfigurationData =
-                Config.LoadConfiguration(
+                Config.LoadXml(
                     ConfigurationReader,
                     createExportXMLCache)
 
@@ -1284,13 +1284,13 @@ Public Class BTRemotingClient
 
                 Catch ex As Exception
 
-                    CoTrader.WriteExceptionEntry("SendStats() error", ex)
+                    WriteExceptionEntry("SendStats() error", ex)
 
                 End Try
 
                 benchmark.Mark("send stats")
 
-                CoTrader.WriteSessionLog("stats sent: " & statCount & " items " & benchmark.AllTagStats(), , False)
+                WriteSessionLog("stats sent: " & statCount & " items " & benchmark.AllTagStats())
 
             End If
 

@@ -67,8 +67,8 @@ Namespace BridgeTrader.BridgeTraderLink
             orderUnknownResults = Nothing
             Orders = New List(Of IOrder)
             clientOrdersID = Guid.NewGuid()
-            SetQuoteAttributes(0, "", 0, "", Guid.Empty, Nothing, #1/1/1900#, False, "", Nothing)
             quoteAttr = New quoteAttributes
+            SetQuoteAttributes(0, "", 0, "", Guid.Empty, Nothing, #1/1/1900#, False, "", Nothing)
         End Sub
         ''' <summary>
         ''' The serializer does not run the constructor, so the fields are set here before the data
@@ -89,7 +89,7 @@ Namespace BridgeTrader.BridgeTraderLink
             End Get
         End Property
 
-        Public ReadOnly Property Item(ByVal Index As Integer) As IOrder
+        Default Public ReadOnly Property Item(ByVal Index As Integer) As IOrder Implements IOrders.Item
             Get
                 Return Orders(Index)
             End Get
@@ -100,13 +100,13 @@ Namespace BridgeTrader.BridgeTraderLink
             For Each c In Orders
                 ' Each order must be a COrder, or the cast throws. Its transaction list is closed
                 ' before the batch is written.
-                CType(c, COrder).CloseTransactionList()
+                CType(c, COrder).ClearParams()
             Next
-            Return modBridgeTraderHelper.Serialize(Me, GetType(COrders), modBridgeTraderHelper.SerializationBinder, useXML)
+            Return modBridgeTraderHelper.SerializeDataContract(Me, GetType(COrders), modBridgeTraderHelper.GetOrderKnownTypes(), useXML)
         End Function
 
         Public Function Deserialize(ByVal str As String) As Object
-            Return CType(modBridgeTraderHelper.Deserialize(str, GetType(COrders), modBridgeTraderHelper.SerializationBinder), IOrders)
+            Return CType(modBridgeTraderHelper.DeserializeDataContract(str, GetType(COrders), modBridgeTraderHelper.GetOrderKnownTypes()), IOrders)
         End Function
 
         Public Sub AddToUnknownResults(ByRef orderResult As IOrderResult) Implements IOrders.AddToUnknownResults
@@ -203,14 +203,14 @@ Namespace BridgeTrader.BridgeTraderLink
                     ElseIf order.ExecutionResult Is Nothing Then
                         match = True
                     ElseIf TypeOf order Is IOrderOpenOptionMultileg Then
-                        If CType(order, COrderOpenOptionMultileg).HasLegsWithoutResult() Then
+                        If CType(order, COrderOpenOptionMultileg).HasUnknownResults() Then
                             match = True
                         End If
                     End If
                     If match Then
                         If forHedge Then
                             If TypeOf order Is IOrderOpenOption Then
-                                CType(order, COrderOpenOption).SetHedgeResult(orderResultReadedFromServer)
+                                CType(order, COrderOpenOption).set_HedgeResult(orderResultReadedFromServer)
                             ElseIf TypeOf order Is IOrderOpenOptionMultileg Then
                                 CType(order, COrderOpenOptionMultileg).SetHedgeResult(orderResultReadedFromServer)
                             End If
@@ -221,14 +221,14 @@ Namespace BridgeTrader.BridgeTraderLink
                                 ' separate from the parent's. The parent's success is then cleared
                                 ' and executed set to False.
                                 Dim legResult As IOrderResult = ReadResult(Node, orderException)
-                                CType(order.ExecutionResult, COrderResult).SetValue("success", Nothing)
-                                CType(order.ExecutionResult, COrderResult).SetValue("hasexception", "False")
-                                CType(order.ExecutionResult, COrderResult).SetValue("executed", "False")
+                                CType(order.ExecutionResult, COrderResult).PopulateProperty("success", Nothing)
+                                CType(order.ExecutionResult, COrderResult).PopulateProperty("hasexception", "False")
+                                CType(order.ExecutionResult, COrderResult).PopulateProperty("executed", "False")
                                 For legIndex As Integer = 0 To CType(order, IOrderOpenOptionMultileg).Count - 1
                                     Dim orderLeg As IOrderOptionLeg = CType(order, IOrderOpenOptionMultileg)(legIndex)
                                     ' Legs that already hold a result keep it.
                                     If orderLeg.ExecutionResult Is Nothing Then
-                                        CType(orderLeg, COrderOptionLeg).SetLegResult(legResult)
+                                        CType(orderLeg, COrderOptionLeg).SetExecutionResult(legResult)
                                     End If
                                 Next
                             End If
@@ -249,7 +249,7 @@ Namespace BridgeTrader.BridgeTraderLink
             Dim result As IOrderResult = New COrderResult()
             If Node IsNot Nothing Then
                 Try
-                    CType(result, COrderResult).LoadFromXml(Node)
+                    CType(result, COrderResult).LoadItems(Node)
                 Catch ex As Exception
                     exc = ex
                 End Try
@@ -268,13 +268,13 @@ Namespace BridgeTrader.BridgeTraderLink
                 ' This matches on message text, so it only applies to the empty-input case in
                 ' DeserializeResults.
                 If orderException.Message = errorMessage Then
-                    CType(result, COrderResult).SetValue("success", "False")
+                    CType(result, COrderResult).PopulateProperty("success", "False")
                 End If
             End If
             ' When the open order number equals the transaction number, the result is flagged as
             ' an exception.
             If result.OpenOrderNumber = result.TransactionNumber Then
-                CType(result, COrderResult).SetValue("hasexception", "True")
+                CType(result, COrderResult).PopulateProperty("hasexception", "True")
             End If
             Return result
         End Function
@@ -321,7 +321,7 @@ Namespace BridgeTrader.BridgeTraderLink
             ' Unknown results are cleared along with each order's own result.
             orderUnknownResults = Nothing
             For Each c In Orders
-                CType(c, COrder).ResetResult()
+                CType(c, COrder).RemoveExecutionResult()
             Next
         End Sub
 
