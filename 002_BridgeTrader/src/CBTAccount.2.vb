@@ -24,7 +24,7 @@ Partial Public Class CBTAccount
     ''' </summary>
     Private Function GetMarginPercent(ByVal p_iId As Integer, ByVal p_sSymbol As String) As Double
 
-        Dim l_instr As ISymbol = CType(Me.m_btl, CBridgeTrader).ZaDILMAazzvlSqJWyVcPNqewInlD(p_sSymbol)
+        Dim l_instr As ISymbol = CType(Me.m_btl, CBridgeTrader).Symbols(p_sSymbol)
         Dim l_sCfg As String = "MarginPercentFutures"
         Dim l_dDefault As Double = 20
 
@@ -47,7 +47,7 @@ Partial Public Class CBTAccount
         Dim l_container = OpenPositionsContainer
 
         If l_container IsNot Nothing Then
-            SyncLock l_container.deoqrMRvZSAtfVcVgEczBDLfPnuHA
+            SyncLock l_container.SyncRoot
                 ' Cast is lazy, so the positions are only read when BuildPositionsSummary loops
                 ' over them. That loop has to stay inside this lock.
                 Dim l_positions As IEnumerable(Of IBTOpenPosition) = CType(l_container.SXnHLiZiPjyaBdrKehcQZQpPdOlbA(Product), IEnumerable).Cast(Of IBTOpenPosition)()
@@ -111,7 +111,7 @@ Partial Public Class CBTAccount
                 If l_pos.isSell Then
                     l_summary.OptionShortQty += l_lQty
                     l_summary.OptionShortQtyTotal += l_lQty * p.ContractSize
-                    l_summary.OptionShortPremiumPaid += l_pos.pOhVsLkxurGZFcWCqwsNUDRRyxH(l_pos.Filled, l_pos.OpenExchangeRate, l_lQty)
+                    l_summary.OptionShortPremiumPaid += l_pos.CashPnL(l_pos.Filled, l_pos.OpenExchangeRate, l_lQty)
                 End If
             End If
 
@@ -295,7 +295,7 @@ Partial Public Class CBTAccount
             End If
 
             ' This runs after the loop so the decimal count matches the final base currency.
-            m_iDecimals = CType(p_Trader, CBridgeTrader).BwzczRWxpNBBFDIssxbhXyrlqewU(Me.BaseCurrency)
+            m_iDecimals = CType(p_Trader, CBridgeTrader).GetCurrencyDecimals(Me.BaseCurrency)
 
         End Sub
 

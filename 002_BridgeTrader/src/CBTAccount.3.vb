@@ -13,30 +13,25 @@ Partial Public Class CBTAccount
     ''' <summary>
     ''' Represents the liquidity info of an account.
     ''' </summary>
-    Partial Private Class IgcdnLicsaISuirkPpXNrewYUFYL
+    Partial Private Class CBTAccountBalanceInfo
         Implements IBTAccountBalanceInfo
 
-        Private ReadOnly kvsMhQzpapvKPQfZUrEVaMlwbBAA As IBridgeTrader
-        Private ReadOnly ifaBBxafgWgMWUNfnXsQcwPcDfbK As Dictionary(Of String, Double)
-        Private oXhEINgPBtbstboCzqxoWHrTPjZNA As Double
-        Private bsImHwMmWuMVrSDNOsYfTCVILcGn As Double
-        Private plExDovGdPGOvMUsmSTyoMLGjLEf As Double
 
         Private ReadOnly Property MarginAdjustment As Double Implements IBTAccountBalanceInfo.MarginAdjustment
             Get
-                Return oXhEINgPBtbstboCzqxoWHrTPjZNA
+                Return m_dblMarginAdjustment
             End Get
         End Property
 
         Private ReadOnly Property BalanceAdjustment As Double Implements IBTAccountBalanceInfo.BalanceAdjustment
             Get
-                Return bsImHwMmWuMVrSDNOsYfTCVILcGn
+                Return m_dblBalanceAdjustment
             End Get
         End Property
 
         Private ReadOnly Property LiquidityAdjustment As Double Implements IBTAccountBalanceInfo.LiquidityAdjustment
             Get
-                Return plExDovGdPGOvMUsmSTyoMLGjLEf
+                Return m_dblExtraAdjustment
             End Get
         End Property
 
@@ -96,12 +91,12 @@ Partial Public Class CBTAccount
             modBridgeTraderHelper.XMLCreateAttribute(xmlDoc, balanceNode, [Module].x(Of String)(414108173UI), String.Format([Module].w(Of String)(4023273918UI), liquidityRatio * 100))
             modBridgeTraderHelper.XMLCreateAttribute(xmlDoc, balanceNode, [Module].u(Of String)(641254181UI), BuyingPowerV1_Initial)
             ' export the underlying balances
-            If Me.ifaBBxafgWgMWUNfnXsQcwPcDfbK.Count > 0 Then
-                For Each underlyingBalance In Me.ifaBBxafgWgMWUNfnXsQcwPcDfbK
+            If Me.m_ProductAdjustments.Count > 0 Then
+                For Each underlyingBalance In Me.m_ProductAdjustments
                     Dim underlyingNode As XmlNode = modBridgeTraderHelper.XMLCreateNodeElement(xmlDoc, [Module].w(Of String)(4152174173UI))
-                    ' Each key is resolved through ZaDILMAazzvlSqJWyVcPNqewInlD, and the ID of the
+                    ' Each key is resolved through Symbols, and the ID of the
                     ' result is written in place of the raw key.
-                    modBridgeTraderHelper.XMLCreateAttribute(xmlDoc, underlyingNode, [Module].t(Of String)(2533955929UI), DirectCast(Me.kvsMhQzpapvKPQfZUrEVaMlwbBAA, CBridgeTrader).ZaDILMAazzvlSqJWyVcPNqewInlD(underlyingBalance.Key).ID)
+                    modBridgeTraderHelper.XMLCreateAttribute(xmlDoc, underlyingNode, [Module].t(Of String)(2533955929UI), DirectCast(Me.m_Trader, CBridgeTrader).Symbols(underlyingBalance.Key).ID)
                     modBridgeTraderHelper.XMLCreateAttribute(xmlDoc, underlyingNode, [Module].w(Of String)(2520918585UI), underlyingBalance.Value)
                     balanceNode.AppendChild(underlyingNode)
                 Next
@@ -127,7 +122,7 @@ Partial Public Class CBTAccount
             Private _inMaintMarginDeficit As Boolean
 
             Public Sub New(ByVal balance As IBTAccountBalanceInfo)
-                Dim balanceInfo As CBTAccount.IgcdnLicsaISuirkPpXNrewYUFYL = DirectCast(balance, CBTAccount.IgcdnLicsaISuirkPpXNrewYUFYL)
+                Dim balanceInfo As CBTAccount.CBTAccountBalanceInfo = DirectCast(balance, CBTAccount.CBTAccountBalanceInfo)
 
                 Dim dayCashTotal As Double = 0
                 Dim optionTotal As Double = 0
@@ -148,7 +143,7 @@ Partial Public Class CBTAccount
 
                 ' Only filled positions count. Positions that are neither spot nor option add
                 ' nothing to any total.
-                For Each position As IBTOpenPosition In From p In balanceInfo.TUxJrmYAfhfWebWoxFgWJtYiiFEC Where p.isFilled
+                For Each position As IBTOpenPosition In From p In balanceInfo.m_Positions Where p.isFilled
 
                     If position.isSpot Then
                         ' After the first failure, later spot positions are skipped. A partial sum
@@ -159,7 +154,7 @@ Partial Public Class CBTAccount
                                 dayCashTotal += cashPnl
                                 liquidity += cashPnl
                             Catch ex As Exception
-                                DirectCast(balanceInfo.kvsMhQzpapvKPQfZUrEVaMlwbBAA, CBridgeTrader).fOTrdanwpsYfkjnXIwNlxKjYdmXA([Module].t(Of String)(1969759517UI), ex, LogLevel.Error)
+                                DirectCast(balanceInfo.m_Trader, CBridgeTrader).Trace([Module].t(Of String)(1969759517UI), ex, LogLevel.Error)
                                 dayCashOk = False
                                 _dayCashPnl = Double.NaN
                                 ' Setting NaN here stops the margin work after the loop. The
@@ -179,7 +174,7 @@ Partial Public Class CBTAccount
                                 optionTotal += positionValue
                                 liquidity += positionValue
                             Catch ex As Exception
-                                DirectCast(balanceInfo.kvsMhQzpapvKPQfZUrEVaMlwbBAA, CBridgeTrader).fOTrdanwpsYfkjnXIwNlxKjYdmXA([Module].v(Of String)(2481525604UI), ex, LogLevel.Error)
+                                DirectCast(balanceInfo.m_Trader, CBridgeTrader).Trace([Module].v(Of String)(2481525604UI), ex, LogLevel.Error)
                                 optionOk = False
                                 _optionValue = Double.NaN
                                 _netLiquidity = Double.NaN
@@ -188,7 +183,7 @@ Partial Public Class CBTAccount
                     End If
                 Next
 
-                Dim decimals = balanceInfo.yFXmgnedsaicpcdEZnsMzQSclGlF
+                Dim decimals = balanceInfo.m_iDecimals
 
                 ' These checks read the fields, which are NaN only when a catch block set them.
                 ' Otherwise the accumulated totals are rounded to the account's decimals.
@@ -237,7 +232,7 @@ Partial Public Class CBTAccount
                     If IsBelowThreshold(MarginPercent) Then _inMarginDeficit = True
                     ' The maintenance threshold is given in percent. For example, 25 flags a ratio
                     ' below 0.25.
-                    If IsBelowThreshold(MarginPercent, balanceInfo.TeOTHCPAregTvgrLWGQovTUXqNTFA) Then _inMaintMarginDeficit = True
+                    If IsBelowThreshold(MarginPercent, balanceInfo.m_dblMarginPercentMaintenance) Then _inMaintMarginDeficit = True
 
                 End If
 
@@ -356,25 +351,25 @@ Partial Public Class CBTAccount
 
 #Region "Structures (used for caching)"
 
-    Partial Private Class UsyxWHEINKLcTZpoKBtyUWFsiIkBA
-        Private kvsMhQzpapvKPQfZUrEVaMlwbBAA As IBridgeTrader
-        Private aXKCyMZyapOrUnONKErCyfilRWQe As Dictionary(Of Long, IBTPosition)
-        Private uFWhDwzOHEgaaIbuvQJXpVNOlHdFb As List(Of IBTPosition)
-        Private SlucFRgbGPACBytQvhqnXyNsEzVl As List(Of IBTPosition)
-        Private sRdDjWkWfTBWNWBonjhDylINDERaA As Dictionary(Of Long, IBTOpenPosition)
-        Private DGHmbTHbKEIAeBWDrPoxFGNLvNXsA As List(Of IBTOpenPosition)
-        Private kfORVIotHZbgTEdIkAoSKIRnceUQ As Dictionary(Of String, List(Of IBTPosition))
-        Private laNfFkMifGezvCSzVKLtAzCVgdjD As Dictionary(Of String, List(Of IBTPosition))
-        Private palKYUhTxvSUVPIjDgLqaxPiCJLX As Dictionary(Of String, Integer)
-        Private SUFSdKkkEaEtUbStQNJLRimEHDRX As Dictionary(Of String, Integer)
-        Private XkDZmzIaPgBtTkkaLsRzBByjCAaQc As Dictionary(Of String, Integer)
-        Private oFQQRFClPxbJZKKBWfMfLibATMOV As Dictionary(Of String, CBTAccount.YSwmuywrMEbdBtLmaOkNkoTfeiko)
-        Private OavruEeNaNcjQFvFztTMHhOjToce As HashSet(Of String)
-        Private dHWFmzPlbMWysvjfZHNtjkwTqlzJ As HashSet(Of String)
-        Private jeIrkyQDsSKfhHtpTLPMOnjUDnjfA As Dictionary(Of CBTAccount.raBfkvIrFbsdRvyUyzevTLBwYWURA, Double)
-        Private yuYdlwhHvGFhquiWciltpSXNEOfs As Dictionary(Of String, IBTAccountBalanceInfo)
-        Private eMGEPNwslCOAuzxyiifwxEQFMFqQ As String
-        Public ReadOnly deoqrMRvZSAtfVcVgEczBDLfPnuHA As Object
+    Partial Private Class PositionsCache
+        Private mBridgeTrader As IBridgeTrader
+        Private PositionsByOrder As New Dictionary(Of Long, IBTPosition)
+        Private AllPositions As New List(Of IBTPosition)
+        Private OrderPositions As New List(Of IBTPosition)
+        Private OpenPositionsByGroup As New Dictionary(Of Long, IBTOpenPosition)
+        Private OpenPositions As New List(Of IBTOpenPosition)
+        Private PositionsByAccount As New Dictionary(Of String, List(Of IBTPosition))
+        Private PositionsByProduct As New Dictionary(Of String, List(Of IBTPosition))
+        Private ProductCount As New Dictionary(Of String, Integer)
+        Private SpotProductCount As New Dictionary(Of String, Integer)
+        Private OptionProductCount As New Dictionary(Of String, Integer)
+        Private AccountInfos As New Dictionary(Of String, CBTAccount.AccountBalanceSnapshot)
+        Private DemoAccounts As New HashSet(Of String)
+        Private KnownAccounts As New HashSet(Of String)
+        Private ProductMargins As New Dictionary(Of CBTAccount.AccountProductKey, Double)
+        Private AccountBalances As New Dictionary(Of String, IBTAccountBalanceInfo)
+        Private mCommonBaseCurrency As String
+        Public ReadOnly SyncRoot As New Object
     End Class
 
 #End Region
@@ -383,7 +378,7 @@ Partial Public Class CBTAccount
     ''' Composite key of two strings with value equality, so it can be used as a key in the cached
     ''' Dictionary of Double.
     ''' </summary>
-    Private Class raBfkvIrFbsdRvyUyzevTLBwYWURA : Implements IEquatable(Of raBfkvIrFbsdRvyUyzevTLBwYWURA)
+    Private Class AccountProductKey : Implements IEquatable(Of AccountProductKey)
 
         Public ReadOnly DRAMNBEpCauibOYJMVodSCnnDFLdA As String
         Public ReadOnly xIoeTDcYzfTvxnPJmmtbdtOggZRT As String
@@ -395,10 +390,10 @@ Partial Public Class CBTAccount
 
         Public Overrides Function Equals(ByVal obj As Object) As Boolean
             ' Objects of any other type become Nothing here, so they compare as not equal.
-            Return IEquatable_Equals(TryCast(obj, raBfkvIrFbsdRvyUyzevTLBwYWURA))
+            Return IEquatable_Equals(TryCast(obj, AccountProductKey))
         End Function
         ' Equals Method
-        Private Function IEquatable_Equals(ByVal other As raBfkvIrFbsdRvyUyzevTLBwYWURA) As Boolean Implements IEquatable(Of raBfkvIrFbsdRvyUyzevTLBwYWURA).Equals
+        Private Function IEquatable_Equals(ByVal other As AccountProductKey) As Boolean Implements IEquatable(Of AccountProductKey).Equals
             If other Is Nothing Then Return False
             If ReferenceEquals(Me, other) Then Return True
             Return DRAMNBEpCauibOYJMVodSCnnDFLdA = other.DRAMNBEpCauibOYJMVodSCnnDFLdA AndAlso xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT

@@ -212,7 +212,7 @@ Partial Public Class CBTAccount
                 ' The margin of the first position for an account and product wins; later values
                 ' are discarded.
                 If Not ProductMargins.ContainsKey(key) Then
-                    ProductMargins.Add(key, modBridgeTraderHelper.ToDoubleOrDefault(btPosition.product_margin, 0.0R))
+                    ProductMargins.Add(key, modBridgeTraderHelper.ParseDouble(btPosition.product_margin, 0.0R))
                 End If
                 btPosition.product_margin = String.Empty
 
@@ -221,7 +221,7 @@ Partial Public Class CBTAccount
             ' Account data is read only from the first position of each account; on later
             ' positions those fields are zeroed so they are held once, in AccountInfo.
             If Not AccountInfos.ContainsKey(position.AccountNumber) Then
-                AccountInfos.Add(position.AccountNumber, New AccountInfo(btPosition))
+                AccountInfos.Add(position.AccountNumber, New AccountBalanceSnapshot(btPosition))
                 If btPosition.isDemo Then
                     DemoAccounts.Add(position.AccountNumber)
                 End If

@@ -2,61 +2,61 @@ Imports BridgeTraderInterfaces
 
 Partial Public Class CBTAccount
 
-    Partial Private Class UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+    Partial Private Class PositionsCache
 
         Public Function OTVlgbmjgIKtlxAYgcZhmFkcClem(accountNumber As String) As IBTAccountBalanceInfo
             Dim rv As IBTAccountBalanceInfo = Nothing
 
-            If Not yuYdlwhHvGFhquiWciltpSXNEOfs.TryGetValue(accountNumber, rv) Then
+            If Not AccountBalances.TryGetValue(accountNumber, rv) Then
                 Dim positions = ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber)
 
                 If positions IsNot Nothing Then
                     If Not positions.Any Then
-                        rv = New IgcdnLicsaISuirkPpXNrewYUFYL(kvsMhQzpapvKPQfZUrEVaMlwbBAA, accountNumber)
+                        rv = New CBTAccountBalanceInfo(mBridgeTrader, accountNumber)
                     Else
                         Dim accountMarks = eQiyXlXSkBBgbdUodbSWGqTYonCx(accountNumber)
 
-                        rv = New IgcdnLicsaISuirkPpXNrewYUFYL(kvsMhQzpapvKPQfZUrEVaMlwbBAA, positions, accountMarks)
+                        rv = New CBTAccountBalanceInfo(mBridgeTrader, positions, accountMarks)
                         ' A cached summary is returned as is until this cache entry is replaced,
                         ' even if the positions change.
-                        yuYdlwhHvGFhquiWciltpSXNEOfs(accountNumber) = rv
+                        AccountBalances(accountNumber) = rv
                     End If
                 End If
             End If
             Return rv
         End Function
 
-        Public Function mVNEWAccimsvePkyueNrwDZoMRFK(accountNumber As String) As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+        Public Function mVNEWAccimsvePkyueNrwDZoMRFK(accountNumber As String) As PositionsCache
             Return mVNEWAccimsvePkyueNrwDZoMRFK(ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber))
         End Function
 
-        Public Function mVNEWAccimsvePkyueNrwDZoMRFK() As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
-            Return mVNEWAccimsvePkyueNrwDZoMRFK(uFWhDwzOHEgaaIbuvQJXpVNOlHdFb)
+        Public Function mVNEWAccimsvePkyueNrwDZoMRFK() As PositionsCache
+            Return mVNEWAccimsvePkyueNrwDZoMRFK(AllPositions)
         End Function
 
         ''' <summary>
         ''' A null sequence gives an empty container bound to the same trader.
         ''' </summary>
-        Private Function mVNEWAccimsvePkyueNrwDZoMRFK(positions As IEnumerable(Of IBTPosition)) As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
-            Dim rv As New UsyxWHEINKLcTZpoKBtyUWFsiIkBA(kvsMhQzpapvKPQfZUrEVaMlwbBAA)
+        Private Function mVNEWAccimsvePkyueNrwDZoMRFK(positions As IEnumerable(Of IBTPosition)) As PositionsCache
+            Dim rv As New PositionsCache(mBridgeTrader)
 
             If positions IsNot Nothing Then
                 For Each position In positions
-                    rv.wPcvETXVGaWqHnnptfoKAvhtYtMaA(position)
+                    rv.AddPosition(position)
                 Next
             End If
             Return rv
         End Function
 
-        Public ReadOnly Property yNVrCWACzKDrgdvlcpYmBZdDSYNeA As String
+        Public ReadOnly Property AccountCurrency As String
             Get
                 ' An unset or empty currency falls back to the trader's base currency.
-                If Not String.IsNullOrEmpty(eMGEPNwslCOAuzxyiifwxEQFMFqQ) Then
+                If Not String.IsNullOrEmpty(mCommonBaseCurrency) Then
 
-                    Return eMGEPNwslCOAuzxyiifwxEQFMFqQ
+                    Return mCommonBaseCurrency
                 Else
 
-                    Return kvsMhQzpapvKPQfZUrEVaMlwbBAA.BaseCurrency
+                    Return mBridgeTrader.BaseCurrency
                 End If
             End Get
         End Property
@@ -66,51 +66,51 @@ Partial Public Class CBTAccount
         ''' callers alter this object's state.
         ''' </summary>
         Public Function wfkSniuKwxlabRvwgzWvtESkBGVh() As Dictionary(Of Long, IBTPosition)
-            Return aXKCyMZyapOrUnONKErCyfilRWQe
+            Return PositionsByOrder
         End Function
 
         Public Function ptgiuUSwmtmGLPBjNNpkfFAbPDuB() As List(Of IBTPosition)
-            Return uFWhDwzOHEgaaIbuvQJXpVNOlHdFb
+            Return AllPositions
         End Function
 
         Public Function cYJGuvbKGXjBXuaALFZfHeIEGhshb() As Dictionary(Of String, List(Of IBTPosition))
-            Return kfORVIotHZbgTEdIkAoSKIRnceUQ
+            Return PositionsByAccount
         End Function
 
         Public Function cHYCZujruXhgoUInGgulGQuNehLFA() As List(Of IBTPosition)
-            Return SlucFRgbGPACBytQvhqnXyNsEzVl
+            Return OrderPositions
         End Function
 
         Public Function NNMbPLBpXrpgcaRAmQKTQicoNPsI() As List(Of IBTOpenPosition)
-            Return DGHmbTHbKEIAeBWDrPoxFGNLvNXsA
+            Return OpenPositions
         End Function
 
         Public Function ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber As String) As IEnumerable(Of IBTPosition)
-            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(accountNumber, piTEZczhQlThGRkLnvyWYfjrOsrJ.Account)
+            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(accountNumber, SummaryScope.Account)
         End Function
 
         Public Function OKrilTULhEuuiVaaxiSWADromfbbb(accountNumbers As IEnumerable(Of String)) As IEnumerable(Of IBTPosition)
-            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(accountNumbers, piTEZczhQlThGRkLnvyWYfjrOsrJ.Account)
+            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(accountNumbers, SummaryScope.Account)
         End Function
 
         Public Function SXnHLiZiPjyaBdrKehcQZQpPdOlbA(product As String) As IEnumerable(Of IBTPosition)
-            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(product, piTEZczhQlThGRkLnvyWYfjrOsrJ.Product)
+            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(product, SummaryScope.Product)
         End Function
 
         Public Function lgLvENVBxDQwfxYXqoqCrQYNDyYr(products As IEnumerable(Of String)) As IEnumerable(Of IBTPosition)
-            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(products, piTEZczhQlThGRkLnvyWYfjrOsrJ.Product)
+            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(products, SummaryScope.Product)
         End Function
 
-        Private Function LbFPUuWMQtuneyGncaCkHQdCIvqb(key As String, kind As piTEZczhQlThGRkLnvyWYfjrOsrJ) As IEnumerable(Of IBTPosition)
+        Private Function LbFPUuWMQtuneyGncaCkHQdCIvqb(key As String, kind As SummaryScope) As IEnumerable(Of IBTPosition)
             Dim positions As List(Of IBTPosition) = Nothing
 
             ' A null or empty key yields no positions.
             If Not String.IsNullOrEmpty(key) Then
                 Select Case kind
-                    Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Account
-                        kfORVIotHZbgTEdIkAoSKIRnceUQ.TryGetValue(key, positions)
-                    Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Product
-                        laNfFkMifGezvCSzVKLtAzCVgdjD.TryGetValue(key, positions)
+                    Case SummaryScope.Account
+                        PositionsByAccount.TryGetValue(key, positions)
+                    Case SummaryScope.Product
+                        PositionsByProduct.TryGetValue(key, positions)
                 End Select
             End If
 
@@ -119,12 +119,12 @@ Partial Public Class CBTAccount
             Return If(positions, Enumerable.Empty(Of IBTPosition)())
         End Function
 
-        Private Function LbFPUuWMQtuneyGncaCkHQdCIvqb(keys As IEnumerable(Of String), kind As piTEZczhQlThGRkLnvyWYfjrOsrJ) As IEnumerable(Of IBTPosition)
+        Private Function LbFPUuWMQtuneyGncaCkHQdCIvqb(keys As IEnumerable(Of String), kind As SummaryScope) As IEnumerable(Of IBTPosition)
             Dim result As IEnumerable(Of IBTPosition)
 
             ' Null or empty keys return the whole list instead of an empty result. Account
-            ' filtering reads the list held in SlucFRgbGPACBytQvhqnXyNsEzVl, while product
-            ' filtering reads uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.
+            ' filtering reads the list held in OrderPositions, while product
+            ' filtering reads AllPositions.
             If keys?.Any Then
                 If keys.Count = 1 Then
                     result = LbFPUuWMQtuneyGncaCkHQdCIvqb(keys.First, kind)
@@ -133,20 +133,20 @@ Partial Public Class CBTAccount
                     ' then, and it calls keys.Contains for each position. Keys may be enumerated
                     ' several times, so pass a materialized collection.
                     Select Case kind
-                        Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Account
-                            result = SlucFRgbGPACBytQvhqnXyNsEzVl.Where(Function(p) keys.Contains(p.AccountNumber))
-                        Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Product
-                            result = uFWhDwzOHEgaaIbuvQJXpVNOlHdFb.Where(Function(p) keys.Contains(p.Product))
+                        Case SummaryScope.Account
+                            result = OrderPositions.Where(Function(p) keys.Contains(p.AccountNumber))
+                        Case SummaryScope.Product
+                            result = AllPositions.Where(Function(p) keys.Contains(p.Product))
                         Case Else
                             result = Enumerable.Empty(Of IBTPosition)()
                     End Select
                 End If
             Else
                 Select Case kind
-                    Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Account
-                        result = SlucFRgbGPACBytQvhqnXyNsEzVl
-                    Case piTEZczhQlThGRkLnvyWYfjrOsrJ.Product
-                        result = uFWhDwzOHEgaaIbuvQJXpVNOlHdFb
+                    Case SummaryScope.Account
+                        result = OrderPositions
+                    Case SummaryScope.Product
+                        result = AllPositions
                     Case Else
                         result = Enumerable.Empty(Of IBTPosition)()
                 End Select
@@ -155,13 +155,13 @@ Partial Public Class CBTAccount
             Return result
         End Function
 
-        Public Function eQiyXlXSkBBgbdUodbSWGqTYonCx(accountNumber As String) As YSwmuywrMEbdBtLmaOkNkoTfeiko
-            Dim acccountMarks As YSwmuywrMEbdBtLmaOkNkoTfeiko = Nothing
+        Public Function eQiyXlXSkBBgbdUodbSWGqTYonCx(accountNumber As String) As AccountBalanceSnapshot
+            Dim acccountMarks As AccountBalanceSnapshot = Nothing
 
             ' A null or empty account number returns Nothing instead of throwing on the dictionary
             ' lookup.
             If Not String.IsNullOrEmpty(accountNumber) Then
-                oFQQRFClPxbJZKKBWfMfLibATMOV.TryGetValue(accountNumber, acccountMarks)
+                AccountInfos.TryGetValue(accountNumber, acccountMarks)
 
             End If
             Return acccountMarks
@@ -170,40 +170,40 @@ Partial Public Class CBTAccount
         Public Function fyTRwvCyrlwmBMeFNAwGpFLBFany() As IEnumerable(Of String)
             ' These return live key collections. Changing the dictionary while enumerating one
             ' throws.
-            Return palKYUhTxvSUVPIjDgLqaxPiCJLX.Keys
+            Return ProductCount.Keys
         End Function
 
         Public Function hMNYeATMBfSRaPLHaUNKRwobelBR() As IEnumerable(Of String)
-            Return SUFSdKkkEaEtUbStQNJLRimEHDRX.Keys
+            Return SpotProductCount.Keys
         End Function
 
         Public Function kfJEFpLdlXGKzaRXJfBdprewOeMK() As IEnumerable(Of String)
-            Return XkDZmzIaPgBtTkkaLsRzBByjCAaQc.Keys
+            Return OptionProductCount.Keys
         End Function
 
         Public Function HAAetiQyavCbeTozmwAXHQwfoDAl() As IEnumerable(Of String)
-            Return oFQQRFClPxbJZKKBWfMfLibATMOV.Keys
+            Return AccountInfos.Keys
         End Function
 
         Public Function EfZerVroUsEEJqYjOlbIfmpbuojM(key As String) As Boolean
-            Return oFQQRFClPxbJZKKBWfMfLibATMOV.ContainsKey(key)
+            Return AccountInfos.ContainsKey(key)
         End Function
 
         Public Function ovsWtUmtuLDjMcyJKDKkIoPzdyYx() As HashSet(Of String)
-            Return OavruEeNaNcjQFvFztTMHhOjToce
+            Return DemoAccounts
         End Function
 
         Public Function gBAeeTgpWOjuiOtLnpSRfmvKxdyEc() As HashSet(Of String)
-            Return dHWFmzPlbMWysvjfZHNtjkwTqlzJ
+            Return KnownAccounts
         End Function
 
-        Public Function ZaZRnxYcNnIVdymIlDbUHffeaIawA() As Dictionary(Of raBfkvIrFbsdRvyUyzevTLBwYWURA, Double)
-            Return jeIrkyQDsSKfhHtpTLPMOnjUDnjfA
+        Public Function ZaZRnxYcNnIVdymIlDbUHffeaIawA() As Dictionary(Of AccountProductKey, Double)
+            Return ProductMargins
         End Function
 
         Public Function vvuRZkNZIpmiHubssMkSzEJUurOu(orderId As Long) As IBTOpenPosition
             Dim rv As IBTPosition = Nothing
-            aXKCyMZyapOrUnONKErCyfilRWQe.TryGetValue(orderId, rv)
+            PositionsByOrder.TryGetValue(orderId, rv)
             ' Returns Nothing both when the order id is unknown and when the stored position is
             ' not an IBTOpenPosition.
             Return TryCast(rv, IBTOpenPosition)
@@ -214,7 +214,7 @@ Partial Public Class CBTAccount
     Private Class bDOfQbbukVHGGUYPnMoQuLVbnTUB
         Public ReadOnly dkDcSemahsQpXYdiwIHYKnFwqEYH As BridgeTraderReportCoverages
         Public ReadOnly ghbuGHfqLgytgWtfgksChTBhDEXs As DateTime
-        Public ReadOnly JVKGmJGLrEbivRWExZZzsCtzCNqjA As UsyxWHEINKLcTZpoKBtyUWFsiIkBA
+        Public ReadOnly JVKGmJGLrEbivRWExZZzsCtzCNqjA As PositionsCache
 
         ''' <summary>
         ''' The trader is only read here, so passing it ByRef does not let this constructor replace
@@ -224,7 +224,7 @@ Partial Public Class CBTAccount
             ghbuGHfqLgytgWtfgksChTBhDEXs = reportTime
             dkDcSemahsQpXYdiwIHYKnFwqEYH = coverages
             ' Each instance starts with its own empty position container for the given trader.
-            JVKGmJGLrEbivRWExZZzsCtzCNqjA = New UsyxWHEINKLcTZpoKBtyUWFsiIkBA(trader)
+            JVKGmJGLrEbivRWExZZzsCtzCNqjA = New PositionsCache(trader)
         End Sub
     End Class
 
@@ -242,11 +242,11 @@ Partial Public Class CBTAccount
     ''' Holds option values per position and integer key, each valid for thirty seconds after it was
     ''' last set.
     ''' </summary>
-    Private Class dsmGADMLBGKJSRcZwBtcEIfppMzi
-        Private m_Values As Dictionary(Of IBTPosition, Dictionary(Of Integer, dBWkipOFRtFxCGMvKxgwkBSMXErTA))
+    Private Class ScenarioResultCache
+        Private m_Values As Dictionary(Of IBTPosition, Dictionary(Of Integer, TimedValue))
 
         Public Sub New()
-            m_Values = New Dictionary(Of IBTPosition, Dictionary(Of Integer, dBWkipOFRtFxCGMvKxgwkBSMXErTA))
+            m_Values = New Dictionary(Of IBTPosition, Dictionary(Of Integer, TimedValue))
         End Sub
 
         Default Public Property Item(position As IBTPosition, key As Integer) As Double?
@@ -264,8 +264,8 @@ Partial Public Class CBTAccount
                             ' expiry instant. Expired entries are never removed here; they are
                             ' only skipped, so a read after expiry returns Nothing until the next
                             ' set.
-                            If DateTime.UtcNow <= entry.udjjIixdCKSDKscwRZwikkwZdDwd Then
-                                rv = entry.GHSRwyAqrOeenIIVjacLcXNPVBYLA
+                            If DateTime.UtcNow <= entry.Timestamp Then
+                                rv = entry.Value
                             End If
                         End If
                     End If
@@ -275,12 +275,12 @@ Partial Public Class CBTAccount
             Set(value As Double?)
                 ' The setter ignores values for positions that are not options.
                 If position.isOption Then
-                    Dim byKey As Dictionary(Of Integer, dBWkipOFRtFxCGMvKxgwkBSMXErTA) = Nothing
+                    Dim byKey As Dictionary(Of Integer, TimedValue) = Nothing
 
                     ' Positions are keyed by the equality of IBTPosition, so an equal but distinct
                     ' position object finds the same values.
                     If Not m_Values.TryGetValue(position, byKey) Then
-                        byKey = New Dictionary(Of Integer, dBWkipOFRtFxCGMvKxgwkBSMXErTA)
+                        byKey = New Dictionary(Of Integer, TimedValue)
                         m_Values.Add(position, byKey)
                     End If
 
@@ -292,15 +292,15 @@ Partial Public Class CBTAccount
                                 byKey.Remove(key)
                             End If
                         Else
-                            Dim entry As dBWkipOFRtFxCGMvKxgwkBSMXErTA
+                            Dim entry As TimedValue
                             If Not byKey.TryGetValue(key, entry) Then
-                                entry = New dBWkipOFRtFxCGMvKxgwkBSMXErTA()
+                                entry = New TimedValue()
                                 byKey.Add(key, entry)
                             End If
-                            entry.GHSRwyAqrOeenIIVjacLcXNPVBYLA = value.GetValueOrDefault
+                            entry.Value = value.GetValueOrDefault
                             ' Every set restarts the thirty-second window. For example, a value
                             ' set at 10:00:00 UTC is readable through 10:00:30 UTC.
-                            entry.udjjIixdCKSDKscwRZwikkwZdDwd = DateTime.UtcNow.AddSeconds(30)
+                            entry.Timestamp = DateTime.UtcNow.AddSeconds(30)
                             ' Writing the entry back keeps the update if the entry type is a value
                             ' type; if it is a reference type, this does nothing extra.
                             byKey(key) = entry

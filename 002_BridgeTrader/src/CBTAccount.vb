@@ -43,7 +43,7 @@ ByVal bt As Double _
         'Step 1 END - Initial checks
 
         'Step 2 BEGIN - Calc total account spot & option quantities
-        Dim AcctSummary As PositionsSummary = GetSpotAndOptionQtyForProduct([as], psym)
+        Dim AcctSummary As PositionsSummary = BuildPositionsSummary([as], psym)
         'Step 2 END - Calc total account spot & option quantities
 
         Dim marginBase As Double = 0
@@ -332,7 +332,7 @@ ByVal bt As Double _
                     End If
                 Next
 
-                scenarioTotal = ms.GetScenarioTotal(Scenario)
+                scenarioTotal = ms.GetScenarioShortOptionMargin(Scenario)
                 ' Keeps the lowest, most negative, scenario total. Index 0 means none has been
                 ' chosen yet, so the first scenario is always taken.
                 If ms.LowestScenarioIndex = 0 Or ms.MarginValue > scenarioTotal Then

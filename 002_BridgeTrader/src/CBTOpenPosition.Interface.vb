@@ -12,7 +12,7 @@ Partial Public Class CBTOpenPosition
 
     Private Function GreekData(ByVal greekType As GreekValueTypes) As Double Implements IBTOpenPosition.GreekData
 
-        Return Me.GreekCalculation(greekType, Me.OptionQuote)
+        Return Me.HypotheticalGreekData(greekType, Me.OptionQuote)
 
     End Function
 

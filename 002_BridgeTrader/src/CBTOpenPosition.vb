@@ -82,7 +82,7 @@ Public Class CBTOpenPosition : Inherits CBTPosition : Implements IBTOpenPosition
                     If Me.OptionQuote IsNot Nothing Then
                         ' Option prices are rounded to the symbol's decimal places, so the symbol
                         ' must be known to BTL.
-                        PriceData = modBridgeTraderHelper.Round(Me.m_option.PriceData(PriceValue), CType(Me.BTL, CBridgeTrader).SymbolByName(Me.Product).DecimalPlaces)
+                        PriceData = modBridgeTraderHelper.Round(Me.m_option.PriceData(PriceValue), CType(Me.BTL, CBridgeTrader).Symbols(Me.Product).DecimalPlaces)
                     Else
                         Throw New Exception("Option quote is not available.")
                     End If

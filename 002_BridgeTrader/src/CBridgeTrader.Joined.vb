@@ -56,6 +56,11 @@ Partial Public Class CBridgeTrader
         Return "http://" & ReadAppSetting("BTRemotingHost") & ":" & ReadAppSetting("BTRemotingPort") & "/"
     End Function
 
+    ''' <summary>Decimals of cash amounts: the login reply's cash rounding length.</summary>
+    Friend Function GetCurrencyDecimals(ByVal currency As String) As Integer
+        Return CashRoundingLength
+    End Function
+
     Private Sub SetFullName(ByVal fullName As String)
         msFullName = fullName
     End Sub
