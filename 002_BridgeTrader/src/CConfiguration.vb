@@ -1492,7 +1492,6 @@ Partial Public Class CConfiguration
                 Else
                     termCode = validText
                 End If
-                termCode = termCode.ToUpper
 
                 Select Case termCode
                     Case "eSun", "eMon", "eTue", "eWed", "eThu", "eFri", "eSat"
@@ -1508,7 +1507,7 @@ Partial Public Class CConfiguration
                         ' Expiry term
                         kind = 3
                         If Not symbolObject Is Nothing Then
-                            expiryDate = m_bridgeTrader.Calendar.ExpiryDate(currentDate, termCode, symbolObject.CCY1, symbolObject.CCY2)
+                            expiryDate = m_bridgeTrader.Calendar.ExpiryDate(currentDate, termCode.ToUpper, symbolObject.CCY1, symbolObject.CCY2)
                             validDate = expiryDate.Date
                         End If
                 End Select

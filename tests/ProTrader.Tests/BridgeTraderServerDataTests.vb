@@ -136,6 +136,18 @@ Public Class BridgeTraderServerDataTests
         Assert.Equal("none", config.GetConfigurationString(100, "7", "Limits", "Other", "none"))
     End Sub
 
+    ''' <summary>A row valid Monday 08:00 to Friday 18:00 of the effective date's week.</summary>
+    <Fact>
+    Public Sub ConfigurationRowsCanBeValidOnWeekdays()
+        Dim client As New BTRemotingClient(Nothing)
+        client.LoadConfiguration("<configuration><rowconfigtags rowcategory=""Desk""><rowconfigtag rowtag=""Hours"" rowindex=""0"">" &
+            ConfigRow("open", 1, Nothing, "eMon 08:00", "eFri 18:00") & "</rowconfigtag></rowconfigtags></configuration>", False)
+        Dim config As IConfiguration = client.Configuration()
+
+        Assert.Equal("open", config.GetConfigurationString(100, Nothing, "Desk", "Hours", "closed", New Date(2024, 1, 17, 12, 0, 0)))
+        Assert.Equal("closed", config.GetConfigurationString(100, Nothing, "Desk", "Hours", "closed", New Date(2024, 1, 20, 12, 0, 0)))
+    End Sub
+
     <Fact>
     Public Sub LiquidityProvidersAreReadFromTheServersXml()
         Dim client As New BTRemotingClient(Nothing)
