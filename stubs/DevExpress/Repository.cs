@@ -214,7 +214,7 @@ namespace DevExpress.XtraEditors.Repository
     public virtual bool ReadOnly { get => readOnly; set { readOnly = value; OnPropertiesChanged(); } }
     public virtual BorderStyles BorderStyle { get => borderStyle; set { borderStyle = value; OnPropertiesChanged(); } }
     public virtual EditValueChangedFiringMode EditValueChangedFiringMode { get; set; }
-    internal FormatInfo DisplayFormat { get; } = new FormatInfo();
+    public virtual FormatInfo DisplayFormat { get; } = new FormatInfo();
 
     public virtual string EditorTypeName =>
       EditorRegistrationInfo.Default.Editors.ByRepository(EditorRegistrationInfo.OwnType(GetType()))?.Name ?? "TextEdit";
@@ -318,7 +318,7 @@ namespace DevExpress.XtraEditors.Repository
 
     internal IList Rows => ListSource.GetList(dataSource);
     internal object GetValue(object row) => ListSource.GetValue(row, valueMember);
-    internal string GetText(object row, string member) => Convert.ToString(ListSource.GetValue(row, string.IsNullOrEmpty(member) ? displayMember : member));
+    internal string GetText(object row, string member) => DisplayFormat.GetDisplayText(ListSource.GetValue(row, string.IsNullOrEmpty(member) ? displayMember : member));
     internal int IndexOfValue(object value)
     {
       var rows = Rows;

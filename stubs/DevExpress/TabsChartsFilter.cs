@@ -179,8 +179,11 @@ namespace DevExpress.XtraCharts
   public class AxisX : Axis { }
   public class AxisY : Axis { }
   public class Diagram { }
+  /// <summary>The plot area, filled with a vertical gradient from BackColor to BackColor2.</summary>
+  public class XYDiagramPane { public Color BackColor { get; set; } = Color.White; public Color BackColor2 { get; set; } = Color.White; }
   public class XYDiagram : Diagram
   {
+    public virtual XYDiagramPane DefaultPane { get; } = new XYDiagramPane();
     public virtual AxisX AxisX { get; } = new AxisX();
     public virtual AxisY AxisY { get; } = new AxisY();
   }
@@ -198,7 +201,7 @@ namespace DevExpress.XtraCharts
       if (!(Diagram is XYDiagram d)) return;
       var plot = new Rectangle(40, 10, Width - 50, Height - 40);
       if (plot.Width <= 0 || plot.Height <= 0) return;
-      g.FillRectangle(Brushes.White, plot);
+      using (var fill = new System.Drawing.Drawing2D.LinearGradientBrush(plot, d.DefaultPane.BackColor, d.DefaultPane.BackColor2, 90f)) g.FillRectangle(fill, plot);
       const int n = 5;
       for (int i = 1; i < 2 * n; i++)
       {

@@ -41,7 +41,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers {
 		/// The handler is detached while the source and the selection change. selected must not be
 		/// null because its Value is read.
 		/// </summary>
-		public static void SetupLookUpEdit<T>(LookUpEdit edit, LookUpEditItem<T>[] dataSource, LookUpEditItem<T> selected, EventHandler editValueChangedHandler) {
+		public static void SetupLookUpEdit<T>(this LookUpEdit edit, LookUpEditItem<T>[] dataSource, LookUpEditItem<T> selected, EventHandler editValueChangedHandler) {
 			if (editValueChangedHandler != null) {
 				edit.EditValueChanged -= editValueChangedHandler;
 			}
@@ -132,7 +132,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.BindingHelpers {
 		}
 
 		/// <typeparam name="TData">Either SymbolData, TenorData, StrikeData, or TradeData</typeparam>
-		public static TData GetEditValue<TData>(LookUpEdit edit) where TData : ILookUpEditData {
+		public static TData GetEditValue<TData>(this LookUpEdit edit) where TData : ILookUpEditData {
 			if (edit.EditValue == null)
 				return default(TData);
 			return ((TData[]) edit.Properties.DataSource).Where(data => data.Value.Equals(edit.EditValue)).SingleOrDefault();

@@ -35,7 +35,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers {
 		/// A null style is replaced with a new, reset WindowStyle. A non-null style is returned as
 		/// is.
 		/// </summary>
-		public static IWindowStyle GetWindowStyle(IWindowStyle baseWindowStyle) {
+		public static IWindowStyle GetWindowStyle(this IWindowStyle baseWindowStyle) {
 			if (null == baseWindowStyle) {
 				WindowStyle windowStyle = new WindowStyle();
 				windowStyle.Reset();
