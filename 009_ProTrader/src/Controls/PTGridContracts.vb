@@ -28,9 +28,9 @@ Namespace Controls
         StrikePriceString
     End Enum
 
-    ''' <summary>A control hosted in a dock window, which takes its caption from it.</summary>
+    ''' <summary>A control hosted in a dock window, which takes its caption from it; Changed is the workspace's.</summary>
     Public Interface IPTRadDockHostedControl
-        Event Changed As EventHandler
+        Inherits Models.Workspace.IPersistence
         ReadOnly Property Title As String
         ReadOnly Property createdByWorkspaceLoad As Boolean
         Function CaptionText() As String

@@ -23,7 +23,7 @@ Namespace Forms
         Public ReadOnly ActivityControl As New PTActivityControl
         Public WithEvents MainTabStrip As New PTRadTabStrip With {.Dock = DockStyle.Fill}
         ''' <summary>Shown by the tab headers only: the docks and grids inside the tabs clear it for their own menus.</summary>
-        Public ReadOnly MainTabContextMenuStrip As New ContextMenuStrip
+        Public ReadOnly MainTabContextMenuStrip As New PTContextMenuStrip
         Public WithEvents AddNewTabMenuItem As ToolStripMenuItem
         Public WithEvents RenameTabMenuItem As ToolStripMenuItem
         ''' <summary>The bounds of the window when it last stood neither maximised nor minimised.</summary>

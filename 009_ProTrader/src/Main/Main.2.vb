@@ -29,6 +29,13 @@ Namespace Main
             button.Appearance.ForeColor = style.font.foreColor.ToColor
         End Sub
 
+        Private ReadOnly mLanguageService As New Strings.PTLanguageService
+
+        ''' <summary>The program's texts and language, for the FX tools.</summary>
+        Public Function GetLanguageService() As EvtaTro.Tools.Common.Services.Language.ILanguageService
+            Return mLanguageService
+        End Function
+
         ''' <summary>Whether the file lies in the folder itself, not in one below it.</summary>
         Public Function FileContainedInFolder(ByVal file As String, ByVal folder As String) As Boolean
             If String.IsNullOrEmpty(file) OrElse String.IsNullOrEmpty(folder) Then Return False
