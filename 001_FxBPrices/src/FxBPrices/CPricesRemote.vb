@@ -42,6 +42,9 @@ Namespace FxBPrices
             Server().AttachClient(SessionID, ClientCallbackName)
         End Sub
 
+        ''' <summary>Raised, with its symbol, when a price the server pushed has become the current one.</summary>
+        Public Event PriceUpdated(ByVal symbol As String)
+
         ''' <summary>A price the server pushed: it is the symbol's current price from now on.</summary>
         Protected Overrides Sub HandleBatchUpdateEvent(eventItem As Object)
             Dim record As PriceRecord = TryCast(eventItem, PriceRecord)
@@ -49,6 +52,7 @@ Namespace FxBPrices
             SyncLock _pushedPrices
                 _pushedPrices(record.Symbol) = record
             End SyncLock
+            RaiseEvent PriceUpdated(record.Symbol)
         End Sub
 
         Public ReadOnly Property BridgeTraderLink As IBridgeTrader Implements IFxBPricesRemote2.BridgeTraderLink

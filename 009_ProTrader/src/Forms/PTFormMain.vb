@@ -21,6 +21,8 @@ Namespace Forms
         Public FileMenuItem As ToolStripMenuItem
         Public ReadOnly StatusBar As New StatusStrip
         Public ReadOnly ActivityControl As New PTActivityControl
+        ''' <summary>The trading site and the user logged in to it.</summary>
+        Public ReadOnly ConnectionLabel As New ToolStripStatusLabel With {.Spring = True, .TextAlign = ContentAlignment.MiddleLeft}
         Public WithEvents MainTabStrip As New PTRadTabStrip With {.Dock = DockStyle.Fill}
         ''' <summary>Shown by the tab headers only: the docks and grids inside the tabs clear it for their own menus.</summary>
         Public ReadOnly MainTabContextMenuStrip As New PTContextMenuStrip
@@ -78,7 +80,11 @@ Namespace Forms
             AddHandler MainTabContextMenuStrip.Closed, Sub() MainTabStrip.ContextMenuStrip = Nothing
 
             ActivityControl.SetImages(TrafficImages())
-            StatusBar.Items.Add(New ToolStripStatusLabel With {.Spring = True})
+            Dim trading As Base.PTApplication = Main.Main.ptApplication
+            If trading IsNot Nothing AndAlso trading.running Then
+                ConnectionLabel.Text = Main.Main.Strings.GetValueWithParms("status.connected", New Object() {trading.siteName, DirectCast(trading.bridgeTrader, CBridgeTrader).FullName})
+            End If
+            StatusBar.Items.Add(ConnectionLabel)
             StatusBar.Items.Add(New ToolStripControlHost(ActivityControl) With {.AutoSize = False, .Size = New Size(16, 16)})
             AddHandler Base.PTInternet.OnBeforeGetURL, AddressOf Internet_OnBeforeGetURL
             AddHandler Base.PTInternet.OnAfterGetURL, AddressOf Internet_OnAfterGetURL

@@ -5,22 +5,50 @@ Namespace Main
     Partial Public Module Main
 
         Public mainForm As Forms.PTFormMain
+        ''' <summary>The trading server and the prices; logged in before the main window opens.</summary>
+        Public ptApplication As Base.PTApplication
 
         ''' <summary>
         ''' The program's start: the configuration, the texts in its language and the user's
-        ''' workspace (else the shipped one), then the main window. Closing the main window saves
-        ''' the configuration and the workspace.
+        ''' workspace (else the shipped one), the log-in (user and password from the command line,
+        ''' else asked for), then the main window. Closing the main window saves the configuration
+        ''' and the workspace, and logs off.
         ''' </summary>
         <STAThread>
-        Public Sub Main()
+        Public Sub Main(ByVal args As String())
             Application.EnableVisualStyles()
             Application.SetCompatibleTextRenderingDefault(False)
             config = ProTrader.config.PTConfiguration.Load()
             Strings = New ProTrader.Strings.PTStrings(ProTrader.config.PTConfiguration.SettingsFolder, config.parameters.language)
             workspace = ProTrader.workspace.PTWorkspace.Load(config.userWorkspaceFile, config.defaultStylesFile)
-            mainForm = New Forms.PTFormMain
-            Application.Run(mainForm)
+            ptApplication = New Base.PTApplication
+            If Not LogIn(If(args.Length > 0, args(0), Nothing), If(args.Length > 1, args(1), Nothing)) Then Return
+            Try
+                mainForm = New Forms.PTFormMain
+                Application.Run(mainForm)
+            Finally
+                ptApplication.Logoff()
+            End Try
         End Sub
+
+        ''' <summary>
+        ''' Logs in with the user and password given, asking for what is missing; a refusal is
+        ''' shown with the server's message and the prompt comes again. False when the user gives up.
+        ''' </summary>
+        Private Function LogIn(ByVal user As String, ByVal password As String) As Boolean
+            Do
+                If String.IsNullOrEmpty(user) OrElse password Is Nothing Then
+                    If Not Forms.PTFormLogin.Ask(user, password) Then Return False
+                End If
+                Try
+                    ptApplication.Login(user, password)
+                    Return True
+                Catch ex As Exception
+                    MessageBox.Show(ex.Message, Strings.GetValue("title.login"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    password = Nothing
+                End Try
+            Loop
+        End Function
 
         ''' <summary>The window style's button colour, font and text colour on a button.</summary>
         Public Sub ApplySimpleButtonStyle(ByVal button As DevExpress.XtraEditors.SimpleButton, ByVal style As workspace.PTWindowStyle)

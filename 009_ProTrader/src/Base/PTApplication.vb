@@ -1,0 +1,414 @@
+Imports System.Globalization
+Imports BridgeTrader.BridgeTraderLink
+Imports BridgeTraderInterfaces
+Imports FxBPrices
+Imports FxBPricesInterfaces
+
+Namespace Base
+
+    ''' <summary>
+    ''' The program's facade over the trading server and the prices: the log-in (002's
+    ''' CBridgeTrader), the user's accounts and permissions, and the company prices of the user's
+    ''' account for each symbol (001's CPricesRemote), with the events the screens follow. Calls
+    ''' that reach the server announce their traffic through PTInternet.
+    ''' </summary>
+    Public Class PTApplication
+        Implements IDisposable
+
+        ''' <summary>Prices of one symbol are announced at most this often, unless ThrottleRemove lifts it.</summary>
+        Private Shared ReadOnly DefaultThrottle As TimeSpan = TimeSpan.FromMilliseconds(500)
+
+        Public Event OnConfigurationUpdate()
+        Public Event OnLPConfigurationUpdate()
+        Public Event OnAccountInfoUpdate()
+        ''' <summary>A symbol's company prices moved (the server pushed a new price).</summary>
+        Public Event OnApplicationUpdatePrice(ByRef companyPrice As ICompanyPrices)
+        ''' <summary>The server's configuration or spreads changed, which may change the symbol's prices.</summary>
+        Public Event OnApplicationUpdateSettings(ByRef companyPrice As ICompanyPrices)
+        ''' <summary>During the log-in: one symbol's prices are ready; increment is its share of 100.</summary>
+        Public Event OnPriceInitializationProgress(ByVal caption As String, ByVal increment As Integer)
+
+        Private WithEvents mBridgeTrader As CBridgeTrader
+        Private WithEvents mRemotingClient As BTRemotingClient
+        Private WithEvents mPrices As CPricesRemote
+        Private ReadOnly mSymbols As New List(Of String)
+        Private ReadOnly mLastAnnounced As New Dictionary(Of String, Date)(StringComparer.OrdinalIgnoreCase)
+        Private ReadOnly mUnthrottled As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>True from a successful log-in until the log-off.</summary>
+        Public running As Boolean
+        Public companySymbols As New List(Of Models.PTListItem(Of String))
+        Public PendingSubscribeCount As Integer
+
+        Public ReadOnly Property bridgeTrader As IBridgeTrader
+            Get
+                Return mBridgeTrader
+            End Get
+        End Property
+
+        Public ReadOnly Property BTRemotingClient As BTRemotingClient
+            Get
+                Return DirectCast(bridgeTrader.RemotingClient, BTRemotingClient)
+            End Get
+        End Property
+
+        Public ReadOnly Property ApplicationName As String
+            Get
+                Return My.Application.Info.ProductName
+            End Get
+        End Property
+
+        Public ReadOnly Property Copyright As String
+            Get
+                Return My.Application.Info.Copyright
+            End Get
+        End Property
+
+#Region "Log-in"
+
+        ''' <summary>
+        ''' Logs in to the trading site of the program's settings, connects to the pricing server
+        ''' of the log-in reply and readies the company prices of every symbol. A refused log-in
+        ''' throws with the server's message and leaves the application logged off.
+        ''' </summary>
+        Public Sub Login(ByVal userName As String, ByVal password As String)
+            Logoff()
+            mBridgeTrader = New CBridgeTrader(New CFXCalendar(True))
+            PTInternet.RaiseOnBeforeGetURL()
+            Try
+                bridgeTrader.Login(ApplicationName, userName, password)
+                mRemotingClient = BTRemotingClient
+                mPrices = DirectCast(bridgeTrader.ConfigureFxBRemote(), CPricesRemote)
+            Catch
+                mBridgeTrader.Dispose()
+                mBridgeTrader = Nothing
+                Throw
+            Finally
+                PTInternet.RaiseOnAfterGetURL()
+            End Try
+            PTUser.currentUser = NewUser()
+            LoadSymbols()
+            running = True
+        End Sub
+
+        ''' <summary>The user and what the log-in reply lets them do.</summary>
+        Private Function NewUser() As PTUser
+            Dim bt As IBridgeTrader = bridgeTrader
+            Dim personType As BridgeTraderPersonTypes = bt.PersonType
+            Return New PTUser With {
+                .ID = bt.UserID,
+                .traderType = bt.TraderType,
+                .isDealer = bt.IsDealer,
+                .AllowCashTrading = bt.CanTradeCash,
+                .AllowOptionTrading = bt.CanTradeOptions,
+                .isAdmin = personType = BridgeTraderPersonTypes.BridgeTraderAdmin,
+                .isAdminEmployee = personType = BridgeTraderPersonTypes.CallCenterRep,
+                .isOffice = personType = BridgeTraderPersonTypes.Advisor OrElse personType = BridgeTraderPersonTypes.MultiFirmRep,
+                .isOfficeEmployee = personType = BridgeTraderPersonTypes.tbrptClerk OrElse personType = BridgeTraderPersonTypes.tbrptTellerAgent,
+                .isCustomer = personType = BridgeTraderPersonTypes.ForeignExchangeTraderCustomer OrElse personType = BridgeTraderPersonTypes.ThirtyForexCustomer}
+        End Function
+
+        ''' <summary>The pricing server's symbols, each with the company prices of the user's account.</summary>
+        Private Sub LoadSymbols()
+            Dim symbols As ISymbolCollection = mPrices.GetAllSymbols()
+            Models.Application.ApplicationModel.SymbolsCompany = symbols
+            mSymbols.Clear()
+            companySymbols.Clear()
+            PendingSubscribeCount = symbols.Count
+            For i As Integer = 1 To symbols.Count
+                Dim symbol As ISymbol = symbols(i)
+                mSymbols.Add(symbol.Symbol)
+                companySymbols.Add(New Models.PTListItem(Of String)(symbol.Symbol, symbol.SymbolLongName))
+                GetCurrentPrice(symbol.Symbol)
+                PendingSubscribeCount -= 1
+                RaiseEvent OnPriceInitializationProgress(symbol.SymbolLongName, 100 \ symbols.Count)
+            Next
+        End Sub
+
+        ''' <summary>Logs off the trading server; nothing happens when no one is logged in.</summary>
+        Public Sub Logoff()
+            running = False
+            If mBridgeTrader Is Nothing Then Return
+            mPrices = Nothing
+            mRemotingClient = Nothing
+            PTInternet.RaiseOnBeforeGetURL()
+            Try
+                bridgeTrader.Logout()
+            Finally
+                PTInternet.RaiseOnAfterGetURL()
+                mBridgeTrader = Nothing
+            End Try
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Logoff()
+        End Sub
+
+#End Region
+
+#Region "Accounts and permissions"
+
+        ''' <summary>The accounts the server listed for the user, by person number.</summary>
+        Public ReadOnly Property CurrentAccountList As Dictionary(Of Integer, accountInfoStruct)
+            Get
+                Dim list As New Dictionary(Of Integer, accountInfoStruct)
+                If mBridgeTrader Is Nothing Then Return list
+                Dim accounts As Hashtable = BTRemotingClient.GetAccounts()
+                SyncLock accounts.SyncRoot
+                    For Each entry As DictionaryEntry In accounts
+                        list(CInt(entry.Key)) = CType(entry.Value, accountInfoStruct)
+                    Next
+                End SyncLock
+                Return list
+            End Get
+        End Property
+
+        Public ReadOnly Property BaseCurrency As String
+            Get
+                Return bridgeTrader.BaseCurrency
+            End Get
+        End Property
+
+        Public ReadOnly Property QuantityLimit As Integer
+            Get
+                Return bridgeTrader.MaxOrderQuantity
+            End Get
+        End Property
+
+        Public ReadOnly Property maxCommission As Double
+            Get
+                Return bridgeTrader.MaxCommission
+            End Get
+        End Property
+
+        Public ReadOnly Property siteName As String
+            Get
+                Return bridgeTrader.SiteName
+            End Get
+        End Property
+
+        Public ReadOnly Property DisableOpenSellOptions As Boolean
+            Get
+                Return bridgeTrader.DisableOpenSellOptions
+            End Get
+        End Property
+
+        Public Function CanViewPremiumCharts() As Boolean
+            Return bridgeTrader.CanViewPremiumCharts
+        End Function
+
+        Public Function CanGroupTrade() As Boolean
+            Return bridgeTrader.CanGroupTrade
+        End Function
+
+        Public Function GroupNumber() As Integer
+            Return bridgeTrader.GroupNumber
+        End Function
+
+        ''' <summary>Option prices are shown as volatilities.</summary>
+        Public ReadOnly Property PriceInVol As Boolean
+            Get
+                Return UserSetting("PriceInVol")
+            End Get
+        End Property
+
+        Public ReadOnly Property ShowClientOrderID As Boolean
+            Get
+                Return UserSetting("ShowClientOrderID")
+            End Get
+        End Property
+
+        Public ReadOnly Property ShowOptionMap As Boolean
+            Get
+                Return UserSetting("ShowOptionMap")
+            End Get
+        End Property
+
+        ''' <summary>Grouped positions open one ticket with all their legs.</summary>
+        Public ReadOnly Property UseMultiLegTicket As Boolean
+            Get
+                Return UserSetting("UseMultiLegTicket")
+            End Get
+        End Property
+
+        ''' <summary>The program's switches in the server's configuration of the user (category ProTrader): 1 is on.</summary>
+        Private Function UserSetting(ByVal tag As String) As Boolean
+            Return BTRemotingClient.Configuration().GetConfigurationInt(UserNumber(), "", SettingsCategory, tag, 0) <> 0
+        End Function
+
+        Private Const SettingsCategory As String = "ProTrader"
+
+        Private Function UserNumber() As Integer
+            Return CInt(bridgeTrader.UserID)
+        End Function
+
+        ''' <summary>The string table's key of a liquidity provider's kind of trade.</summary>
+        Public Function getLPTxnTypeString(ByVal txnType As Integer) As String
+            Return "label.lp.txn." & CType(txnType, BridgeTraderTxnTypes).ToString()
+        End Function
+
+#End Region
+
+#Region "Time"
+
+        ''' <summary>The trading server's clock.</summary>
+        Public Function GetServerTime() As Date
+            Return bridgeTrader.ServerDateTime()
+        End Function
+
+        Private mTraderService As ServerTimeService
+
+        ''' <summary>The trading server as the FX tools see it.</summary>
+        Public Function GetFxBTraderService() As EvtaTro.Tools.Common.Services.EvtaTroTrader.IEvtaTroTraderService
+            If mTraderService Is Nothing Then mTraderService = New ServerTimeService(Me)
+            Return mTraderService
+        End Function
+
+        Private Class ServerTimeService
+            Implements EvtaTro.Tools.Common.Services.EvtaTroTrader.IEvtaTroTraderService
+
+            Private ReadOnly mApplication As PTApplication
+
+            Public Sub New(ByVal application As PTApplication)
+                mApplication = application
+            End Sub
+
+            ''' <summary>Raised by the program when orders from a tool were executed.</summary>
+            Public Event Execute As EventHandler Implements EvtaTro.Tools.Common.Services.EvtaTroTrader.IEvtaTroTraderService.Execute
+
+            Public Function GetServerTime() As Date Implements EvtaTro.Tools.Common.Services.EvtaTroTrader.IEvtaTroTraderService.GetServerTime
+                Return mApplication.GetServerTime()
+            End Function
+
+            Public Function GetServerToday() As Date Implements EvtaTro.Tools.Common.Services.EvtaTroTrader.IEvtaTroTraderService.GetServerToday
+                Return mApplication.GetServerTime().Date
+            End Function
+        End Class
+
+        Public Sub RecordTiming(ByVal screenName As String, ByVal category As String, ByVal variable As String, ByVal label As String, ByVal dateStart As Date, ByVal dateEnd As Date)
+            If mBridgeTrader IsNot Nothing Then bridgeTrader.RecordTiming(screenName, category, variable, label, dateStart, dateEnd)
+        End Sub
+
+#End Region
+
+#Region "Prices"
+
+        ''' <summary>The company prices of the user's account for the symbol, kept up to date by the pricing server.</summary>
+        Public Function GetCurrentPrice(ByVal symbol As String) As ICompanyPrices
+            Return mPrices.AccountCompanyPrices(bridgeTrader.UserID, symbol)
+        End Function
+
+        ''' <summary>The pricing settings of the tenor's expiry.</summary>
+        Public Function GetCurrentPricesSettings(ByVal companyPrice As ICompanyPrices, ByVal tenor As String) As IPricesSettings
+            Return companyPrice.Settings.PricesSettings(tenor, GetServerTime())
+        End Function
+
+        ''' <summary>The option expiries of the symbol, Nothing when it has none.</summary>
+        Public Function ExpiryList(ByVal symbol As String) As List(Of Models.PTListItem(Of Models.Application.ExpiryDisplay))
+            Return GetSymbolExpiries(GetCurrentPrice(symbol))
+        End Function
+
+        ''' <summary>
+        ''' The expiries that the prices' settings hold, in date order, as tenors of days from the
+        ''' server's today (30 days: "30D"); Nothing when the prices have no settings.
+        ''' </summary>
+        Public Function GetSymbolExpiries(ByVal companyPrice As ICompanyPrices) As List(Of Models.PTListItem(Of Models.Application.ExpiryDisplay))
+            If companyPrice Is Nothing OrElse companyPrice.Settings Is Nothing OrElse companyPrice.Settings.Count = 0 Then Return Nothing
+            Dim symbol As ISymbol = companyPrice.Symbol
+            Dim today As Date = GetServerTime().Date
+            Dim result As New List(Of Models.PTListItem(Of Models.Application.ExpiryDisplay))
+            For Each days As Integer In companyPrice.Settings.Cast(Of IPricesSettings)().Select(Function(s) CInt((s.ExpirationDate.Date - today).TotalDays)).Where(Function(d) d > 0).Distinct().OrderBy(Function(d) d)
+                Dim tenor As String = days & "D"
+                Dim expiry As Date = companyPrice.Calendar.ExpiryDate(GetServerTime(), tenor, symbol.CCY1, symbol.CCY2)
+                Dim title As String = expiry.ToString("dd-MMM-yy", CultureInfo.InvariantCulture)
+                Dim display As New Models.Application.ExpiryDisplay With {
+                    .tenor = tenor, .expiryDate = expiry, .shortTitle = title, .unselectedDisplay = title,
+                    .selectedDisplay = title & " (" & tenor & ")",
+                    .detailString = expiry.ToString("dd-MMM-yyyy", CultureInfo.InvariantCulture) & " (" & tenor & ")"}
+                result.Add(New Models.PTListItem(Of Models.Application.ExpiryDisplay)(display, display.unselectedDisplay))
+            Next
+            Return result
+        End Function
+
+        ''' <summary>The mid rate that turns amounts of the symbol's quote currency into the currency, now or at the date.</summary>
+        Public Function GetExchangeRate(ByVal symbol As String, ByVal currency As String, ByVal rateDate As Date, ByVal historical As Boolean) As Double
+            Dim rate As IPrices = mPrices.GetExchangeRate(symbol, currency, If(historical, rateDate, GetServerTime()))
+            Return If(rate Is Nothing, 0, rate.PriceData(PriceValueTypes.Mid))
+        End Function
+
+        ''' <summary>The value in the currency of one pip on one contract of the symbol.</summary>
+        Public Function GetPipValue(ByVal symbol As String, ByVal currency As String, ByVal rateDate As Date, ByVal historical As Boolean) As Double
+            Dim pip As Double = Math.Pow(10, 1 - Models.Application.ApplicationModel.GetSymbolDecimalPlaces(symbol))
+            Return pip * ContractSize(symbol) * GetExchangeRate(symbol, currency, rateDate, historical)
+        End Function
+
+        ''' <summary>One contract of the symbol in units of its first currency (the settings' lot size), for the user's account.</summary>
+        Public Function ContractSize(ByVal symbol As String) As Long
+            Return GetContractSize(bridgeTrader.UserID, symbol)
+        End Function
+
+        Public Function GetContractSize(ByVal accountNumber As String, ByVal symbol As String) As Long
+            Return CLng(mPrices.AccountCompanyPrices(accountNumber, symbol).Settings.GetSAMData(SAMDataValues.lotSizeShares))
+        End Function
+
+        ''' <summary>The order size of the user's trading defaults.</summary>
+        Public Function GetDefaultLotSize() As Integer
+            Return Main.Main.config.GetAccountInfo(PTUser.currentUser).tradingDefaults.orderSize
+        End Function
+
+        ''' <summary>The symbol's updates are announced as they come.</summary>
+        Public Sub ThrottleRemove(ByVal symbol As String)
+            SyncLock mUnthrottled
+                mUnthrottled.Add(symbol)
+            End SyncLock
+        End Sub
+
+        Public Sub ThrottleResetToDefault(ByVal symbol As String)
+            SyncLock mUnthrottled
+                mUnthrottled.Remove(symbol)
+            End SyncLock
+        End Sub
+
+        ''' <summary>A new price of a symbol the program follows: its company prices are announced, throttled.</summary>
+        Private Sub Prices_PriceUpdated(ByVal symbol As String) Handles mPrices.PriceUpdated
+            If Not running OrElse Not mSymbols.Contains(symbol) Then Return
+            Dim now As Date = Date.UtcNow
+            SyncLock mUnthrottled
+                Dim last As Date
+                If Not mUnthrottled.Contains(symbol) AndAlso mLastAnnounced.TryGetValue(symbol, last) AndAlso now - last < DefaultThrottle Then Return
+                mLastAnnounced(symbol) = now
+            End SyncLock
+            Dim companyPrice As ICompanyPrices = GetCurrentPrice(symbol)
+            RaiseEvent OnApplicationUpdatePrice(companyPrice)
+        End Sub
+
+        Private Sub RemotingClient_ConfigurationEvent() Handles mRemotingClient.ConfigurationEvent
+            RaiseEvent OnConfigurationUpdate()
+            AnnounceSettings()
+        End Sub
+
+        Private Sub RemotingClient_SpreadsEvent() Handles mRemotingClient.SpreadsEvent
+            AnnounceSettings()
+        End Sub
+
+        Private Sub AnnounceSettings()
+            If Not running Then Return
+            For Each symbol As String In mSymbols.ToArray()
+                Dim companyPrice As ICompanyPrices = GetCurrentPrice(symbol)
+                RaiseEvent OnApplicationUpdateSettings(companyPrice)
+            Next
+        End Sub
+
+        Private Sub RemotingClient_LPConfigurationEvent() Handles mRemotingClient.LPConfigurationEvent
+            RaiseEvent OnLPConfigurationUpdate()
+        End Sub
+
+        Private Sub RemotingClient_AccountUpdateEvent() Handles mRemotingClient.AccountUpdateEvent
+            RaiseEvent OnAccountInfoUpdate()
+        End Sub
+
+#End Region
+
+    End Class
+
+End Namespace
