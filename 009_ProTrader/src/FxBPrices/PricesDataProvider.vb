@@ -1,0 +1,25 @@
+Imports FxBPricesInterfaces
+
+Namespace FxBPrices
+
+    ''' <summary>The screens' reading of the company prices: spot now.</summary>
+    Public NotInheritable Class PricesDataProvider
+
+        Private Sub New()
+        End Sub
+
+        ''' <summary>A symbol's bid and ask.</summary>
+        Public Class SpotPrice
+            Public Bid As Double
+            Public Ask As Double
+        End Class
+
+        ''' <summary>The spot bid and ask of the company prices as the pricing server last gave them.</summary>
+        Public Shared Function GetUpdatedSpotPrice(ByVal companyPrice As ICompanyPrices) As SpotPrice
+            Dim prices As IPrices = companyPrice.Prices
+            Return New SpotPrice With {.Bid = prices.PriceData(PriceValueTypes.Bid), .Ask = prices.PriceData(PriceValueTypes.Ask)}
+        End Function
+
+    End Class
+
+End Namespace
