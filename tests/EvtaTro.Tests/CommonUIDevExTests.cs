@@ -18,23 +18,6 @@ namespace EvtaTro.Tests
 {
     public class CommonUIDevExTests
     {
-        private class TraderService : IEvtaTroTraderService
-        {
-            public DateTime ServerTime;
-
-            public event EventHandler Execute { add { } remove { } }
-
-            public DateTime GetServerTime()
-            {
-                return ServerTime;
-            }
-
-            public DateTime GetServerToday()
-            {
-                return ServerTime.Date;
-            }
-        }
-
         [Fact]
         public void StyleHelperStylesEveryControlOfTheTree()
         {
@@ -122,7 +105,7 @@ namespace EvtaTro.Tests
         public void DateEditRefusesADateBeforeTheServersToday()
         {
             var dateEdit = new DateEditControl { AllowOldDatesToBeSelected = false };
-            var server = new TraderService { ServerTime = new DateTime(2030, 1, 10, 12, 0, 0) };
+            var server = new TestTraderService { ServerTime = new DateTime(2030, 1, 10, 12, 0, 0) };
             dateEdit.EvtaTroTraderService = server;
 
             dateEdit.DateEdit.EditValue = new DateTime(2030, 1, 9);

@@ -46,6 +46,10 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
                     formatInfo.FormatType = FormatType.Numeric;
                     formatInfo.FormatString = "n0";
                     break;
+                case DoubleFormat.TWO_DECIMAL:
+                    formatInfo.FormatType = FormatType.Numeric;
+                    formatInfo.FormatString = "n2";
+                    break;
                 case DoubleFormat.FOUR_DECIMAL:
                     formatInfo.FormatType = FormatType.Numeric;
                     formatInfo.FormatString = "n4";

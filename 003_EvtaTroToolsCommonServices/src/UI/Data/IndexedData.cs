@@ -54,7 +54,8 @@ namespace EvtaTro.Tools.Common.UI.Data
     {
         Default,
         NO_DECIMAL,
-        FOUR_DECIMAL
+        FOUR_DECIMAL,
+        TWO_DECIMAL
     }
 
     public enum LookUpDateEditMode
