@@ -7,6 +7,7 @@ using EvtaTro.Tools.Common.Data;
 using EvtaTro.Tools.Common.Services.EvtaTroTrader;
 using EvtaTro.Tools.Common.Services.Language;
 using EvtaTro.Tools.Common.UI.Data;
+using EvtaTro.Tools.Common.Utilities.Extensions;
 using EvtaTro.Tools.Common.ViewModel;
 using EvtaTro.Tools.RiskManager.Model.Calculations.Data;
 using EvtaTro.Tools.RiskManager.View.Data;
@@ -21,7 +22,6 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
     /// </summary>
     public class RiskManagerViewModel : ViewModelBase, IPositionsTableInfoProvider
     {
-        private static readonly string[] SimulatedTenors = { "1W", "2W", "1M", "2M", "3M", "6M", "9M", "1Y" };
         private readonly IEvtaTroTraderService m_Service;
         private readonly List<string> m_Symbols;
         private readonly List<accountInfoStruct> m_Accounts;
@@ -63,17 +63,10 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
             return m_Accounts.Where(a => a.OfficeNumber == office).Select(a => new CustomerData(a.PersonNumber.ToString(), a.PersonNumber)).ToArray();
         }
 
-        /// <summary>The expiries of the usual tenors, from the first symbol's calendar.</summary>
+        /// <summary>The expiries of the first symbol.</summary>
         public void CreateSimulatedTenors()
         {
-            var prices = m_Symbols.Count == 0 ? null : m_Service.GetCurrentPrice(m_Symbols[0]);
-            if (prices == null)
-            {
-                Tenors = new TenorData[0];
-                return;
-            }
-            DateTime now = m_Service.GetServerTime();
-            Tenors = SimulatedTenors.Select(t => new TenorData(t, prices.Calendar.ExpiryDate(now, t, prices.Symbol.CCY1, prices.Symbol.CCY2))).ToArray();
+            Tenors = m_Symbols.Count == 0 ? new TenorData[0] : m_Service.GetCurrentPrice(m_Symbols[0]).GetExpiries(m_Service.GetServerTime());
         }
 
         /// <summary>Reads the account's open positions and values them.</summary>
