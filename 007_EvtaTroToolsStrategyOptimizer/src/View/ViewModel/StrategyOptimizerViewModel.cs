@@ -77,6 +77,7 @@ namespace EvtaTro.Tools.StrategyOptimizer.View.ViewModel
             State.StrikeIncrement = 500 * Math.Pow(10, -PriceDecimals);
             State.AtTheMoneyStrike = Math.Round(Math.Round(State.Last / State.StrikeIncrement) * State.StrikeIncrement, PriceDecimals);
             var quote = new COptionQuote(ref m_Prices, now) { ExpirationDate = Expiry, StrikePrice = State.AtTheMoneyStrike };
+            ((IOptionQuote)quote).PriceDataUnrounded(PriceValueTypes.Mid);
             var rates = quote.IRUsed(PriceValueTypes.Mid);
             State.Domestic = rates?.Domestic ?? 0;
             State.Foreign = rates?.Foreign ?? 0;
