@@ -1,7 +1,8 @@
 using System;
 using System.Linq;
 using System.Windows.Forms;
-using System.Windows.Forms.DataVisualization.Charting;
+using System.Collections.Generic;
+using System.Drawing;
 using DevExpress.XtraGrid.Columns;
 using EvtaTro.Tools.Common.Services.Language;
 using EvtaTro.Tools.Common.Services.Style.Data;
@@ -22,7 +23,7 @@ namespace EvtaTro.Tools.VolatilityPricingModel.UI.DevEx
         private static readonly string[] CaptionKeys = { "lbl.strike", "label.volatility.titlecase", "lbl.order.type.call", "lbl.order.type.put", "col.delta" };
         private readonly FieldsPanel m_Inputs = new FieldsPanel();
         private readonly PTDevxLookUpEdit m_Symbol, m_Expiry;
-        private readonly Chart m_Chart = new Chart { Dock = DockStyle.Top, Height = 260 };
+        private readonly SmileChart m_Chart = new SmileChart { Dock = DockStyle.Top, Height = 260 };
         private readonly PTGridControl m_Grid = new PTGridControl { Dock = DockStyle.Fill };
         private readonly PTToolGridView m_View = new PTToolGridView();
         private readonly GridHelper m_GridHelper;
@@ -32,8 +33,6 @@ namespace EvtaTro.Tools.VolatilityPricingModel.UI.DevEx
         {
             m_Symbol = m_Inputs.Add("lbl.symbol.titlecase", new PTDevxLookUpEdit(), 100);
             m_Expiry = m_Inputs.Add("lbl.expiry", new PTDevxLookUpEdit(), 100);
-            m_Chart.ChartAreas.Add(new ChartArea());
-            m_Chart.Series.Add(new Series { ChartType = SeriesChartType.Line, XValueMember = "Strike", YValueMembers = "Volatility", BorderWidth = 2 });
             m_Grid.MainView = m_View;
             foreach (var field in Fields)
                 m_View.Columns.Add(new GridColumn { FieldName = field, Visible = true });
@@ -84,11 +83,50 @@ namespace EvtaTro.Tools.VolatilityPricingModel.UI.DevEx
             m_ViewModel.Expiry = (DateTime)m_Expiry.EditValue;
             m_ViewModel.Calculate();
             m_Grid.DataSource = m_ViewModel.Points;
-            m_Chart.DataSource = m_ViewModel.Points;
-            m_Chart.DataBind();
-            var area = m_Chart.ChartAreas[0];
-            area.AxisY.Minimum = Math.Floor(m_ViewModel.Points.Min(p => p.Volatility) * 100) / 100;
-            area.AxisY.Maximum = Math.Ceiling(m_ViewModel.Points.Max(p => p.Volatility) * 100) / 100;
+            m_Chart.Points = m_ViewModel.Points;
+        }
+    }
+
+    /// <summary>
+    /// The smile as a line of volatility (percent, up) over strike (across), scaled to its range.
+    /// </summary>
+    public class SmileChart : Control
+    {
+        private List<SmilePoint> m_Points = new List<SmilePoint>();
+
+        public SmileChart()
+        {
+            SetStyle(ControlStyles.UserPaint | ControlStyles.AllPaintingInWmPaint | ControlStyles.OptimizedDoubleBuffer | ControlStyles.ResizeRedraw, true);
+            BackColor = Color.White;
+        }
+
+        public List<SmilePoint> Points
+        {
+            set
+            {
+                m_Points = value;
+                Invalidate();
+            }
+        }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            base.OnPaint(e);
+            var plot = new Rectangle(50, 10, Width - 70, Height - 40);
+            if (m_Points.Count < 2 || plot.Width <= 0 || plot.Height <= 0)
+                return;
+            double x0 = m_Points.Min(p => p.Strike), x1 = m_Points.Max(p => p.Strike);
+            double y0 = Math.Floor(m_Points.Min(p => p.Volatility) * 100) / 100, y1 = Math.Ceiling(m_Points.Max(p => p.Volatility) * 100) / 100 + 0.005;
+            Func<SmilePoint, PointF> at = p => new PointF(plot.Left + (float)((p.Strike - x0) / (x1 - x0) * plot.Width), plot.Bottom - (float)((p.Volatility - y0) / (y1 - y0) * plot.Height));
+            var g = e.Graphics;
+            g.DrawRectangle(Pens.Gray, plot);
+            using (var pen = new Pen(Color.Blue, 2))
+                g.DrawLines(pen, m_Points.Select(at).ToArray());
+            g.DrawString((y1 * 100).ToString("N1") + "%", Font, Brushes.Black, 2, plot.Top);
+            g.DrawString((y0 * 100).ToString("N1") + "%", Font, Brushes.Black, 2, plot.Bottom - Font.Height);
+            g.DrawString(x0.ToString("G6"), Font, Brushes.Black, plot.Left, plot.Bottom + 4);
+            var right = x1.ToString("G6");
+            g.DrawString(right, Font, Brushes.Black, plot.Right - g.MeasureString(right, Font).Width, plot.Bottom + 4);
         }
     }
 }
