@@ -35,7 +35,8 @@ Public Class CAccountInfoList
                                     vals.Add(reader.Name, reader.Value)
                                 End While
                             Else
-                                While reader.Read()
+                                ' The fields end at the account's end tag; the next account follows.
+                                While reader.Read() AndAlso reader.MoveToContent() <> XmlNodeType.EndElement
                                     If reader.IsStartElement() Then
                                         vals.Add(reader.Name, reader.ReadString())
                                     End If

@@ -195,7 +195,12 @@ ExitSub:
         CType(mReportCats, CReportCatCol).LoadReports(Me)
     End Sub
 
+    Private m_loggingOut As Boolean
+
     Private Sub IBridgeTrader_Logout() Implements IBridgeTrader.Logout
+        ' Dispose(True) logs out as well: the call that comes back from it ends here.
+        If m_loggingOut Then Return
+        m_loggingOut = True
         ReportEvent("IBridgeTrader_Logout", LogLevel.VeryImportantForUsers, False)
         ' Errors from either logout call are ignored, so Dispose(True) always runs.
         If Not m_resourceXMLDoc Is Nothing And Len(Me.SiteURL) > 0 Then
@@ -210,6 +215,7 @@ ExitSub:
         End If
 
         Dispose(True)
+        m_loggingOut = False
     End Sub
 
     Friend ReadOnly Property Stats() As CFXBStats

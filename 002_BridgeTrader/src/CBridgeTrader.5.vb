@@ -161,10 +161,12 @@ Partial Public Class CBridgeTrader
 
 #Region "Set cookies"
         If isBTServer Then
-            ' Locale cookies are sent only to the BT server and are scoped to strPath.
+            ' Locale cookies are sent only to the BT server. They are scoped to the request's own
+            ' address: the hidden path and strPath (empty when neither prefix matched) form no
+            ' cookie the container takes.
             myHttpWebRequest.CookieContainer = New System.Net.CookieContainer()
-            myHttpWebRequest.CookieContainer.Add(New System.Net.Cookie([Module].x(Of String)(3673784792UI), DirectCast(btl, IBridgeTrader).CurrentLocale.Language, [Module].w(Of String)(2600014450UI), strPath))
-            myHttpWebRequest.CookieContainer.Add(New System.Net.Cookie([Module].w(Of String)(1654859361UI), DirectCast(btl, IBridgeTrader).CurrentLocale.Country, [Module].w(Of String)(2600014450UI), strPath))
+            myHttpWebRequest.CookieContainer.Add(myHttpWebRequest.RequestUri, New System.Net.Cookie([Module].x(Of String)(3673784792UI), DirectCast(btl, IBridgeTrader).CurrentLocale.Language))
+            myHttpWebRequest.CookieContainer.Add(myHttpWebRequest.RequestUri, New System.Net.Cookie([Module].w(Of String)(1654859361UI), DirectCast(btl, IBridgeTrader).CurrentLocale.Country))
         End If
 #End Region
 

@@ -41,11 +41,24 @@ Partial Public Class CBridgeTrader
         WriteLog("Server message: " & message, LogLevel.VeryImportantForUsers, True)
     End Sub
 
+    Private Shared ReadOnly s_siteURL As String
+    Private Shared ReadOnly s_remotingAddress As String
+
+    ''' <summary>
+    ''' The program's settings of the server's addresses are read once, before the first trader is
+    ''' made: under Mono, System.Web's HttpUtility (which the login uses) takes over the settings of
+    ''' any application domain but the first, and they read empty from then on.
+    ''' </summary>
+    Shared Sub New()
+        s_siteURL = ReadAppSetting("BridgeTraderSiteURL")
+        s_remotingAddress = "http://" & ReadAppSetting("BTRemotingHost") & ":" & ReadAppSetting("BTRemotingPort") & "/"
+    End Sub
+
     ''' <summary>
     ''' The site to log in to when Init is given none: the program's BridgeTraderSiteURL setting.
     ''' </summary>
     Private Function DefaultSiteURL(ByVal appPrefix As String) As String
-        Return ReadAppSetting("BridgeTraderSiteURL")
+        Return s_siteURL
     End Function
 
     ''' <summary>
@@ -53,7 +66,7 @@ Partial Public Class CBridgeTrader
     ''' (BTRemotingHost, BTRemotingPort), e.g. "http://127.0.0.1:8081/".
     ''' </summary>
     Private Function BTRemotingAddress() As String
-        Return "http://" & ReadAppSetting("BTRemotingHost") & ":" & ReadAppSetting("BTRemotingPort") & "/"
+        Return s_remotingAddress
     End Function
 
     ''' <summary>Decimals of cash amounts: the login reply's cash rounding length.</summary>
