@@ -1,0 +1,476 @@
+Imports System.Globalization
+Imports System.IO
+Imports System.Xml
+Imports System.Xml.Serialization
+Imports BridgeTraderInterfaces
+
+''' <summary>
+''' Stand-in trading server (stubs/TradingServer), not the product's server: what it keeps and
+''' does. The user, accounts and symbols come from its data file; sessions start at a login with
+''' the user's name and password. Orders the client sends are carried out here on the accounts'
+''' positions: a market order, or a limit order the market has reached, fills at the market; other
+''' limit and stop orders wait, and fill when the market reaches them; a close fills against an
+''' open position, a cancel ends a waiting order. The replies and messages are written in the
+''' shapes the client reads: 002's own row class (CBTPosition) for positions, root/orderresult for
+''' order results, the placeholder names of [Module] (000) where the client reads hidden names.
+''' </summary>
+Public Class Trading
+
+    Public Class Account
+        Public Number As Integer
+        Public Data As XElement
+        Public Balance As Double
+        Public ReadOnly Open As New List(Of CBTPosition)
+        Public ReadOnly Closed As New List(Of CBTPosition)
+
+        Public ReadOnly Property Currency As String
+            Get
+                Return Data.@currency
+            End Get
+        End Property
+    End Class
+
+    Public Const PricesUri As String = "FxBPrices"
+
+    Public ReadOnly Prices As Market
+    Public ReadOnly Accounts As New SortedDictionary(Of Integer, Account)
+    Public ReadOnly SyncRoot As New Object
+    Private ReadOnly _data As XElement
+    Private ReadOnly _user As XElement
+    Private ReadOnly _sessions As New HashSet(Of String)
+    Private ReadOnly _rowSerializer As New XmlSerializer(GetType(CBTPosition))
+    Private ReadOnly _pageSerializer As New XmlSerializer(GetType(CBTAccount.XmlPositions))
+    Private _lastOrder As Long
+
+    ''' <summary>Pending orders the market filled: their account and order numbers.</summary>
+    Public Event OrdersFilled(changed As Dictionary(Of Integer, List(Of Long)))
+
+    ''' <summary>Set by the program: the pricing object's port, for the login reply.</summary>
+    Public PricingPort As Integer
+
+    Public Sub New(data As XElement)
+        _data = data
+        _user = data.<user>.Single()
+        For Each account As XElement In data.<account>
+            Accounts(CInt(account.@number)) = New Account With {.Number = CInt(account.@number), .Data = account, .Balance = Market.Num(account, "balance")}
+        Next
+        Prices = New Market(data)
+        AddHandler Prices.PriceChanged, AddressOf FillWaitingOrders
+    End Sub
+
+    ''' <summary>Where the remoting object is published: the site's name, the login timeout, BTRemoting.</summary>
+    Public ReadOnly Property RemotingUri As String
+        Get
+            Return _data.@sitename & "/" & _data.@logintimeout & "/BTRemoting"
+        End Get
+    End Property
+
+    Public Shared Function ErrorPage(message As String) As String
+        Return New XElement("error", message).ToString()
+    End Function
+
+#Region "Sessions and pages"
+
+    Public Function IsSession(sessionId As String) As Boolean
+        SyncLock SyncRoot
+            Return sessionId IsNot Nothing AndAlso _sessions.Contains(sessionId)
+        End SyncLock
+    End Function
+
+    ''' <summary>The session a text starts with (the person page's query joins it to the number).</summary>
+    Public Function SessionAtStart(text As String) As String
+        SyncLock SyncRoot
+            Return _sessions.FirstOrDefault(Function(s) text.StartsWith(s, StringComparison.Ordinal))
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' A new session for the user's name and password, or the same for a live session id; the
+    ''' reply holds the user's names under its first element and the settings the client reads.
+    ''' </summary>
+    Public Function Login(form As Dictionary(Of String, String), siteUrl As String) As String
+        Dim sessionId As String = Nothing
+        If form.TryGetValue("sessionid", sessionId) Then
+            If Not IsSession(sessionId) Then Return ErrorPage("The session has expired")
+        ElseIf form.ContainsKey("userid") AndAlso form("userid") = _user.@name AndAlso form.ContainsKey("password") AndAlso form("password") = _user.@password Then
+            sessionId = Guid.NewGuid().ToString("N")
+            SyncLock SyncRoot
+                _sessions.Add(sessionId)
+            End SyncLock
+        Else
+            Return ErrorPage("Wrong user name or password")
+        End If
+        Dim reply As XElement =
+            <login>
+                <user><fullname><%= _user.@fullname %></fullname><username><%= _user.@name %></username></user>
+                <sessionid><%= sessionId %></sessionid>
+                <expiration><%= Date.UtcNow.AddDays(1).ToString("s") %></expiration>
+                <userid><%= _user.@person %></userid>
+                <siteurl><%= siteUrl & _data.@sitename & "/" %></siteurl>
+                <logintimeout><%= _data.@logintimeout %></logintimeout>
+                <pricingserver1>tcp://127.0.0.1:</pricingserver1>
+                <pricingport1><%= PricingPort & "/" & PricesUri %></pricingport1>
+                <%= _user.<site>.Elements() %>
+            </login>
+        Return reply.ToString(SaveOptions.DisableFormatting)
+    End Function
+
+    Public Sub Logoff(sessionId As String)
+        SyncLock SyncRoot
+            _sessions.Remove(sessionId)
+        End SyncLock
+    End Sub
+
+    Public Function Version() As String
+        Return New XElement("version", New XElement("serverversion", _data.@serverversion)).ToString()
+    End Function
+
+    Public Function Locales() As String
+        Return _user.<locales>.Single().ToString()
+    End Function
+
+    Public Function TabPrivileges() As String
+        Return _user.<tabs>.Single().ToString()
+    End Function
+
+    Public Function ReportList() As String
+        Return New XElement("reports", _data.<report>).ToString()
+    End Function
+
+    ''' <summary>A person: an account's holder or the user.</summary>
+    Public Function Person(number As String) As String
+        Dim account As Account = Nothing
+        Dim holder As XElement
+        If Integer.TryParse(number, Nothing) AndAlso Accounts.TryGetValue(CInt(number), account) Then
+            holder = <person personnumber=<%= account.Number %> firstname=<%= account.Data.@firstname %> lastname=<%= account.Data.@lastname %> persontype="1" fee="0"/>
+        ElseIf number = _user.@person Then
+            holder = <person personnumber=<%= number %> lastname=<%= _user.@fullname %> persontype=<%= _user.<site>.<persontype>.Value %> fee="0"/>
+        Else
+            Return ErrorPage("No person " & number)
+        End If
+        Return New XElement("persons", holder).ToString()
+    End Function
+
+    ''' <summary>
+    ''' An account's rows, as CBTPosition writes them: its open positions and waiting orders after
+    ''' a first row (order 0) with its balances; or, closed, its closed and cancelled ones from a
+    ''' date on, newest first, at most limit of them.
+    ''' </summary>
+    Public Function Positions(accountNumber As String, closed As Boolean, from As Date, limit As Integer) As String
+        Dim account As Account = Nothing
+        If Not Integer.TryParse(accountNumber, Nothing) OrElse Not Accounts.TryGetValue(CInt(accountNumber), account) Then Return ErrorPage("No account " & accountNumber)
+        Dim page As New CBTAccount.XmlPositions With {.Rows = New List(Of CBTPosition)}
+        SyncLock SyncRoot
+            If closed Then
+                page.Rows.AddRange(account.Closed.Where(Function(p) p.order_date >= from).Reverse().Take(limit))
+            Else
+                page.Rows.Add(New CBTPosition With {.account_number = accountNumber, .base_currency = account.Currency, .EndBalance = account.Balance,
+                    .CreditLine = Market.Num(account.Data, "creditline"), .TotalInitialMargin = Margin(account), .multiplierStr = "1", .isDemoInt = CInt(account.Data.@demo)})
+                page.Rows.AddRange(account.Open)
+            End If
+            Return WriteXml(_pageSerializer, page)
+        End SyncLock
+    End Function
+
+    Private Shared Function WriteXml(serializer As XmlSerializer, value As Object) As String
+        Dim names As New XmlSerializerNamespaces
+        names.Add("", "")
+        Using text As New StringWriter(CultureInfo.InvariantCulture)
+            Using writer As XmlWriter = XmlWriter.Create(text, New XmlWriterSettings With {.OmitXmlDeclaration = True})
+                serializer.Serialize(writer, value, names)
+            End Using
+            Return text.ToString()
+        End Using
+    End Function
+
+    ''' <summary>The margin of the filled open positions: their value at the fill times the account's margin percent.</summary>
+    Private Function Margin(account As Account) As Double
+        Return account.Open.Where(Function(p) p.status = "F").Sum(Function(p) p.qty * p.contract_size * If(p.txn_type = 0, p.fill_price, p.strike_price) * p.open_exchange_rate) *
+            Market.Num(account.Data, "marginpercent") / 100
+    End Function
+
+    ''' <summary>A report of an account (the first when none is named): its balance and its rows.</summary>
+    Public Function ReportHtml(reportName As String, personNumber As String) As String
+        Dim account As Account = Nothing
+        If Not Integer.TryParse(personNumber, Nothing) OrElse Not Accounts.TryGetValue(CInt(personNumber), account) Then account = Accounts.Values.First()
+        Dim table As XElement = <table><tr><th>Order</th><th>Symbol</th><th>Side</th><th>Quantity</th><th>Price</th><th>Status</th></tr></table>
+        SyncLock SyncRoot
+            For Each row As CBTPosition In account.Open.Concat(account.Closed)
+                table.Add(<tr><td><%= row.order_number %></td><td><%= row.product %></td><td><%= row.buy_sell & row.open_close %></td>
+                              <td><%= row.qty %></td><td><%= row.fill_price %></td><td><%= row.status %></td></tr>)
+            Next
+            Return <html><head><title><%= reportName %></title></head>
+                       <body><h1><%= reportName %></h1>
+                           <p>Account <%= account.Number %>, balance <%= account.Balance.ToString("N2", CultureInfo.InvariantCulture) %>&#160;<%= account.Currency %></p>
+                           <%= table %>
+                       </body>
+                   </html>.ToString()
+        End SyncLock
+    End Function
+
+#End Region
+
+#Region "Pushed data"
+
+    ''' <summary>The account list: one element per account, its fields as child elements (hidden names).</summary>
+    Public Function AccountInfoXml() As String
+        Dim list As New XElement("accounts")
+        For Each account As Account In Accounts.Values
+            list.Add(New XElement(t(Of String)(3464172500UI),
+                New XElement(w(Of String)(876101168UI), account.Number), New XElement(w(Of String)(277301700UI), 0),
+                New XElement(t(Of String)(1933944500UI), 1), New XElement(v(Of String)(1018246060UI), 1),
+                New XElement(v(Of String)(1016551929UI), _user.<site>.<office>.Value), New XElement(w(Of String)(1309757820UI), account.Data.@demo = "1")))
+        Next
+        Return list.ToString()
+    End Function
+
+    ''' <summary>The configuration rows of the data file, by category and tag.</summary>
+    Public Function ConfigurationXml() As String
+        Dim root As New XElement("configuration")
+        For Each category In _data.<config>.GroupBy(Function(c) c.@category)
+            Dim rows As New XElement("rowconfigtags", New XAttribute("rowcategory", category.Key))
+            For Each row As XElement In category
+                rows.Add(<rowconfigtag rowtag=<%= row.@tag %> rowindex="0">
+                             <rowconfig as_config_value=<%= row.@value %>>
+                                 <personaccount as_person=<%= If(row.@person, "1") %> ac_data_date=<%= Date.UtcNow.ToString("yyyy-MM-dd") %>/>
+                             </rowconfig>
+                         </rowconfigtag>)
+            Next
+            root.Add(rows)
+        Next
+        Return root.ToString()
+    End Function
+
+    ''' <summary>The liquidity providers: a row each of seven fields (hidden names).</summary>
+    Public Function LiquidityProvidersXml() As String
+        Return New XElement("lps", _data.<lp>.Select(Function(lp) New XElement("lp",
+            New XElement(PXlcZ("570F764B7B687601"), lp.@id), New XElement(YNlcZ("365D1C103B06"), lp.@name), New XElement(ZvlcZ("0427132F"), 1),
+            New XElement(PXlcZ("4225433C7819"), 1), New XElement(qjlcZ("B3EFDB13AFE3"), 0), New XElement(PXlcZ("0F7C7950"), 0),
+            New XElement(qjlcZ("49184F542043"), 0)))).ToString()
+    End Function
+
+    ''' <summary>What each account adds to the spot and option prices of each symbol.</summary>
+    Public Function SpreadsXml() As String
+        Dim root As New XElement("spreads")
+        For Each item As Market.Instrument In Prices.Instruments.Values
+            Dim spot As XElement = <SpotSpreadIncrement SpreadNumber="1" Symbol=<%= item.Record.Symbol %>/>
+            For Each account As Account In Accounts.Values
+                Dim optionSpread As String = account.Data.@optionspread, spotSpread As String = account.Data.@spotspread
+                root.Add(<OptionSpreadIncrement><SpreadNumber>1</SpreadNumber><Symbol><%= item.Record.Symbol %></Symbol><AccountNumber><%= account.Number %></AccountNumber>
+                             <TxnType>1</TxnType><Ask><%= optionSpread %></Ask><Bid><%= optionSpread %></Bid></OptionSpreadIncrement>)
+                spot.Add(<Account AccountNumber=<%= account.Number %> TxnType="0" Ask=<%= spotSpread %> Bid=<%= spotSpread %>/>)
+            Next
+            root.Add(spot)
+        Next
+        Return root.ToString()
+    End Function
+
+#End Region
+
+#Region "Orders"
+
+    ''' <summary>
+    ''' Carries out the orders of one request; returns the reply (root/orderresult, one per order)
+    ''' and adds the order numbers it changed to changed, by account.
+    ''' </summary>
+    Public Function Execute(orders As IOrders, changed As Dictionary(Of Integer, List(Of Long))) As XElement
+        Dim reply As New XElement("root")
+        SyncLock SyncRoot
+            For Each order As IOrder In orders
+                Dim result As XElement
+                Try
+                    If TypeOf order Is IOrderOpen Then
+                        result = Open(DirectCast(order, IOrderOpen), changed)
+                    ElseIf TypeOf order Is IOrderClose Then
+                        result = Close(DirectCast(order, IOrderClose), changed)
+                    ElseIf TypeOf order Is IOrderCancel Then
+                        result = Cancel(DirectCast(order, IOrderCancel), changed)
+                    Else
+                        result = Refused(order, "The server takes no " & order.GetType().Name)
+                    End If
+                Catch ex As Exception
+                    result = Refused(order, ex.Message)
+                End Try
+                reply.Add(result)
+            Next
+        End SyncLock
+        Return reply
+    End Function
+
+    Private Function Open(order As IOrderOpen, changed As Dictionary(Of Integer, List(Of Long))) As XElement
+        Dim account As Account = Nothing
+        If Not Integer.TryParse(order.PersonNumber, Nothing) OrElse Not Accounts.TryGetValue(CInt(order.PersonNumber), account) Then Return Refused(order, "No account " & order.PersonNumber)
+        Dim item As Market.Instrument = Prices.Find(order.Symbol)
+        If item Is Nothing Then Return Refused(order, "No symbol " & order.Symbol)
+        If order.Quantity <= 0 Then Return Refused(order, "No quantity")
+        Dim row As New CBTPosition With {.account_number = CStr(account.Number), .product = item.Record.Symbol, .base_currency = account.Currency,
+            .order_number = NextOrder(), .client_order_id = order.ClientOrderID, .buy_sell = If(order.BuyIndicator = BridgeTraderBuyIndicator.Sell, "S", "B"),
+            .open_close = "O", .status = "P", .qty = order.Quantity, .contract_size = If(order.ContractSizeOverride, item.ContractSize),
+            .requested_price = order.RequestedPrice, .order_date = Date.UtcNow, .orderTypeStr = modBridgeTraderHelper.gpt(order.OrderType, order.TimeInForce).ToString()}
+        Dim price As Double = MarketPrice(item, row.isBuy)
+        If TypeOf order Is IOrderOpenOption Then
+            Dim opt As IOrderOpenOption = DirectCast(order, IOrderOpenOption)
+            If Not order.RequestedPrice.HasValue Then Return Refused(order, "An option order needs its premium as its requested price")
+            row.txn_type = BridgeTraderTxnTypes.OptionTrade
+            row.option_type = opt.OptionType
+            row.strike_price = opt.Strike
+            row.option_strategy = opt.Strategy
+            row.expireDateStr = opt.ExpireDate.ToString("yyyy-MM-dd HH:mm", CultureInfo.InvariantCulture)
+            Fill(account, item, row, order.RequestedPrice.Value)
+        ElseIf order.OrderType = BridgeTraderOrderType.MARKET OrElse (order.OrderType = BridgeTraderOrderType.LIMIT AndAlso Reached(row, price)) Then
+            Fill(account, item, row, price)
+        End If
+        account.Open.Add(row)
+        Note(changed, account, row.order_number)
+        Return Result(order, row, If(row.isFilled, "Filled", "Waiting"), row.order_number, 0)
+    End Function
+
+    Private Function Close(order As IOrderClose, changed As Dictionary(Of Integer, List(Of Long))) As XElement
+        Dim account As Account = Nothing
+        Dim position As CBTPosition = Find(order.OpenTransactionNumber, "F", account)
+        If position Is Nothing Then Return Refused(order, "No open position " & order.OpenTransactionNumber)
+        Dim item As Market.Instrument = Prices.Find(position.product)
+        Dim quantity As Long = Math.Min(position.qty, order.Quantity.GetValueOrDefault(CInt(position.qty)))
+        Dim price As Double
+        If position.isOption Then
+            If Not order.RequestedPrice.HasValue Then Return Refused(order, "Closing an option needs its premium as its requested price")
+            price = order.RequestedPrice.Value
+        Else
+            price = MarketPrice(item, Not position.isBuy)
+        End If
+        Dim closing As CBTPosition = Copy(position)
+        closing.order_number = NextOrder()
+        closing.client_order_id = order.ClientOrderID
+        closing.open_close = "C"
+        closing.qty = quantity
+        closing.order_date = Date.UtcNow
+        closing.orderTypeStr = BridgeTraderPositionType.Market.ToString()
+        Fill(account, item, closing, price)
+        closing.pnl_amount = position.PriceChange(position.fill_price, price) * quantity * position.contract_size * closing.open_exchange_rate
+        account.Balance += closing.pnl_amount
+        If quantity = position.qty Then
+            account.Open.Remove(position)
+            account.Closed.Add(position)
+        Else
+            position.qty -= quantity
+        End If
+        account.Closed.Add(closing)
+        Note(changed, account, position.order_number)
+        Return Result(order, closing, "Closed", closing.order_number, position.order_number)
+    End Function
+
+    Private Function Cancel(order As IOrderCancel, changed As Dictionary(Of Integer, List(Of Long))) As XElement
+        Dim account As Account = Nothing
+        Dim waiting As CBTPosition = Find(order.OpenTransactionNumber, "P", account)
+        If waiting Is Nothing Then Return Refused(order, "No waiting order " & order.OpenTransactionNumber)
+        waiting.status = "C"
+        account.Open.Remove(waiting)
+        account.Closed.Add(waiting)
+        Note(changed, account, waiting.order_number)
+        Return Result(order, waiting, "Cancelled", waiting.order_number, 0)
+    End Function
+
+    ''' <summary>Fills the waiting limit orders the new price reaches.</summary>
+    Private Sub FillWaitingOrders(record As FxBPricesInterfaces.PriceRecord)
+        Dim changed As New Dictionary(Of Integer, List(Of Long))
+        SyncLock SyncRoot
+            For Each account As Account In Accounts.Values
+                For Each row As CBTPosition In account.Open.Where(Function(p) p.isPending AndAlso p.product = record.Symbol AndAlso p.orderTypeStr.StartsWith("Limit"))
+                    Dim item As Market.Instrument = Prices.Find(row.product)
+                    Dim price As Double = MarketPrice(item, row.isBuy)
+                    If Reached(row, price) Then
+                        Fill(account, item, row, price)
+                        Note(changed, account, row.order_number)
+                    End If
+                Next
+            Next
+        End SyncLock
+        If changed.Count > 0 Then RaiseEvent OrdersFilled(changed)
+    End Sub
+
+    ''' <summary>A buy limit at or above the price, a sell limit at or below it.</summary>
+    Private Shared Function Reached(row As CBTPosition, price As Double) As Boolean
+        Return row.requested_price.HasValue AndAlso If(row.isBuy, price <= row.requested_price.Value, price >= row.requested_price.Value)
+    End Function
+
+    ''' <summary>What the market pays: the ask to a buyer, the bid to a seller.</summary>
+    Private Shared Function MarketPrice(item As Market.Instrument, buy As Boolean) As Double
+        SyncLock item
+            Return If(buy, item.Ask, item.Bid)
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' Fills a row at price. Its amounts are in the account's currency: the quote currency turned at
+    ''' the fill when the account's currency is the pair's first; an option's premium is paid or
+    ''' received at once.
+    ''' </summary>
+    Private Shared Sub Fill(account As Account, item As Market.Instrument, row As CBTPosition, price As Double)
+        row.status = "F"
+        row.fill_price = price
+        row.open_filled = price
+        SyncLock item
+            row.underlying_spot_price = (item.Bid + item.Ask) / 2
+        End SyncLock
+        row.open_exchange_rate = If(item.Record.CCY2 = account.Currency, 1, If(item.Record.CCY1 = account.Currency, 1 / row.underlying_spot_price, 1))
+        row.close_exchange_rate = row.open_exchange_rate
+        If row.isOption Then
+            row.cost = row.CashPnL(price, row.open_exchange_rate, row.qty)
+            account.Balance += row.cost
+        End If
+    End Sub
+
+    ''' <summary>A row of the user's accounts by its order number and status, and its account.</summary>
+    Private Function Find(orderNumber As String, status As String, ByRef account As Account) As CBTPosition
+        Dim number As Long
+        If Not Long.TryParse(orderNumber, number) Then Return Nothing
+        For Each candidate As Account In Accounts.Values
+            Dim row As CBTPosition = candidate.Open.FirstOrDefault(Function(p) p.order_number = number AndAlso p.status = status)
+            If row IsNot Nothing Then
+                account = candidate
+                Return row
+            End If
+        Next
+        Return Nothing
+    End Function
+
+    Private Function Copy(row As CBTPosition) As CBTPosition
+        Return DirectCast(_rowSerializer.Deserialize(New StringReader(WriteXml(_rowSerializer, row))), CBTPosition)
+    End Function
+
+    Private Function NextOrder() As Long
+        _lastOrder += 1
+        Return _lastOrder
+    End Function
+
+    Private Shared Sub Note(changed As Dictionary(Of Integer, List(Of Long)), account As Account, orderNumber As Long)
+        If Not changed.ContainsKey(account.Number) Then changed(account.Number) = New List(Of Long)
+        changed(account.Number).Add(orderNumber)
+    End Sub
+
+    Private Shared Function Result(order As IOrder, row As CBTPosition, text As String, transaction As Long, openOrder As Long) As XElement
+        Return <orderresult>
+                   <activity_success>1</activity_success>
+                   <activity_success_text><%= text %></activity_success_text>
+                   <processedind><%= CInt(If(row.isCancelled, BridgeTraderProcessIndicator.ProcessOrderCancel, If(row.isClose, BridgeTraderProcessIndicator.ProcessCloseComplete, BridgeTraderProcessIndicator.ProcessCashComplete))) %></processedind>
+                   <transaction_number><%= transaction %></transaction_number>
+                   <open_order_number><%= openOrder %></open_order_number>
+                   <settled_price><%= row.fill_price %></settled_price>
+                   <person_number><%= row.account_number %></person_number>
+                   <currency_symbol><%= row.base_currency %></currency_symbol>
+                   <buyind><%= CInt(If(row.isBuy Xor row.isClose, BridgeTraderBuyIndicator.Buy, BridgeTraderBuyIndicator.Sell)) %></buyind>
+                   <client_order_id><%= order.ClientOrderID %></client_order_id>
+               </orderresult>
+    End Function
+
+    Private Shared Function Refused(order As IOrder, text As String) As XElement
+        Return <orderresult>
+                   <activity_success>0</activity_success>
+                   <activity_success_text><%= text %></activity_success_text>
+                   <client_order_id><%= order.ClientOrderID %></client_order_id>
+               </orderresult>
+    End Function
+
+#End Region
+
+End Class
