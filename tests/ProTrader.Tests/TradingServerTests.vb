@@ -1,0 +1,288 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports BridgeTraderInterfaces
+Imports FxBPrices
+Imports FxBPricesInterfaces
+Imports Xunit
+
+''' <summary>
+''' The client's jobs against the stand-in trading server (stubs/TradingServer), started on free
+''' ports: 002's CBridgeTrader and 001's CPricesRemote as the program joins them. The client reads
+''' the site and the trading link's address from the program's settings, so it runs in an
+''' application domain of its own whose settings point at the server.
+''' </summary>
+Public Class TradingServerTests
+    Implements IClassFixture(Of TradingServerTests.StandIn)
+
+    Private Const Eur As String = "EUR" & CExchangeRate.CExchangeRate_Base & "USD"
+    Private ReadOnly _standIn As StandIn
+
+    Public Sub New(standIn As StandIn)
+        _standIn = standIn
+    End Sub
+
+    Public Class StandIn
+        Implements IDisposable
+
+        Private ReadOnly _server As Process
+        Private ReadOnly _domain As AppDomain
+        Private ReadOnly _settingsFile As String
+
+        Public Sub New()
+            Dim ports As Integer() = FreePorts(3)
+            Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+            Dim arguments As String = String.Format("HttpPort={0} RemotingPort={1} PricingPort={2} DataFile=TradingServer.data.xml", ports(0), ports(1), ports(2))
+            Dim onMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+            Dim start As New ProcessStartInfo(If(onMono, "mono", Path.Combine(folder, "TradingServer.exe")), If(onMono, """" & Path.Combine(folder, "TradingServer.exe") & """ ", "") & arguments) With {.UseShellExecute = False}
+            _server = Process.Start(start)
+            Dim until As Date = Date.UtcNow.AddSeconds(60)
+            Do Until Listening(ports(0)) OrElse _server.HasExited OrElse Date.UtcNow > until
+                Threading.Thread.Sleep(100)
+            Loop
+
+            _settingsFile = Path.Combine(Path.GetTempPath(), "TradingServerTests" & ports(0) & ".config")
+            Dim testSettings As String = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile
+            Dim settings As XDocument = If(File.Exists(testSettings), XDocument.Load(testSettings), New XDocument(<configuration/>))
+            settings.Root.Add(<appSettings>
+                                  <add key="BridgeTraderSiteURL" value=<%= "http://127.0.0.1:" & ports(0) & "/trading/" %>/>
+                                  <add key="BTRemotingHost" value="127.0.0.1"/>
+                                  <add key="BTRemotingPort" value=<%= ports(1) %>/>
+                              </appSettings>)
+            settings.Save(_settingsFile)
+            Dim setup As AppDomainSetup = AppDomain.CurrentDomain.SetupInformation
+            setup.ConfigurationFile = _settingsFile
+            _domain = AppDomain.CreateDomain("client", Nothing, setup)
+        End Sub
+
+        ''' <summary>Ports no one listens on, held together while they are chosen so that they differ.</summary>
+        Private Shared Function FreePorts(count As Integer) As Integer()
+            Dim listeners As TcpListener() = Enumerable.Range(0, count).Select(Function(i) New TcpListener(IPAddress.Loopback, 0)).ToArray()
+            Array.ForEach(listeners, Sub(l) l.Start())
+            FreePorts = listeners.Select(Function(l) DirectCast(l.LocalEndpoint, IPEndPoint).Port).ToArray()
+            Array.ForEach(listeners, Sub(l) l.Stop())
+        End Function
+
+        Private Shared Function Listening(port As Integer) As Boolean
+            Try
+                Using connection As New TcpClient("127.0.0.1", port)
+                    Return True
+                End Using
+            Catch ex As SocketException
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>A new program side, logged in as the data file's user.</summary>
+        Public Function LoggedIn() As Client
+            Dim result As Client = NewClient()
+            Assert.Null(result.Login("trader", "trader1"))
+            Return result
+        End Function
+
+        Public Function NewClient() As Client
+            Return DirectCast(_domain.CreateInstanceAndUnwrap(GetType(Client).Assembly.FullName, GetType(Client).FullName), Client)
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If Not _server.HasExited Then _server.Kill()
+            AppDomain.Unload(_domain)
+            File.Delete(_settingsFile)
+        End Sub
+    End Class
+
+    ''' <summary>The program's side of the link, in the client's application domain.</summary>
+    Public Class Client
+        Inherits MarshalByRefObject
+
+        Private _bt As CBridgeTrader
+
+        Private ReadOnly Property Trader As IBridgeTrader
+            Get
+                Return _bt
+            End Get
+        End Property
+
+        ''' <summary>Logs in as the program does: Nothing, or the error's message.</summary>
+        Public Function Login(user As String, password As String) As String
+            _bt = New CBridgeTrader(New CFXCalendar(True))
+            Try
+                Trader.Login("ProTrader", user, password)
+                Return Nothing
+            Catch ex As Exception
+                Return ex.Message
+            End Try
+        End Function
+
+        Public ReadOnly Property SessionID As String
+            Get
+                Return Trader.SessionID
+            End Get
+        End Property
+
+        Public ReadOnly Property FullName As String
+            Get
+                Return _bt.FullName
+            End Get
+        End Property
+
+        Public Sub Logout()
+            Trader.Logout()
+        End Sub
+
+        Private Shared Sub WaitFor(condition As Func(Of Boolean))
+            Dim until As Date = Date.UtcNow.AddSeconds(30)
+            Do Until condition() OrElse Date.UtcNow > until
+                Threading.Thread.Sleep(50)
+            Loop
+        End Sub
+
+        ''' <summary>The accounts, once the server's list has come, each with its end balance and credit line.</summary>
+        Public Function Accounts() As String()
+            WaitFor(Function() Trader.CustomerList("").Length > 1)
+            Return Trader.CustomerList("").Select(
+                Function(a)
+                    Dim balance = DirectCast(Trader.Accounts.GetAccount(a).Balances()(0), IBTAccountBalanceInfo)
+                    Return a & " " & balance.EndBalance & " " & balance.CreditLine
+                End Function).ToArray()
+        End Function
+
+        ''' <summary>The account's bid and ask of a symbol.</summary>
+        Public Function Prices(account As String, symbol As String) As Double()
+            Trader.ConfigureFxBRemote()
+            Dim current As IPrices = _bt.AccountCompanyPrices(account, symbol).Prices
+            Return {current.PriceData(PriceValueTypes.Bid), current.PriceData(PriceValueTypes.Ask)}
+        End Function
+
+        ''' <summary>The mid price, status and volatility of the account's call on a symbol.</summary>
+        Public Function CallQuote(account As String, symbol As String, expiry As Date, strike As Double) As Object()
+            Dim quote As IOptionQuote = _bt.AccountOptionQuote(account, symbol, expiry, strike, False, OptionStrategies.Vanilla, 0)
+            Return {quote.PriceDataUnrounded(PriceValueTypes.Mid), quote.Status(), DirectCast(quote, COptionQuote).VolatilityUsed(PriceValueTypes.Mid)}
+        End Function
+
+        ''' <summary>Buys a spot lot at market or at a limit: the order's transaction number, or why it was refused.</summary>
+        Public Function Buy(account As String, symbol As String, limit As Double?) As String
+            Dim order As IOrderOpen = New COrderOpenSpot
+            order.Symbol = symbol : order.PersonNumber = account : order.Quantity = 1 : order.BuyIndicator = BridgeTraderBuyIndicator.Buy
+            If limit.HasValue Then
+                order.OrderType = BridgeTraderOrderType.LIMIT : order.TimeInForce = BridgeTraderTimeInForce.GTC : order.RequestedPrice = limit
+            Else
+                order.OrderType = BridgeTraderOrderType.MARKET
+            End If
+            Return Place(order)
+        End Function
+
+        Public Function Close(transaction As String) As String
+            Dim order As IOrderClose = New COrderClose
+            order.OpenTransactionNumber = transaction : order.OrderType = BridgeTraderOrderType.MARKET
+            Return Place(order)
+        End Function
+
+        Public Function Cancel(transaction As String) As String
+            Dim order As IOrderCancel = New COrderCancel
+            order.OpenTransactionNumber = transaction
+            Return Place(order)
+        End Function
+
+        Private Function Place(order As IOrder) As String
+            Trader.PlaceOrder(order)
+            Return If(order.ExecutionResult.Success, order.ExecutionResult.TransactionNumber, order.ExecutionResult.ActivitySuccessText)
+        End Function
+
+        Private Shared Function Row(position As IBTPosition) As String
+            Return position.OrderNumber & If(position.isFilled, " filled", If(position.isCancelled, " cancelled", " waiting")) & If(position.isClose, " close", "")
+        End Function
+
+        ''' <summary>The account's open rows, read anew from the site.</summary>
+        Public Function OpenRows(account As String) As String()
+            Dim rows As IBTAccount = Trader.Accounts.GetAccount(account)
+            rows.Reload()
+            Return rows.OpenPositions().Cast(Of IBTPosition)().Select(AddressOf Row).ToArray()
+        End Function
+
+        Public Function ClosedRows(account As String) As String()
+            Return Trader.Accounts.GetAccount(account).ClosedCancelledPositions(Date.UtcNow.Date, 50).Cast(Of IBTPosition)().Select(AddressOf Row).ToArray()
+        End Function
+
+        ''' <summary>The name of the site's first report, and what running it for the account returns.</summary>
+        Public Function Report(account As String) As String()
+            Dim name As String = Trader.ReportCategories.Item(1).Reports.Item(1).Name
+            Trader.TimeoutReports = 30000
+            Return {name, Trader.RemotingClient.RunReport(name, account, Date.UtcNow.ToString("yyyyMMdd"), "", BridgeTraderReportFormats.HTML)}
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub The_data_files_user_logs_in_and_a_wrong_password_is_refused()
+        Dim refused As Client = _standIn.NewClient()
+        Assert.Equal("Login failed", refused.Login("trader", "wrong"))
+        Assert.Equal("", refused.SessionID)
+
+        Dim client As Client = _standIn.LoggedIn()
+        Assert.True(client.SessionID.Length > 5)
+        Assert.Equal("Test Trader", client.FullName)
+        client.Logout()
+    End Sub
+
+    <Fact>
+    Public Sub Accounts_arrive_with_their_balances()
+        Dim client As Client = _standIn.LoggedIn()
+        Dim accounts As String() = client.Accounts()
+        Assert.Equal(2, accounts.Length)
+        Assert.Equal("1001 100000 50000", accounts(0))
+        Assert.StartsWith("1002 ", accounts(1))
+        client.Logout()
+    End Sub
+
+    ''' <summary>The server's settings give the option its volatility (8% at 91 days).</summary>
+    <Fact>
+    Public Sub A_symbols_prices_come_back_and_an_option_on_it_is_priced()
+        Dim client As Client = _standIn.LoggedIn()
+        Dim prices As Double() = client.Prices("1001", Eur)
+        Assert.InRange(prices(0), 1, 1.2)
+        Assert.True(prices(1) > prices(0))
+
+        Dim quote As Object() = client.CallQuote("1001", Eur, Date.UtcNow.Date.AddDays(91), prices(0))
+        Assert.Equal(PriceDataStatus.Valid, quote(1))
+        Assert.Equal(0.08, CDbl(quote(2)), 2)
+        Assert.InRange(CDbl(quote(0)), 0.01, 0.03)
+        client.Logout()
+    End Sub
+
+    <Fact>
+    Public Sub A_market_order_fills_into_an_open_position_and_closing_it_moves_it_to_the_closed_ones()
+        Dim client As Client = _standIn.LoggedIn()
+        Dim order As String = client.Buy("1002", Eur, Nothing)
+        Assert.Contains(order & " filled", client.OpenRows("1002"))
+
+        Dim closing As String = client.Close(order)
+        Assert.DoesNotContain(client.OpenRows("1002"), Function(r) r.StartsWith(order & " "))
+        Assert.Contains(order & " filled", client.ClosedRows("1002"))
+        Assert.Contains(closing & " filled close", client.ClosedRows("1002"))
+        Assert.Equal("No open position " & order, client.Close(order))
+        client.Logout()
+    End Sub
+
+    <Fact>
+    Public Sub A_pending_order_is_cancelled()
+        Dim client As Client = _standIn.LoggedIn()
+        Dim order As String = client.Buy("1001", Eur, 0.5)
+        Assert.Contains(order & " waiting", client.OpenRows("1001"))
+
+        Assert.Equal(order, client.Cancel(order))
+        Assert.DoesNotContain(client.OpenRows("1001"), Function(r) r.StartsWith(order & " "))
+        Assert.Contains(order & " cancelled", client.ClosedRows("1001"))
+        client.Logout()
+    End Sub
+
+    <Fact>
+    Public Sub A_report_runs_and_returns_its_html()
+        Dim client As Client = _standIn.LoggedIn()
+        Dim report As String() = client.Report("1001")
+        Assert.Equal("Account statement", report(0))
+        Assert.StartsWith("<html>", report(1))
+        Assert.Contains("Account 1001", report(1))
+        client.Logout()
+    End Sub
+
+End Class
