@@ -9,8 +9,9 @@ Imports BridgeTraderInterfaces
 ''' does. The user, accounts and symbols come from its data file; sessions start at a login with
 ''' the user's name and password. Orders the client sends are carried out here on the accounts'
 ''' positions: a market order, or a limit order the market has reached, fills at the market; other
-''' limit and stop orders wait, and fill when the market reaches them; a close fills against an
-''' open position, a cancel ends a waiting order. The replies and messages are written in the
+''' limit and stop orders wait, and fill when the market reaches them (OCO orders only wait); an
+''' option fills at its requested premium; a close fills against an open position, a cancel ends a
+''' waiting order. The replies and messages are written in the
 ''' shapes the client reads: 002's own row class (CBTPosition) for positions, root/orderresult for
 ''' order results, the placeholder names of [Module] (000) where the client reads hidden names.
 ''' </summary>
@@ -370,12 +371,12 @@ Public Class Trading
         Return Result(order, waiting, "Cancelled", waiting.order_number, 0)
     End Function
 
-    ''' <summary>Fills the waiting limit orders the new price reaches.</summary>
+    ''' <summary>Fills the waiting limit and stop orders the new price reaches.</summary>
     Private Sub FillWaitingOrders(record As FxBPricesInterfaces.PriceRecord)
         Dim changed As New Dictionary(Of Integer, List(Of Long))
         SyncLock SyncRoot
             For Each account As Account In Accounts.Values
-                For Each row As CBTPosition In account.Open.Where(Function(p) p.isPending AndAlso p.product = record.Symbol AndAlso p.orderTypeStr.StartsWith("Limit"))
+                For Each row As CBTPosition In account.Open.Where(Function(p) p.isPending AndAlso p.product = record.Symbol AndAlso (p.orderTypeStr.StartsWith("Limit") OrElse p.orderTypeStr.StartsWith("Stop")))
                     Dim item As Market.Instrument = Prices.Find(row.product)
                     Dim price As Double = MarketPrice(item, row.isBuy)
                     If Reached(row, price) Then
@@ -388,9 +389,10 @@ Public Class Trading
         If changed.Count > 0 Then RaiseEvent OrdersFilled(changed)
     End Sub
 
-    ''' <summary>A buy limit at or above the price, a sell limit at or below it.</summary>
+    ''' <summary>A buy limit at or above the price, a sell limit at or below it; a stop the other way round.</summary>
     Private Shared Function Reached(row As CBTPosition, price As Double) As Boolean
-        Return row.requested_price.HasValue AndAlso If(row.isBuy, price <= row.requested_price.Value, price >= row.requested_price.Value)
+        If Not row.requested_price.HasValue Then Return False
+        Return If(row.isBuy Xor row.orderTypeStr.StartsWith("Stop"), price <= row.requested_price.Value, price >= row.requested_price.Value)
     End Function
 
     ''' <summary>What the market pays: the ask to a buyer, the bid to a seller.</summary>
