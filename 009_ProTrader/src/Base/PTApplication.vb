@@ -1,6 +1,8 @@
 Imports System.Globalization
 Imports BridgeTrader.BridgeTraderLink
 Imports BridgeTraderInterfaces
+Imports EvtaTro.Tools.Common.Data
+Imports EvtaTro.Tools.Common.Services.EvtaTroTrader
 Imports FxBPrices
 Imports FxBPricesInterfaces
 
@@ -256,16 +258,17 @@ Namespace Base
             Return bridgeTrader.ServerDateTime()
         End Function
 
-        Private mTraderService As ServerTimeService
+        Private mTraderService As TraderService
 
         ''' <summary>The trading server as the FX tools see it.</summary>
-        Public Function GetFxBTraderService() As EvtaTro.Tools.Common.Services.EvtaTroTrader.IEvtaTroTraderService
-            If mTraderService Is Nothing Then mTraderService = New ServerTimeService(Me)
+        Public Function GetFxBTraderService() As IEvtaTroTraderService
+            If mTraderService Is Nothing Then mTraderService = New TraderService(Me)
             Return mTraderService
         End Function
 
-        Private Class ServerTimeService
-            Implements EvtaTro.Tools.Common.Services.EvtaTroTrader.IEvtaTroTraderService
+        ''' <summary>The FX tools' view of the application: clock, accounts, symbols and prices.</summary>
+        Private Class TraderService
+            Implements IEvtaTroTraderService
 
             Private ReadOnly mApplication As PTApplication
 
@@ -273,16 +276,46 @@ Namespace Base
                 mApplication = application
             End Sub
 
-            ''' <summary>Raised by the program when orders from a tool were executed.</summary>
-            Public Event Execute As EventHandler Implements EvtaTro.Tools.Common.Services.EvtaTroTrader.IEvtaTroTraderService.Execute
+            ''' <summary>Raised with the program's orders made from a tool's orders.</summary>
+            Public Event Execute As EventHandler Implements IEvtaTroTraderService.Execute
 
-            Public Function GetServerTime() As Date Implements EvtaTro.Tools.Common.Services.EvtaTroTrader.IEvtaTroTraderService.GetServerTime
+            Public Function GetServerTime() As Date Implements IEvtaTroTraderService.GetServerTime
                 Return mApplication.GetServerTime()
             End Function
 
-            Public Function GetServerToday() As Date Implements EvtaTro.Tools.Common.Services.EvtaTroTrader.IEvtaTroTraderService.GetServerToday
+            Public Function GetServerToday() As Date Implements IEvtaTroTraderService.GetServerToday
                 Return mApplication.GetServerTime().Date
             End Function
+
+            Public Function GetAccounts() As IEnumerable(Of accountInfoStruct) Implements IEvtaTroTraderService.GetAccounts
+                Return mApplication.CurrentAccountList.Values
+            End Function
+
+            Public Function GetAccount(ByVal personNumber As String) As IBTAccount Implements IEvtaTroTraderService.GetAccount
+                Return mApplication.bridgeTrader.Accounts.GetAccount(personNumber)
+            End Function
+
+            Public Function GetSymbols() As IEnumerable(Of String) Implements IEvtaTroTraderService.GetSymbols
+                Return mApplication.mSymbols.ToArray()
+            End Function
+
+            Public Function GetCurrentPrice(ByVal symbol As String) As ICompanyPrices Implements IEvtaTroTraderService.GetCurrentPrice
+                Return mApplication.GetCurrentPrice(symbol)
+            End Function
+
+            Public Function GetContractSize(ByVal personNumber As String, ByVal symbol As String) As Long Implements IEvtaTroTraderService.GetContractSize
+                Return mApplication.GetContractSize(personNumber, symbol)
+            End Function
+
+            ''' <summary>The margin of orders not placed yet: the program holds no calculator for them so far.</summary>
+            Public Sub CalculateMargin(ByVal personNumber As String, ByVal sellOrders As Order(), ByVal buyOrders As Order(), ByRef bidBalanceInfo As IBTAccountBalanceInfo, ByRef askBalanceInfo As IBTAccountBalanceInfo) Implements IEvtaTroTraderService.CalculateMargin
+                Throw New NotSupportedException("The margin of orders not placed yet is not calculated")
+            End Sub
+
+            ''' <summary>The program's orders are built by PTOrder, which the program does not hold so far.</summary>
+            Public Sub ExecuteOrders(ByVal orders As Order()) Implements IEvtaTroTraderService.ExecuteOrders
+                Throw New NotSupportedException("Orders from the tools are not placed")
+            End Sub
         End Class
 
         Public Sub RecordTiming(ByVal screenName As String, ByVal category As String, ByVal variable As String, ByVal label As String, ByVal dateStart As Date, ByVal dateEnd As Date)
