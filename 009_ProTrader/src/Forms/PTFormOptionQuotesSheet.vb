@@ -690,7 +690,7 @@ Public Class PTFormOptionQuotesSheet
     End Sub
 
     Private Shared Sub LogPricingError(ByVal opt As IOptionQuote, ByVal priceType As PriceValueTypes, ByVal prefix As String)
-        Dim ex = CType(opt, Global.FxBPrices.COptionQuote).PriceException(priceType)
+        Dim ex = CType(opt, FxBPrices.COptionQuote).PriceException(priceType)
         If Not ex Is Nothing Then
             Models.Application.ApplicationModel.Logger.WriteToLog($"[{prefix}] Error retrieving {priceType.ToString().ToLower()} data for {opt.SymbolLongName} {opt.StrikePrice} {opt.ExpirationDate} {opt.OptionType.ToString().ToLower()} option: {ex.Message}", Global.EvtaTro.ProTrader.Model.Interfaces.LoggerConstants.LogLevel.Error)
         End If

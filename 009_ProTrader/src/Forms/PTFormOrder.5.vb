@@ -547,8 +547,8 @@ SuppressLabelStatusEmpty:
                 ' When prices are shown in volatility, bid and ask are replaced by the trader
                 ' volatility of the first depth entry on each side.
                 If Main.Main.ptApplication.PriceInVol Then
-                    ask = CType(CType(oq, Global.FxBPrices.COptionQuote).OptionDepth(PriceValueTypes.Offer), List(Of Global.FxBPrices.COptionQuote.accountOptionDataCache))(0).volatility.Trader
-                    bid = CType(CType(oq, Global.FxBPrices.COptionQuote).OptionDepth(PriceValueTypes.BID), List(Of Global.FxBPrices.COptionQuote.accountOptionDataCache))(0).volatility.Trader
+                    ask = CType(CType(oq, FxBPrices.COptionQuote).OptionDepth(PriceValueTypes.Offer), List(Of FxBPrices.COptionQuote.accountOptionDataCache))(0).volatility.Trader
+                    bid = CType(CType(oq, FxBPrices.COptionQuote).OptionDepth(PriceValueTypes.BID), List(Of FxBPrices.COptionQuote.accountOptionDataCache))(0).volatility.Trader
                 End If
                 BuySellButtonEnabled()
             Catch ex As Exception

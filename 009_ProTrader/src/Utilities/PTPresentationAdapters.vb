@@ -1123,7 +1123,7 @@ Module PTPresentationAdapters
          Dim decimalPlaces As Integer = item.DecimalPlaces
          ' The cast throws an InvalidCastException for any ISymbol that is not an
          ' FxBPrices.CSymbol.
-         Dim pipSize As Double = CType(item, Global.FxBPrices.CSymbol).GetPipSize(True)
+         Dim pipSize As Double = CType(item, FxBPrices.CSymbol).GetPipSize(True)
          Dim instrType As InstrumentType = ToInstrumentType(item.AssetType)
 
          Dim result As Instrument = Nothing
