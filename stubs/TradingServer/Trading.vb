@@ -8,7 +8,8 @@ Imports BridgeTraderInterfaces
 ''' Stand-in trading server (stubs/TradingServer), not the product's server: what it keeps and
 ''' does. The user, accounts and symbols come from its data file; sessions start at a login with
 ''' the user's name and password. Orders the client sends are carried out here on the accounts'
-''' positions: a market order, or a limit order the market has reached, fills at the market; other
+''' positions (a quantity above the user's largest order is refused with the code ConfigBadValue):
+''' a market order, or a limit order the market has reached, fills at the market; other
 ''' limit and stop orders wait, and fill when the market reaches them (OCO orders only wait); an
 ''' option fills at its requested premium; a close fills against an open position, a cancel ends a
 ''' waiting order. The replies and messages are written in the
@@ -32,6 +33,8 @@ Public Class Trading
     End Class
 
     Public Const PricesUri As String = "FxBPrices"
+    ''' <summary>The result code of an order with a value the settings refuse (the client's gkOrderConfigBadValue).</summary>
+    Public Const ConfigBadValue As Integer = 3
 
     Public ReadOnly Prices As Market
     Public ReadOnly Accounts As New SortedDictionary(Of Integer, Account)
@@ -303,7 +306,8 @@ Public Class Trading
         If Not Integer.TryParse(order.PersonNumber, Nothing) OrElse Not Accounts.TryGetValue(CInt(order.PersonNumber), account) Then Return Refused(order, "No account " & order.PersonNumber)
         Dim item As Market.Instrument = Prices.Find(order.Symbol)
         If item Is Nothing Then Return Refused(order, "No symbol " & order.Symbol)
-        If order.Quantity <= 0 Then Return Refused(order, "No quantity")
+        Dim most As Integer = CInt(_user.<site>.<maxorderquantity>.Value)
+        If order.Quantity <= 0 OrElse order.Quantity > most Then Return Refused(order, "The quantity is not from 1 to " & most, ConfigBadValue)
         Dim row As New CBTPosition With {.account_number = CStr(account.Number), .product = item.Record.Symbol, .base_currency = account.Currency,
             .order_number = NextOrder(), .client_order_id = order.ClientOrderID, .buy_sell = If(order.BuyIndicator = BridgeTraderBuyIndicator.Sell, "S", "B"),
             .open_close = "O", .status = "P", .qty = order.Quantity, .contract_size = If(order.ContractSizeOverride, item.ContractSize),
@@ -465,9 +469,9 @@ Public Class Trading
                </orderresult>
     End Function
 
-    Private Shared Function Refused(order As IOrder, text As String) As XElement
+    Private Shared Function Refused(order As IOrder, text As String, Optional code As Integer = 0) As XElement
         Return <orderresult>
-                   <activity_success>0</activity_success>
+                   <activity_success><%= code %></activity_success>
                    <activity_success_text><%= text %></activity_success_text>
                    <client_order_id><%= order.ClientOrderID %></client_order_id>
                </orderresult>
