@@ -67,6 +67,41 @@ Public Class PTOrderQuotesReportsTests
             Dim strings As New ProTrader.Strings.PTStrings(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Settings"), "en")
             Return {code, PTOrder.ResultToString(CType(code, PTOrder.PTActivitySuccessEnum), strings)}
         End Function
+
+        ''' <summary>
+        ''' The call and put of the first tenor at the at-the-money strike, from PTOptionQuoteRow
+        ''' (ask, bid) beside COptionQuote at the tenor's expiry, taken between two equal readings
+        ''' of the row so that no price moved; then whether a strike far off is refused.
+        ''' </summary>
+        Public Function QuotesAtTheMoney() As Double()
+            Dim cp As ICompanyPrices = _app.GetCurrentPrice(Eur)
+            Dim tenor As String = _app.ExpiryList(Eur)(0).valueObject.tenor
+            Dim row As New PTOptionQuoteRow(_app)
+            row.Initialize(tenor, cp, _app.GetServerTime())
+            Dim expiry As Date = cp.Settings.PricesSettings(tenor, _app.GetServerTime()).ExpirationDate
+            Dim strike As Double = Math.Round(cp.Prices.PriceData(PriceValueTypes.Bid) / 0.005) * 0.005
+            For attempt As Integer = 1 To 5
+                Dim before As Double() = RowValues(row, strike)
+                Dim direct As New List(Of Double)
+                For Each type As fxbOptionType In {fxbOptionType.Call_, fxbOptionType.Put}
+                    Dim q As IOptionQuote = New COptionQuote(cp, Nothing) With {.OptionType = type, .StrikePrice = strike, .ExpirationDate = expiry}
+                    direct.Add(q.PriceData(PriceValueTypes.Ask))
+                    direct.Add(q.PriceData(PriceValueTypes.Bid))
+                Next
+                If before.SequenceEqual(RowValues(row, strike)) Then
+                    Dim ask, bid As Double
+                    Return before.Concat(direct).Concat({row.strikeIncrement, If(row.GetOptionValues(strike + 100 * 0.005, ask, bid, fxbOptionType.Call_), 1, 0)}).ToArray()
+                End If
+            Next
+            Throw New InvalidOperationException("The price moved at every reading")
+        End Function
+
+        Private Shared Function RowValues(row As PTOptionQuoteRow, strike As Double) As Double()
+            Dim callAsk, callBid, putAsk, putBid As Double
+            Assert.True(row.GetOptionValues(strike, callAsk, callBid, fxbOptionType.Call_))
+            Assert.True(row.GetOptionValues(strike, putAsk, putBid, fxbOptionType.Put))
+            Return {callAsk, callBid, putAsk, putBid}
+        End Function
     End Class
 
     <Fact>
@@ -82,6 +117,18 @@ Public Class PTOrderQuotesReportsTests
         Dim result As Object() = _program.BuyRefused(101)
         Assert.Equal(CInt(PTOrder.PTActivitySuccessEnum.gkOrderConfigBadValue), result(0))
         Assert.Equal("A value of the order is outside what the trading settings allow.", result(1))
+    End Sub
+
+    <Fact>
+    Public Sub The_option_quote_row_gives_the_call_and_put_of_a_strike_as_COptionQuote_does()
+        Dim values As Double() = _program.QuotesAtTheMoney()
+        For i As Integer = 0 To 3
+            Assert.True(values(i) > 0)
+            Assert.Equal(values(i + 4), values(i))
+        Next
+        Assert.True(values(0) > values(1) AndAlso values(2) > values(3))
+        Assert.Equal(0.005, values(8))
+        Assert.Equal(0, values(9))
     End Sub
 
 End Class

@@ -23,6 +23,7 @@ Namespace Main
             workspace = ProTrader.workspace.PTWorkspace.Load(config.userWorkspaceFile, config.defaultStylesFile)
             ptApplication = New Base.PTApplication
             If Not LogIn(If(args.Length > 0, args(0), Nothing), If(args.Length > 1, args(1), Nothing)) Then Return
+            ptApplication.priceAlertMger.Update(workspace.priceAlerts.items)
             Try
                 mainForm = New Forms.PTFormMain
                 Application.Run(mainForm)
