@@ -104,6 +104,8 @@ Public Class Site
                 Dim from As Date = Date.MinValue
                 If values.ContainsKey("from") Then from = Date.ParseExact(values("from"), "yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
                 Return _trading.Positions(values("account"), values.ContainsKey("closed"), from, If(values.ContainsKey("limit"), CInt(values("limit")), Integer.MaxValue))
+            Case "updateroute"
+                Return _trading.UpdateRoute(values("lpid"), values("enabled"))
             Case modBridgeTraderHelper.RespondReportInfoCommand
                 Return _trading.ReportHtml(values("requestName"), If(values.ContainsKey("PersonNbr"), values("PersonNbr"), ""))
         End Select

@@ -250,7 +250,17 @@ Public Class Trading
         Return New XElement("lps", _data.<lp>.Select(Function(lp) New XElement("lp",
             New XElement(PXlcZ("570F764B7B687601"), lp.@id), New XElement(YNlcZ("365D1C103B06"), lp.@name), New XElement(ZvlcZ("0427132F"), 1),
             New XElement(PXlcZ("4225433C7819"), 1), New XElement(qjlcZ("B3EFDB13AFE3"), 0), New XElement(PXlcZ("0F7C7950"), 0),
-            New XElement(qjlcZ("49184F542043"), 0)))).ToString()
+            New XElement(qjlcZ("49184F542043"), If(lp.@dealerenabled, "0"))))).ToString()
+    End Function
+
+    ''' <summary>Turns the dealer's use of a provider's route on or off; the providers' list as it then stands.</summary>
+    Public Function UpdateRoute(lpId As String, enabled As String) As String
+        SyncLock SyncRoot
+            Dim lp As XElement = _data.<lp>.FirstOrDefault(Function(e) e.@id = lpId)
+            If lp Is Nothing Then Return ErrorPage("No liquidity provider " & lpId)
+            lp.@dealerenabled = If(enabled = "1", "1", "0")
+            Return LiquidityProvidersXml()
+        End SyncLock
     End Function
 
     ''' <summary>What each account adds to the spot and option prices of each symbol.</summary>
