@@ -81,7 +81,12 @@ Public Class TradingServerTests
         End Function
 
         Public Function NewClient() As Client
-            Return DirectCast(_domain.CreateInstanceAndUnwrap(GetType(Client).Assembly.FullName, GetType(Client).FullName), Client)
+            Return InClientDomain(Of Client)()
+        End Function
+
+        ''' <summary>A new object of the type in the client's application domain.</summary>
+        Public Function InClientDomain(Of T As MarshalByRefObject)() As T
+            Return DirectCast(_domain.CreateInstanceAndUnwrap(GetType(T).Assembly.FullName, GetType(T).FullName), T)
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose

@@ -402,7 +402,10 @@ Namespace Base
             End SyncLock
         End Sub
 
-        ''' <summary>A new price of a symbol the program follows: its company prices are announced, throttled.</summary>
+        ''' <summary>
+        ''' A new price of a symbol the program follows: its company prices are announced, throttled,
+        ''' as traffic of the program.
+        ''' </summary>
         Private Sub Prices_PriceUpdated(ByVal symbol As String) Handles mPrices.PriceUpdated
             If Not running OrElse Not mSymbols.Contains(symbol) Then Return
             Dim now As Date = Date.UtcNow
@@ -411,8 +414,13 @@ Namespace Base
                 If Not mUnthrottled.Contains(symbol) AndAlso mLastAnnounced.TryGetValue(symbol, last) AndAlso now - last < DefaultThrottle Then Return
                 mLastAnnounced(symbol) = now
             End SyncLock
-            Dim companyPrice As ICompanyPrices = GetCurrentPrice(symbol)
-            RaiseEvent OnApplicationUpdatePrice(companyPrice)
+            PTInternet.RaiseOnBeforeGetURL()
+            Try
+                Dim companyPrice As ICompanyPrices = GetCurrentPrice(symbol)
+                RaiseEvent OnApplicationUpdatePrice(companyPrice)
+            Finally
+                PTInternet.RaiseOnAfterGetURL()
+            End Try
         End Sub
 
         Private Sub RemotingClient_ConfigurationEvent() Handles mRemotingClient.ConfigurationEvent

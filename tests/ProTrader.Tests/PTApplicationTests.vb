@@ -1,0 +1,135 @@
+Imports BridgeTraderInterfaces
+Imports FxBPricesInterfaces
+Imports ProTrader.Base
+Imports Xunit
+
+''' <summary>
+''' The program's facade against the stand-in trading server, started on free ports: the log-in,
+''' the accounts, the company prices and their option expiries as the program's screens get them.
+''' </summary>
+Public Class PTApplicationTests
+    Implements IClassFixture(Of TradingServerTests.StandIn)
+
+    Private ReadOnly _standIn As TradingServerTests.StandIn
+
+    Public Sub New(standIn As TradingServerTests.StandIn)
+        _standIn = standIn
+    End Sub
+
+    ''' <summary>The program's PTApplication, in the client's application domain.</summary>
+    Public Class Program
+        Inherits MarshalByRefObject
+
+        Private ReadOnly _application As New PTApplication
+        Private ReadOnly _updated As New List(Of ICompanyPrices)
+
+        Public Sub New()
+            AddHandler _application.OnApplicationUpdatePrice, AddressOf Application_OnApplicationUpdatePrice
+        End Sub
+
+        Private Sub Application_OnApplicationUpdatePrice(ByRef companyPrice As ICompanyPrices)
+            SyncLock _updated
+                _updated.Add(companyPrice)
+            End SyncLock
+        End Sub
+
+        ''' <summary>Nothing, or the refusal's message with whether the application still counts as running.</summary>
+        Public Function Login(user As String, password As String) As String
+            Try
+                _application.Login(user, password)
+                Return Nothing
+            Catch ex As Exception
+                Return ex.Message & If(_application.running OrElse _application.bridgeTrader IsNot Nothing, " (running)", "")
+            End Try
+        End Function
+
+        Public Sub Logoff()
+            _application.Logoff()
+        End Sub
+
+        ''' <summary>The user's id and permissions, and the person numbers of the accounts once the server's list has come.</summary>
+        Public Function UserAndAccounts() As String()
+            Dim user As PTUser = PTUser.currentUser
+            WaitFor(Function() _application.CurrentAccountList.Count > 0)
+            Return {user.ID & " cash " & user.AllowCashTrading & " options " & user.AllowOptionTrading & " dealer " & user.isDealer,
+                    String.Join(",", _application.CurrentAccountList.Keys.OrderBy(Function(k) k))}
+        End Function
+
+        ''' <summary>
+        ''' The bid of the first symbol's company prices before, the bid of the same prices once an
+        ''' update of them was announced, and whether the announced prices were those prices.
+        ''' </summary>
+        Public Function PriceMove() As Object()
+            Dim prices As ICompanyPrices = _application.GetCurrentPrice(_application.companySymbols(0).value)
+            Dim before As Double = prices.Prices.PriceData(PriceValueTypes.Bid)
+            WaitFor(Function() Announced(prices) AndAlso prices.Prices.PriceData(PriceValueTypes.Bid) <> before)
+            Return {before, prices.Prices.PriceData(PriceValueTypes.Bid), Announced(prices)}
+        End Function
+
+        Private Function Announced(prices As ICompanyPrices) As Boolean
+            SyncLock _updated
+                Return _updated.Contains(prices)
+            End SyncLock
+        End Function
+
+        ''' <summary>
+        ''' The first symbol's expiry tenors, and the first tenor's at-the-money call of the user's
+        ''' account: its expiry is the tenor's, its status and its ask premium.
+        ''' </summary>
+        Public Function FirstExpiryCall() As Object()
+            Dim symbol As String = _application.companySymbols(0).value
+            Dim expiries = _application.ExpiryList(symbol)
+            Dim first As Models.Application.ExpiryDisplay = expiries(0).valueObject
+            Dim spot As Double = _application.GetCurrentPrice(symbol).Prices.PriceData(PriceValueTypes.Bid)
+            Dim quote As IOptionQuote = _application.bridgeTrader.AccountOptionQuote(_application.bridgeTrader.UserID, symbol, first.expiryDate, spot, False, OptionStrategies.Vanilla, 0)
+            Return {String.Join(",", expiries.Select(Function(e) e.valueObject.tenor)), quote.ExpirationDate = first.expiryDate, quote.Status(), quote.PriceData(PriceValueTypes.Ask)}
+        End Function
+
+        Private Shared Sub WaitFor(condition As Func(Of Boolean))
+            Dim until As Date = Date.UtcNow.AddSeconds(30)
+            Do Until condition() OrElse Date.UtcNow > until
+                Threading.Thread.Sleep(50)
+            Loop
+        End Sub
+    End Class
+
+    Private Function LoggedIn() As Program
+        Dim program As Program = _standIn.InClientDomain(Of Program)()
+        Assert.Null(program.Login("trader", "trader1"))
+        Return program
+    End Function
+
+    <Fact>
+    Public Sub LogsInAsTheUserWithTheServersPermissionsAndListsTheAccounts()
+        Dim program As Program = LoggedIn()
+        Assert.Equal({"100 cash True options True dealer False", "1001,1002"}, program.UserAndAccounts())
+        program.Logoff()
+    End Sub
+
+    <Fact>
+    Public Sub AWrongPasswordIsRefusedWithTheServersMessageAndLeavesTheApplicationLoggedOff()
+        Assert.Equal("Login failed", _standIn.InClientDomain(Of Program)().Login("trader", "wrong"))
+    End Sub
+
+    <Fact>
+    Public Sub TheCompanyPricesOfTheAccountUpdateWhenTheServersPricesMove()
+        Dim program As Program = LoggedIn()
+        Dim move As Object() = program.PriceMove()
+        Assert.NotEqual(move(0), move(1))
+        Assert.True(CBool(move(2)))
+        program.Logoff()
+    End Sub
+
+    ''' <summary>The server's settings for the first symbol expire in 30, 91, 182 and 365 days.</summary>
+    <Fact>
+    Public Sub TheExpiriesComeFromTheServersSettingsAndAnOptionForTheFirstIsPriced()
+        Dim program As Program = LoggedIn()
+        Dim result As Object() = program.FirstExpiryCall()
+        Assert.Equal("30D,91D,182D,365D", result(0))
+        Assert.True(CBool(result(1)))
+        Assert.Equal(PriceDataStatus.Valid, result(2))
+        Assert.InRange(CDbl(result(3)), 0.001, 0.05)
+        program.Logoff()
+    End Sub
+
+End Class
