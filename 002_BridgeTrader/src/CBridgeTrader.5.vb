@@ -197,7 +197,15 @@ Partial Public Class CBridgeTrader
         ' Send request to server
         objResult = New CQuoteRequest()
         objResult.Request = myHttpWebRequest
-        myHttpWebRequest.BeginGetResponse(AddressOf btl.GetResponseCallback, objResult)
+        ' The reply is awaited on this thread below, so it must not be handed to this thread's
+        ' synchronization context (a window's, under Mono), which would wait for this thread.
+        Dim context As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+        Try
+            myHttpWebRequest.BeginGetResponse(AddressOf btl.GetResponseCallback, objResult)
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+        End Try
 
         ' Wait for processing
         dateStart = Now

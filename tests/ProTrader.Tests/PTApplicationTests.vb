@@ -107,8 +107,11 @@ Public Class PTApplicationTests
     End Sub
 
     <Fact>
-    Public Sub AWrongPasswordIsRefusedWithTheServersMessageAndLeavesTheApplicationLoggedOff()
-        Assert.Equal("Login failed", _standIn.InClientDomain(Of Program)().Login("trader", "wrong"))
+    Public Sub AWrongPasswordIsRefusedWithTheServersMessageAndTheNextLogInSucceeds()
+        Dim program As Program = _standIn.InClientDomain(Of Program)()
+        Assert.Equal("Login failed", program.Login("trader", "wrong"))
+        Assert.Null(program.Login("trader", "trader1"))
+        program.Logoff()
     End Sub
 
     <Fact>
