@@ -84,8 +84,8 @@ Public Class TradingServerTests
             Return InClientDomain(Of Client)()
         End Function
 
-        ''' <summary>A new object of the tests in the client's application domain.</summary>
-        Public Function InClientDomain(Of T)() As T
+        ''' <summary>A new object of the type in the client's application domain.</summary>
+        Public Function InClientDomain(Of T As MarshalByRefObject)() As T
             Return DirectCast(_domain.CreateInstanceAndUnwrap(GetType(T).Assembly.FullName, GetType(T).FullName), T)
         End Function
 
