@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 
 namespace Models
@@ -142,18 +143,35 @@ namespace Models
     }
 
     /// <summary>
-    /// Option on an underlying; it is quoted under the underlying's symbol.
+    /// An option expiry: its tenor (as the price settings name it) and its expiry date.
     /// </summary>
-    public class Option<U> : Instrument
+    public interface IOption
+    {
+        string TenorValue { get; }
+
+        DateTime ExpiryDate { get; }
+    }
+
+    /// <summary>
+    /// Option on an underlying at one tenor; it is quoted under the underlying's symbol and
+    /// described by the expiry's title.
+    /// </summary>
+    public class Option<U> : Instrument, IOption
         where U : Underlying
     {
         private readonly U underlying;
 
-        public Option(U underlying)
-            : base(underlying.ID, underlying.Description)
+        public Option(U underlying, string tenor, string description, DateTime expiryDate)
+            : base(underlying.ID, description)
         {
             this.underlying = underlying;
+            this.TenorValue = tenor;
+            this.ExpiryDate = expiryDate;
         }
+
+        public string TenorValue { get; private set; }
+
+        public DateTime ExpiryDate { get; private set; }
 
         public override InstrumentType InstrumentType
         {
@@ -163,6 +181,36 @@ namespace Models
         public override T accept<T>(InstrumentVisitor<T> visitor)
         {
             return visitor.visit(this);
+        }
+    }
+
+    /// <summary>
+    /// Builds the option of one expiry (tenor, title and date) on an underlying.
+    /// </summary>
+    public class OptionBuilder
+    {
+        private readonly string tenor;
+
+        private readonly string description;
+
+        private readonly DateTime expiryDate;
+
+        private OptionBuilder(string tenor, string description, DateTime expiryDate)
+        {
+            this.tenor = tenor;
+            this.description = description;
+            this.expiryDate = expiryDate;
+        }
+
+        public static OptionBuilder ToBuilder(string tenor, string description, DateTime expiryDate)
+        {
+            return new OptionBuilder(tenor, description, expiryDate);
+        }
+
+        public Option<U> Build<U>(U underlying)
+            where U : Underlying
+        {
+            return new Option<U>(underlying, this.tenor, this.description, this.expiryDate);
         }
     }
 }

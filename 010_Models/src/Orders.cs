@@ -20,6 +20,21 @@ namespace Models
         /// True when the ticket is to open even where the order mode would send the order at once.
         /// </summary>
         bool ForceShowTicket { get; }
+
+        /// <summary>
+        /// The account the order is placed for.
+        /// </summary>
+        string Account { get; }
+    }
+
+    /// <summary>
+    /// An order on an option: its call or put side and its strike.
+    /// </summary>
+    public interface IDerivativeOrder : IPTOrder
+    {
+        BridgeTraderOptionType OptionSide { get; }
+
+        double Strike { get; }
     }
 
     /// <summary>

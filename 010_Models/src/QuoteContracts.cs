@@ -33,6 +33,22 @@ namespace Models
     }
 
     /// <summary>
+    /// A bid and an offer.
+    /// </summary>
+    public class PricePair : IPricePair
+    {
+        public PricePair(PriceTick bid, PriceTick offer)
+        {
+            this.Bid = bid;
+            this.Offer = offer;
+        }
+
+        public PriceTick Bid { get; private set; }
+
+        public PriceTick Offer { get; private set; }
+    }
+
+    /// <summary>
     /// An option quote; the days to expiry are refreshed while it is shown.
     /// </summary>
     public interface IPTOptionQuote

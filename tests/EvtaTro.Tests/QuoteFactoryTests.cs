@@ -39,7 +39,7 @@ namespace EvtaTro.Tests
         [Fact]
         public void AnOptionQuoteFindsTheAtTheMoneyStrike()
         {
-            var option = new Option<FX>(EurUsd);
+            var option = OptionBuilder.ToBuilder("3M", "15 Mar", new DateTime(2030, 3, 15)).Build(EurUsd);
             var request = QuoteRequestFactory.ToBuilder(10).Build((Instrument)option);
             var chain = new List<OptionChainItem> { Strike(1.0), Strike(1.1), Strike(1.2), Strike(1.3) };
             var expiry = new DateTime(2030, 3, 15);
