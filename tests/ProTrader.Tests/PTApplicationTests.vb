@@ -57,13 +57,17 @@ Public Class PTApplicationTests
 
         ''' <summary>
         ''' The bid of the first symbol's company prices before, the bid of the same prices once an
-        ''' update of them was announced, and whether the announced prices were those prices.
+        ''' update of them was announced, whether the announced prices were those prices, and the
+        ''' bid of historic prices taken at the start, then and at the end.
         ''' </summary>
         Public Function PriceMove() As Object()
-            Dim prices As ICompanyPrices = _application.GetCurrentPrice(_application.companySymbols(0).value)
+            Dim symbol As String = _application.companySymbols(0).value
+            Dim prices As ICompanyPrices = _application.GetCurrentPrice(symbol)
             Dim before As Double = prices.Prices.PriceData(PriceValueTypes.Bid)
+            Dim historic As ICompanyPrices = _application.GetHistoricPrice(symbol, _application.GetServerTime())
+            Dim historicBefore As Double = historic.Prices.PriceData(PriceValueTypes.Bid)
             WaitFor(Function() Announced(prices) AndAlso prices.Prices.PriceData(PriceValueTypes.Bid) <> before)
-            Return {before, prices.Prices.PriceData(PriceValueTypes.Bid), Announced(prices)}
+            Return {before, prices.Prices.PriceData(PriceValueTypes.Bid), Announced(prices), historicBefore, historic.Prices.PriceData(PriceValueTypes.Bid)}
         End Function
 
         Private Function Announced(prices As ICompanyPrices) As Boolean
@@ -115,11 +119,12 @@ Public Class PTApplicationTests
     End Sub
 
     <Fact>
-    Public Sub TheCompanyPricesOfTheAccountUpdateWhenTheServersPricesMove()
+    Public Sub TheCompanyPricesOfTheAccountUpdateWhenTheServersPricesMoveAndHistoricOnesStay()
         Dim program As Program = LoggedIn()
         Dim move As Object() = program.PriceMove()
         Assert.NotEqual(move(0), move(1))
         Assert.True(CBool(move(2)))
+        Assert.Equal(move(3), move(4))
         program.Logoff()
     End Sub
 

@@ -5,6 +5,7 @@ Imports EvtaTro.Tools.Common.Data
 Imports EvtaTro.Tools.Common.Services.EvtaTroTrader
 Imports FxBPrices
 Imports FxBPricesInterfaces
+Imports Microsoft.Web.WebView2.Core
 
 Namespace Base
 
@@ -251,6 +252,44 @@ Namespace Base
 
 #End Region
 
+#Region "Culture and browser"
+
+        ''' <summary>The culture of the program's language, for its date pickers.</summary>
+        Public ReadOnly Property CurrentPTPCulture As CultureInfo
+            Get
+                Return CultureInfo.GetCultureInfo(Main.Main.Strings.language)
+            End Get
+        End Property
+
+        Private mWV2Environment As CoreWebView2Environment
+
+        ''' <summary>
+        ''' The browser environment of the reports screen, made on its first use with its data in
+        ''' the program's data folder. Under Mono no browser can be made, and nothing asks for it
+        ''' before that screen.
+        ''' </summary>
+        Public ReadOnly Property WV2Environment As CoreWebView2Environment
+            Get
+                If mWV2Environment Is Nothing Then
+                    Dim creating As Threading.Tasks.Task(Of CoreWebView2Environment) = CoreWebView2Environment.CreateAsync(Nothing, IO.Path.Combine(config.PTConfiguration.DataFolder, "WebView2"))
+                    ' It is made on the window's thread, which keeps handling its messages meanwhile.
+                    Do Until creating.IsCompleted
+                        Windows.Forms.Application.DoEvents()
+                        Threading.Thread.Sleep(10)
+                    Loop
+                    mWV2Environment = creating.Result
+                End If
+                Return mWV2Environment
+            End Get
+        End Property
+
+        ''' <summary>A report browser asks for the site's pages as the trading link does, with its user agent.</summary>
+        Public Sub InitializeWebView2(ByVal browser As Microsoft.Web.WebView2.WinForms.WebView2)
+            browser.CoreWebView2.Settings.UserAgent = mBridgeTrader.GetUserAgent()
+        End Sub
+
+#End Region
+
 #Region "Time"
 
         ''' <summary>The trading server's clock.</summary>
@@ -362,6 +401,50 @@ Namespace Base
             Next
             Return result
         End Function
+
+        ''' <summary>
+        ''' The company prices of the user's account for the symbol as they stood at the date: the
+        ''' pricing server's last price at or before it, with today's pricing settings.
+        ''' </summary>
+        Public Function GetHistoricPrice(ByVal symbol As String, ByVal priceDate As Date) As ICompanyPrices
+            Dim collection As ICompanyPricesCollection = New CCompanyPricesCol(New HistoricRemote(mPrices), False)
+            collection.ImportXml(New XElement("CompanyPricesCol", New XElement("CompanyPrices", New XAttribute("Account", bridgeTrader.UserID), New XAttribute("Symbol", symbol))).ToString())
+            Dim historic As ICompanyPrices = collection.Item(1)
+            historic.SettingsModels.ImportXML(GetCurrentPrice(symbol).SettingsModels.ExportXML())
+            historic.Prices = mPrices.GetHistoricPrice(symbol, priceDate)
+            Return historic
+        End Function
+
+        ''' <summary>The pricing server without its current prices, so that prices made on it keep the ones they are given.</summary>
+        Private Class HistoricRemote
+            Implements IFxBPricesRemote2
+
+            Private ReadOnly mPrices As CPricesRemote
+
+            Public Sub New(ByVal prices As CPricesRemote)
+                mPrices = prices
+            End Sub
+
+            Public ReadOnly Property BridgeTraderLink As IBridgeTrader Implements IFxBPricesRemote2.BridgeTraderLink
+                Get
+                    Return mPrices.BridgeTraderLink
+                End Get
+            End Property
+
+            Public ReadOnly Property Calendar As IFXCalendar Implements IFxBPricesRemote2.Calendar
+                Get
+                    Return mPrices.Calendar
+                End Get
+            End Property
+
+            Public Function GetAllSymbols() As ISymbolCollection Implements IFxBPricesRemote2.GetAllSymbols
+                Return mPrices.GetAllSymbols()
+            End Function
+
+            Public Function GetExchangeRate(ByVal symbol As String, ByVal baseCurrency As String, ByVal dateRequest As Date) As IPrices Implements IFxBPricesRemote2.GetExchangeRate
+                Return mPrices.GetExchangeRate(symbol, baseCurrency, dateRequest)
+            End Function
+        End Class
 
         ''' <summary>The mid rate that turns amounts of the symbol's quote currency into the currency, now or at the date.</summary>
         Public Function GetExchangeRate(ByVal symbol As String, ByVal currency As String, ByVal rateDate As Date, ByVal historical As Boolean) As Double
