@@ -53,7 +53,7 @@ Public Class PTFormAccounts
 
         ' The view starts on the current user's account. UpdateAccountGrid later swaps it, moving
         ' this handler along with it.
-        Me.mAccount = ptApplication.bridgeTrader.Accounts.GetAccount(PTUser.currentUser.ID)
+        Me.mAccount = Main.ptApplication.bridgeTrader.Accounts.GetAccount(PTUser.currentUser.ID)
         AddHandler Me.mAccount.Update, AddressOf Account_OnUpdate
     End Sub
 
@@ -161,12 +161,12 @@ Public Class PTFormAccounts
         ' The footer of the account column counts accounts. The money columns sum their BaseCur
         ' twins and label the total with the base currency.
         PTAccountGridView.CreateDataColumn("col.account", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.Normal, False, 0, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Count, "col.account", "{0} " + ProTrader.Strings.PTStrings.TokenizeResource("col.total")), Nothing, Nothing, Nothing)
-        PTAccountGridView.CreateDataColumn("col.balance", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, 1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.balanceBaseCur", "{0:###,###,###,###,##0.##} " + ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
-        PTAccountGridView.CreateDataColumn("col.net.option.value", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.net.option.valueBaseCur", "{0:###,###,###,###,##0.##} " + ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
-        PTAccountGridView.CreateDataColumn("col.unrealised.spot.pl", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.unrealised.spot.plBaseCur", "{0:###,###,###,###,##0.##} " + ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
-        PTAccountGridView.CreateDataColumn("col.current.balance", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.current.balanceBaseCur", "{0:###,###,###,###,##0.##} " + ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
-        PTAccountGridView.CreateDataColumn("col.required.margin", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, 3, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.required.marginBaseCur", "{0:###,###,###,###,###.##} " + ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
-        PTAccountGridView.CreateDataColumn("col.cash.excess", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, 5, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.cash.excessBaseCur", "{0:###,###,###,###,###.##} " + ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
+        PTAccountGridView.CreateDataColumn("col.balance", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, 1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.balanceBaseCur", "{0:###,###,###,###,##0.##} " + Main.ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
+        PTAccountGridView.CreateDataColumn("col.net.option.value", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.net.option.valueBaseCur", "{0:###,###,###,###,##0.##} " + Main.ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
+        PTAccountGridView.CreateDataColumn("col.unrealised.spot.pl", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.unrealised.spot.plBaseCur", "{0:###,###,###,###,##0.##} " + Main.ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
+        PTAccountGridView.CreateDataColumn("col.current.balance", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, -1, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.current.balanceBaseCur", "{0:###,###,###,###,##0.##} " + Main.ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
+        PTAccountGridView.CreateDataColumn("col.required.margin", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, 3, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.required.marginBaseCur", "{0:###,###,###,###,###.##} " + Main.ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
+        PTAccountGridView.CreateDataColumn("col.cash.excess", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.NonPriceValueStringWithCurrency, False, 5, DevExpress.Utils.FormatType.None, Nothing, -1, New PTGridDEView.SummaryInfo(DevExpress.Data.SummaryItemType.Sum, "col.cash.excessBaseCur", "{0:###,###,###,###,###.##} " + Main.ptApplication.BaseCurrency), Nothing, Nothing, Nothing)
         PTAccountGridView.CreateDataColumn("col.currency", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Near, ptGridColumnType.NotShownInGrid, ptGridFormatType.Normal, False, 6, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
         PTAccountGridView.CreateDataColumn("col.margin.deficit.percent", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Far, columnType2, ptGridFormatType.Normal, False, 4, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, Nothing, Nothing, Nothing)
 
@@ -428,10 +428,10 @@ Public Class PTFormAccounts
                                 ' balance of 1000 at a rate of 1.1 puts 1100 into
                                 ' col.balanceBaseCur.
                                 Dim exchangerate = 1.0
-                                Dim symbol = ptApplication.BaseCurrency
+                                Dim symbol = Main.ptApplication.BaseCurrency
                                 If accountBaseCur <> symbol Then
                                     Dim tmpsym = String.Format("{0}/{1}", symbol, accountBaseCur)
-                                    exchangerate = ptApplication.GetExchangeRate(tmpsym, symbol, ptApplication.GetServerTime(), False)
+                                    exchangerate = Main.ptApplication.GetExchangeRate(tmpsym, symbol, Main.ptApplication.GetServerTime(), False)
                                 End If
 
                                 oldRow = New PTGridRow
@@ -807,7 +807,7 @@ Public Class PTFormAccounts
             UpdateCursor(Cursors.WaitCursor)
 
             'get all the balances for all accounts for the person
-            tmpaccount = ptApplication.bridgeTrader.Accounts.GetAccount(mAccountManager.SelectedPerson)
+            tmpaccount = Main.ptApplication.bridgeTrader.Accounts.GetAccount(mAccountManager.SelectedPerson)
 
             ' The balances, the account and its handler are changed together under the lock.
             ' Account_OnUpdate and UpdateRows then never see a new account with old balances.

@@ -269,7 +269,7 @@ Public Class PTFormOpenPositions
         PTOpenPositionsGridView.CreateDataColumn("col.total.qty", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Center, ptGridColumnType.Normal, ptGridFormatType.Normal, False, 22)
         PTOpenPositionsGridView.CreateDataColumn("col.cost", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Center, ptGridColumnType.Normal, ptGridFormatType.DecimalFormatByIBTPosition, False, 23, DevExpress.Utils.FormatType.None, Nothing, -1, Nothing, "pos")
 
-        If ptApplication.bridgeTrader.IsDealer Then
+        If Main.ptApplication.bridgeTrader.IsDealer Then
             PTOpenPositionsGridView.CreateDataColumn("lbl.lp.uppercase", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Far, ptGridColumnType.Normal, ptGridFormatType.Normal, False, 24)
             PTOpenPositionsGridView.CreateDataColumn("lbl.lp.filled.titlecase", GetType(Decimal), Nothing, DevExpress.Utils.HorzAlignment.Center, ptGridColumnType.Normal, ptGridFormatType.Normal, False, 25)
             PTOpenPositionsGridView.CreateDataColumn("lbl.lp.order.id.titlecase", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Center, ptGridColumnType.Normal, ptGridFormatType.Normal, False, 26)
@@ -835,13 +835,13 @@ Public Class PTFormOpenPositions
                     If Not AccountSelector.Validateperson(False) Then Exit Sub
                     ' cange in user selection
                     If mAccount IsNot Nothing AndAlso mAccount.AccountNumber <> AccountManager.SelectedPerson Then
-                        newAccount = ptApplication.bridgeTrader.Accounts.GetAccount(AccountManager.SelectedPerson)
+                        newAccount = Main.ptApplication.bridgeTrader.Accounts.GetAccount(AccountManager.SelectedPerson)
                     End If
                 End If
 
                 ' initial load
                 If mAccount Is Nothing Then
-                    newAccount = ptApplication.bridgeTrader.Accounts.GetAccount(mInitialAccountNumber)
+                    newAccount = Main.ptApplication.bridgeTrader.Accounts.GetAccount(mInitialAccountNumber)
                 End If
 
                 If newAccount IsNot Nothing Then

@@ -160,7 +160,7 @@ Partial Public Class PTFormOrder
         Dim resultList As List(Of PTListItem(Of BridgeTraderOrderType))
         resultList = optionModelResult
 
-        Dim configResult As String = ptApplication.bridgeTrader.RemotingClient.Configuration().GetConfigurationString(ptApplication.bridgeTrader.UserID, "", "PRODUCT_SETTINGS", "ALLOW_POSITION_TYPES", "")
+        Dim configResult As String = Main.ptApplication.bridgeTrader.RemotingClient.Configuration().GetConfigurationString(Main.ptApplication.bridgeTrader.UserID, "", "PRODUCT_SETTINGS", "ALLOW_POSITION_TYPES", "")
 
         ' Type ids are tested as substrings of the configuration string, so an id counts wherever
         ' its digits appear; an empty string adds no type at all.
@@ -565,7 +565,7 @@ Partial Public Class PTFormOrder
             mOrder.Dispose()
 
             If Not String.IsNullOrEmpty(Me.product) Then
-                ptApplication.ThrottleResetToDefault(Me.product)
+                Main.ptApplication.ThrottleResetToDefault(Me.product)
             End If
 
             Me.Cursor = Cursors.Default
@@ -681,7 +681,7 @@ Partial Public Class PTFormOrder
                 expiryList = GetExpiryForCloseOrder()
             Case Else
                 If Not String.IsNullOrEmpty(product) Then
-                    expiryList = ptApplication.ExpiryList(product)
+                    expiryList = Main.ptApplication.ExpiryList(product)
                 End If
         End Select
 

@@ -89,7 +89,7 @@ Namespace Forms
 
             Dim personText As String
             If mIsGroupOrderForm Then
-                personText = ptApplication.bridgeTrader.UserID
+                personText = Main.ptApplication.bridgeTrader.UserID
             Else
                 personText = mAccountManager.SelectedPerson
             End If
@@ -98,7 +98,7 @@ Namespace Forms
             ' lookup. CInt throws if that is not numeric either.
             Dim number As Integer
             If Not Integer.TryParse(personText, number) Then
-                number = CInt(ptApplication.bridgeTrader.UserID)
+                number = CInt(Main.ptApplication.bridgeTrader.UserID)
             End If
             ' This threshold is read from the server configuration for the product, and 0 (the
             ' default) turns it off. When the total quantity reaches it, any strike is accepted.
@@ -210,7 +210,7 @@ Namespace Forms
 
         '--------------------------------------------------------------------------------------------------------------------------------
         Private Function GetIntConfigurationValue(ByVal personNumber As Integer, ByVal category As String, ByVal tag As String, ByVal defaultValue As Integer) As Integer
-            Return CType(ptApplication.BTRemotingClient, BTRemotingClient).Configuration().GetConfigurationInt(personNumber, ProTrader.Models.Application.ApplicationModel.SymbolLongName(product), category, tag, defaultValue)
+            Return CType(Main.ptApplication.BTRemotingClient, BTRemotingClient).Configuration().GetConfigurationInt(personNumber, ProTrader.Models.Application.ApplicationModel.SymbolLongName(product), category, tag, defaultValue)
         End Function
 
         '---------------------------------------------------------------------------------------------------
@@ -434,7 +434,7 @@ Namespace Forms
                     If IsDate(tenor) Then
                         expirationDate = cp.Settings.PricesSettings(CDate(tenor)).ExpirationDate
                     Else
-                        expirationDate = cp.Settings.PricesSettings(tenor, ptApplication.bridgeTrader.ServerDateTime).ExpirationDate
+                        expirationDate = cp.Settings.PricesSettings(tenor, Main.ptApplication.bridgeTrader.ServerDateTime).ExpirationDate
                     End If
                 End If
             Else

@@ -56,10 +56,10 @@ Public Class PTFormOrderResult
          cboLots.Visible = True
 
          'set up the combo box with popular lot sizes
-         PTListItem(Of Long).SetControl(cboLots, ptApplication.GetLotSizeList(False), PTListItemPresent.isDisplayedItem)
+         PTListItem(Of Long).SetControl(cboLots, Main.ptApplication.GetLotSizeList(False), PTListItemPresent.isDisplayedItem)
 
          'set up the default lot size
-         Dim lotSize As Integer = ptApplication.GetDefaultLotSize()
+         Dim lotSize As Integer = Main.ptApplication.GetDefaultLotSize()
          ' A default of zero or less falls back to one lot.
          If lotSize <= 0 Then lotSize = 1
 
@@ -216,7 +216,7 @@ Public Class PTFormOrderResult
             ' Each lookup has its own Try. If the position is gone, openposition stays Nothing and
             ' only the cells that depend on it are left empty.
             Try
-               openposition = DirectCast(ptApplication.bridgeTrader.Accounts, CBTAccounts).GetOpenPosition(closeOrder.OpenTransactionNumber)
+               openposition = DirectCast(Main.ptApplication.bridgeTrader.Accounts, CBTAccounts).GetOpenPosition(closeOrder.OpenTransactionNumber)
                ' Closing reverses the position's side, so a bought position shows as a sell order
                ' and a sold position as a buy order.
                If openposition.isBuy Then
@@ -250,7 +250,7 @@ Public Class PTFormOrderResult
       ElseIf TypeOf order Is BridgeTraderInterfaces.IOrderOpen Then
          Dim openOrder As BridgeTraderInterfaces.IOrderOpen = DirectCast(order, BridgeTraderInterfaces.IOrderOpen)
          data("col.quantity") = openOrder.Quantity
-         data("col.qty.total") = openOrder.Quantity * ptApplication.ContractSize(openOrder.Symbol)
+         data("col.qty.total") = openOrder.Quantity * Main.ptApplication.ContractSize(openOrder.Symbol)
          If openOrder.BuyIndicator = BridgeTraderInterfaces.BridgeTraderBuyIndicator.Buy Then
             OrderStatusString = "lbl.order.buy"
          Else
@@ -435,7 +435,7 @@ Public Class PTFormOrderResult
             Return True
          ElseIf (TypeOf order Is BridgeTraderInterfaces.IOrderClose) Then
             Try
-               Dim openposition As BridgeTraderInterfaces.IBTOpenPosition = DirectCast(ptApplication.bridgeTrader.Accounts, CBTAccounts).GetOpenPosition(DirectCast(order, BridgeTraderInterfaces.IOrderClose).OpenTransactionNumber)
+               Dim openposition As BridgeTraderInterfaces.IBTOpenPosition = DirectCast(Main.ptApplication.bridgeTrader.Accounts, CBTAccounts).GetOpenPosition(DirectCast(order, BridgeTraderInterfaces.IOrderClose).OpenTransactionNumber)
                If Not openposition Is Nothing AndAlso openposition.Product.Trim() = Symbol.SymbolLongName Then
                   Return True
                End If
@@ -491,7 +491,7 @@ Public Class PTFormOrderResult
                ElseIf TypeOf (order) Is BridgeTraderInterfaces.IOrderClose Then
                   Dim o_close As BridgeTraderInterfaces.IOrderClose = DirectCast(order, BridgeTraderInterfaces.IOrderClose)
                   Try
-                     Dim openposition As BridgeTraderInterfaces.IBTOpenPosition = DirectCast(ptApplication.bridgeTrader.Accounts, CBTAccounts).GetOpenPosition(o_close.OpenTransactionNumber)
+                     Dim openposition As BridgeTraderInterfaces.IBTOpenPosition = DirectCast(Main.ptApplication.bridgeTrader.Accounts, CBTAccounts).GetOpenPosition(o_close.OpenTransactionNumber)
                      If Not openposition Is Nothing AndAlso openposition.Product.Trim() = companyPrice.Prices.SymbolLongName.Trim() Then
                         ' A close order's requested price is the position's Offset, not the bid or
                         ' offer.
@@ -531,9 +531,9 @@ Public Class PTFormOrderResult
       ' A strike above zero selects option pricing. Zero, which GetCurrentPriceForSpotOrder
       ' passes, selects the spot bid or offer.
       If strike > 0 Then
-         Dim pt_optionrow As PTOptionQuoteRow = New PTOptionQuoteRow(ptApplication)
+         Dim pt_optionrow As PTOptionQuoteRow = New PTOptionQuoteRow(Main.ptApplication)
          ' The expiry is passed as text along with the current server time.
-         pt_optionrow.Initialize(expiry.ToString, companyPrice, ptApplication.GetServerTime())
+         pt_optionrow.Initialize(expiry.ToString, companyPrice, Main.ptApplication.GetServerTime())
          Dim optionType As FxBPricesInterfaces.fxbOptionType = IIf(isCall, FxBPricesInterfaces.fxbOptionType.Call_, FxBPricesInterfaces.fxbOptionType.Put)
          Dim optionquote As FxBPricesInterfaces.IOptionQuote = pt_optionrow.GetOptionQuote(optionType, strike, False, Nothing, strategy, barrier)
          ' Buying takes the offer and selling takes the bid, for options and spot alike.
@@ -679,7 +679,7 @@ Public Class PTFormOrderResult
 
          ' The new PTOrder is held in the WithEvents field so its BTLPlaceOrderStatus event
          ' reaches the handler below. It is disposed with the form.
-         m_order = New PTOrder(ptApplication)
+         m_order = New PTOrder(Main.ptApplication)
          m_order.BTLPlaceOrder(m_orders, New PTOrder.extraDataParams(m_orderMethod), True)
          ' OK becomes visible here but stays disabled until the status event resets the form.
          Me.ButtonOK.Visible = True
@@ -710,7 +710,7 @@ Public Class PTFormOrderResult
          If Integer.TryParse(cboLots.Text, newqty) Then
 
             'check the limit first of all
-            Dim maxQty As Integer = CInt(ptApplication.QuantityLimit)
+            Dim maxQty As Integer = CInt(Main.ptApplication.QuantityLimit)
             ' Typed values above QuantityLimit are capped. Writing Text re-enters this handler
             ' with the capped value, which then passes the check. For example, with a limit of 50,
             ' typing 80 leaves 50 in the box and on every open order.
@@ -732,7 +732,7 @@ Public Class PTFormOrderResult
                   Dim data As PTGridRow = New PTGridRow()
                   key("orderID") = DirectCast(openOrder, BridgeTraderInterfaces.IOrder).ClientOrderID
                   data("col.quantity") = newqty
-                  data("col.qty.total") = newqty * ptApplication.ContractSize(openOrder.Symbol)
+                  data("col.qty.total") = newqty * Main.ptApplication.ContractSize(openOrder.Symbol)
 
                   PTOrderResultGridView.MergeData(key, data, Nothing, False)
                End If

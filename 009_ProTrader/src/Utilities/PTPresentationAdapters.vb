@@ -46,7 +46,7 @@ Module PTPresentationAdapters
    Private bSymbolsLoaded As Boolean = False
 
    Public Sub UpdateProductList()
-      Products.UpdateProductsList(ptApplication.companySymbols)
+      Products.UpdateProductsList(Main.ptApplication.companySymbols)
    End Sub
 
 #End Region
@@ -115,7 +115,7 @@ Module PTPresentationAdapters
          ViewModel.OrderMode = Main.config.GetAccountInfo(PTUser.currentUser).tradingDefaults.orderMode
          ViewModel.IsCustomer = PTUser.currentUser.isCustomer
          ViewModel.Amount = Main.config.GetAccountInfo(PTUser.currentUser).tradingDefaults.orderSize
-         ViewModel.IsChartMenuVisible = ptApplication.CanViewPremiumCharts()
+         ViewModel.IsChartMenuVisible = Main.ptApplication.CanViewPremiumCharts()
 
       End Sub
 
@@ -227,7 +227,7 @@ Module PTPresentationAdapters
       ''' </summary>
       Protected Overridable Sub AddEventHandlers()
 
-         Dim app As PTApplication = ptApplication
+         Dim app As PTApplication = Main.ptApplication
 
          AddHandler ViewModel.Action_Performed, AddressOf QuoteViewModel_ActionPerformed
          AddHandler Main.config.GetAccountInfo(PTUser.currentUser).TradingProperties.PropertyChanged, AddressOf PreferencesChanged
@@ -287,7 +287,7 @@ Module PTPresentationAdapters
 
       Protected Overridable Sub RemoveEventHandlers()
 
-         Dim app As PTApplication = ptApplication
+         Dim app As PTApplication = Main.ptApplication
 
          RemoveHandler ViewModel.Action_Performed, AddressOf QuoteViewModel_ActionPerformed
          RemoveHandler Main.config.GetAccountInfo(PTUser.currentUser).TradingProperties.PropertyChanged, AddressOf PreferencesChanged
@@ -446,7 +446,7 @@ Module PTPresentationAdapters
                         (currentAccount.tradingDefaults.orderMode = OrderMode.dblclik OrElse
                          currentAccount.tradingDefaults.orderMode = OrderMode.both) Then
                         Dim orderTicketId As Long = 0
-                        Dim order_form As New PTOrder(ptApplication)
+                        Dim order_form As New PTOrder(Main.ptApplication)
                         Dim buySell As BridgeTraderBuyIndicator = BridgeTraderBuyIndicator.Buy
                         Dim price As Double = order.Price
                         Dim lots As Integer = Convert.ToInt32(ViewModel.Amount)
@@ -506,7 +506,7 @@ Module PTPresentationAdapters
                                  reason,
                                  OrderStatus.Filled,
                                  aResult.SettledPrice,
-                                 ptApplication.GetServerTime)
+                                 Main.ptApplication.GetServerTime)
                               conf_form.SetOrderConfirmation(confirmation)
                               conf_form.ShowNonModalOnTop()
                            End If
@@ -632,15 +632,15 @@ Module PTPresentationAdapters
       ''' </summary>
       Protected Overrides Sub AddEventHandlers()
          AddHandler mainForm.OptionQuoteDaysToExpiryTimerTick, AddressOf Timer_Tick
-         AddHandler ptApplication.OnConfigurationUpdate, AddressOf OnConfigurationUpdate
-         AddHandler ptApplication.OnApplicationUpdateSettings, AddressOf OnUpdateSettings
+         AddHandler Main.ptApplication.OnConfigurationUpdate, AddressOf OnConfigurationUpdate
+         AddHandler Main.ptApplication.OnApplicationUpdateSettings, AddressOf OnUpdateSettings
 
          MyBase.AddEventHandlers()
       End Sub
 
       Protected Overrides Sub RemoveEventHandlers()
-         RemoveHandler ptApplication.OnApplicationUpdateSettings, AddressOf OnUpdateSettings
-         RemoveHandler ptApplication.OnConfigurationUpdate, AddressOf OnConfigurationUpdate
+         RemoveHandler Main.ptApplication.OnApplicationUpdateSettings, AddressOf OnUpdateSettings
+         RemoveHandler Main.ptApplication.OnConfigurationUpdate, AddressOf OnConfigurationUpdate
          RemoveHandler mainForm.OptionQuoteDaysToExpiryTimerTick, AddressOf Timer_Tick
 
          MyBase.RemoveEventHandlers()
@@ -767,7 +767,7 @@ Module PTPresentationAdapters
                   visible = False
                End If
 
-               Dim chainItem As New OptionChainItem(key, dicPricePairPairs(key).CallQuote, dicPricePairPairs(key).PutQuote, decimalPlaces, visible, ptApplication.PriceInVol)
+               Dim chainItem As New OptionChainItem(key, dicPricePairPairs(key).CallQuote, dicPricePairPairs(key).PutQuote, decimalPlaces, visible, Main.ptApplication.PriceInVol)
                optionChain.Add(chainItem)
                thisPriceLevel += 1
             Next
@@ -865,7 +865,7 @@ Module PTPresentationAdapters
       Shared Sub New()
          Dim mSymbols As ISymbolCollection = ApplicationModel.SymbolsCompany
          ' populate the InstrumentList with the SymbolList
-         If ptApplication.PendingSubscribeCount = 0 Then
+         If Main.ptApplication.PendingSubscribeCount = 0 Then
             bSymbolsLoaded = True
          End If
 
@@ -890,10 +890,10 @@ Module PTPresentationAdapters
             End If
 
             ' These shared handlers are attached once, from the shared constructor.
-            AddHandler ptApplication.OnApplicationUpdatePrice, AddressOf OnUpdatePrices
+            AddHandler Main.ptApplication.OnApplicationUpdatePrice, AddressOf OnUpdatePrices
             AddHandler mainForm.OptionQuoteDaysToExpiryTimerTick, AddressOf Timer_Tick
 
-            AddHandler ptApplication.OnPriceInitializationProgress, AddressOf Application_OnPriceInitializationProgress
+            AddHandler Main.ptApplication.OnPriceInitializationProgress, AddressOf Application_OnPriceInitializationProgress
 
          End If
 
@@ -910,7 +910,7 @@ Module PTPresentationAdapters
             Dim loadedOptions As IList(Of Instrument)
             For Each instr In Instrument.CashInstrumentList
                ' Only cash instruments with an expiry list get options.
-               If Not ptApplication.ExpiryList(instr.ID) Is Nothing Then
+               If Not Main.ptApplication.ExpiryList(instr.ID) Is Nothing Then
                   loadedOptions = GetOptions(instr).ToList
                   If Not loadedOptions Is Nothing Then _
                      Instrument.OptionInstrumentList.AddRange(loadedOptions.ToArray)
@@ -988,14 +988,14 @@ Module PTPresentationAdapters
          If companyPrice IsNot Nothing Then
             SyncLock Instrument.SyncRoot
                Dim optionInstrumentListPending As New List(Of Instrument)
-               Dim serverTimeNow As DateTime = ptApplication.GetServerTime
+               Dim serverTimeNow As DateTime = Main.ptApplication.GetServerTime
 
                ' loop through pending options to check for newly subscribed instruments
                For Each pendingInstrument In mPendingOptionInstrumentList
                   If Not pendingInstrument.IsAvailable Then
                      If pendingInstrument.ID.Equals(companyPrice.Prices.Symbol,
                                                     StringComparison.InvariantCultureIgnoreCase) Then
-                        Dim optionQuoteRow As New PTOptionQuoteRow(ptApplication)
+                        Dim optionQuoteRow As New PTOptionQuoteRow(Main.ptApplication)
 
                         If optionQuoteRow Is Nothing Then Exit Sub
 
@@ -1025,7 +1025,7 @@ Module PTPresentationAdapters
 
                         If pendingInstrument.IsAvailable = True Then
                            optionInstrumentListPending.Add(pendingInstrument)
-                           RaiseEvent InstrumentListUpdate(ptApplication, New EventArgs)
+                           RaiseEvent InstrumentListUpdate(Main.ptApplication, New EventArgs)
                         End If
                      End If
                   End If
@@ -1088,7 +1088,7 @@ Module PTPresentationAdapters
          'Update Friendly Name if the date has changed            
          If opt IsNot Nothing AndAlso companyPrice IsNot Nothing Then
             Dim expirationDate As Date = companyPrice.Settings.PricesSettings(CType(opt, IOption).TenorValue,
-                                                                              ptApplication.bridgeTrader.ServerDateTime).ExpirationDate
+                                                                              Main.ptApplication.bridgeTrader.ServerDateTime).ExpirationDate
 
             If expirationDate > CType(opt, IOption).ExpiryDate Then
                opt.Description = DateTimeToStr(expirationDate, Main.Strings.GetValue("other.format.option.sheet.date.pattern"))
@@ -1147,15 +1147,15 @@ Module PTPresentationAdapters
       ''' </summary>
       Private Shared Function GetOptions(ByVal instr As Instrument) As IList(Of Instrument)
          Dim list_out As IList(Of Instrument) = New List(Of Instrument)
-         Dim quoteRow As New PTOptionQuoteRow(ptApplication)
-         Dim currentPrices As FxBPricesInterfaces.ICompanyPrices = ptApplication.GetCurrentPrice(instr.ID)
+         Dim quoteRow As New PTOptionQuoteRow(Main.ptApplication)
+         Dim currentPrices As FxBPricesInterfaces.ICompanyPrices = Main.ptApplication.GetCurrentPrice(instr.ID)
 
          If quoteRow Is Nothing Then
             Return list_out
          Else
-            Dim serverTimeNow As DateTime = ptApplication.GetServerTime
+            Dim serverTimeNow As DateTime = Main.ptApplication.GetServerTime
 
-            Dim option_list As List(Of PTListItem(Of ExpiryDisplay)) = ptApplication.ExpiryList(instr.ID)
+            Dim option_list As List(Of PTListItem(Of ExpiryDisplay)) = Main.ptApplication.ExpiryList(instr.ID)
 
             If option_list Is Nothing Then
                Return Nothing
