@@ -140,4 +140,20 @@ Public Class PTApplicationTests
         program.Logoff()
     End Sub
 
+    <Fact>
+    Public Sub AToolsCallIsHandedOnAsTheProgramsMarketOptionOrder()
+        Dim executed As IOrders = Nothing
+        Dim service = New PTApplication().GetFxBTraderService()
+        AddHandler service.Execute, Sub(sender, e) executed = DirectCast(sender, IOrders)
+        Dim expiry As New Date(2026, 6, 4)
+        service.ExecuteOrders({New EvtaTro.Tools.Common.Data.Order With {.PersonNumber = "1001", .Symbol = "EURUSD", .BuySell = EvtaTro.Tools.Common.UI.Data.BuySell.Sell,
+                                                                          .Type = EvtaTro.Tools.Common.UI.Data.Types.Call, .Expiry = expiry, .Strike = 1.1, .Quantity = 2}})
+
+        Dim order = DirectCast(Assert.Single(executed.Cast(Of IOrder)()), IOrderOpenOption)
+        Assert.Equal({"1001", "EURUSD", "2"}, {order.PersonNumber, order.Symbol, CStr(order.Quantity)})
+        Assert.Equal({BridgeTraderBuyIndicator.Sell, BridgeTraderOrderType.MARKET, BridgeTraderOptionType.Call}, {order.BuyIndicator, CType(order.OrderType, Object), order.OptionType})
+        Assert.Equal(1.1, order.Strike)
+        Assert.Equal(expiry, order.ExpireDate)
+    End Sub
+
 End Class

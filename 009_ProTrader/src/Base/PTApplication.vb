@@ -351,9 +351,31 @@ Namespace Base
                 Throw New NotSupportedException("The margin of orders not placed yet is not calculated")
             End Sub
 
-            ''' <summary>The program's orders are built by PTOrder, which the program does not hold so far.</summary>
+            ''' <summary>
+            ''' The tool's orders as the program's market orders (an option for a call or put, else
+            ''' spot), for the tool's account or else the user's own, handed on with Execute.
+            ''' </summary>
             Public Sub ExecuteOrders(ByVal orders As Order()) Implements IEvtaTroTraderService.ExecuteOrders
-                Throw New NotSupportedException("Orders from the tools are not placed")
+                Dim programOrders As IOrders = New COrders
+                For Each item As Order In orders
+                    Dim order As IOrderOpen
+                    If item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call OrElse item.Type = EvtaTro.Tools.Common.UI.Data.Types.Put Then
+                        Dim optionOrder As IOrderOpenOption = New COrderOpenOption
+                        optionOrder.OptionType = If(item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call, BridgeTraderOptionType.Call, BridgeTraderOptionType.Put)
+                        optionOrder.Strike = item.Strike
+                        optionOrder.ExpireDate = item.Expiry
+                        order = optionOrder
+                    Else
+                        order = New COrderOpenSpot
+                    End If
+                    order.BuyIndicator = If(item.BuySell = EvtaTro.Tools.Common.UI.Data.BuySell.Buy, BridgeTraderBuyIndicator.Buy, BridgeTraderBuyIndicator.Sell)
+                    order.OrderType = BridgeTraderOrderType.MARKET
+                    order.Symbol = item.Symbol
+                    order.Quantity = item.Quantity
+                    order.PersonNumber = If(String.IsNullOrEmpty(item.PersonNumber), mApplication.bridgeTrader.UserID, item.PersonNumber)
+                    programOrders.Add(order)
+                Next
+                RaiseEvent Execute(programOrders, EventArgs.Empty)
             End Sub
         End Class
 
