@@ -57,13 +57,17 @@ Public Class PTApplicationTests
 
         ''' <summary>
         ''' The bid of the first symbol's company prices before, the bid of the same prices once an
-        ''' update of them was announced, and whether the announced prices were those prices.
+        ''' update of them was announced, whether the announced prices were those prices, and the
+        ''' bid of historic prices taken at the start, then and at the end.
         ''' </summary>
         Public Function PriceMove() As Object()
-            Dim prices As ICompanyPrices = _application.GetCurrentPrice(_application.companySymbols(0).value)
+            Dim symbol As String = _application.companySymbols(0).value
+            Dim prices As ICompanyPrices = _application.GetCurrentPrice(symbol)
             Dim before As Double = prices.Prices.PriceData(PriceValueTypes.Bid)
+            Dim historic As ICompanyPrices = _application.GetHistoricPrice(symbol, _application.GetServerTime())
+            Dim historicBefore As Double = historic.Prices.PriceData(PriceValueTypes.Bid)
             WaitFor(Function() Announced(prices) AndAlso prices.Prices.PriceData(PriceValueTypes.Bid) <> before)
-            Return {before, prices.Prices.PriceData(PriceValueTypes.Bid), Announced(prices)}
+            Return {before, prices.Prices.PriceData(PriceValueTypes.Bid), Announced(prices), historicBefore, historic.Prices.PriceData(PriceValueTypes.Bid)}
         End Function
 
         Private Function Announced(prices As ICompanyPrices) As Boolean
@@ -115,11 +119,12 @@ Public Class PTApplicationTests
     End Sub
 
     <Fact>
-    Public Sub TheCompanyPricesOfTheAccountUpdateWhenTheServersPricesMove()
+    Public Sub TheCompanyPricesOfTheAccountUpdateWhenTheServersPricesMoveAndHistoricOnesStay()
         Dim program As Program = LoggedIn()
         Dim move As Object() = program.PriceMove()
         Assert.NotEqual(move(0), move(1))
         Assert.True(CBool(move(2)))
+        Assert.Equal(move(3), move(4))
         program.Logoff()
     End Sub
 
@@ -133,6 +138,22 @@ Public Class PTApplicationTests
         Assert.Equal(PriceDataStatus.Valid, result(2))
         Assert.InRange(CDbl(result(3)), 0.001, 0.05)
         program.Logoff()
+    End Sub
+
+    <Fact>
+    Public Sub AToolsCallIsHandedOnAsTheProgramsMarketOptionOrder()
+        Dim executed As IOrders = Nothing
+        Dim service = New PTApplication().GetFxBTraderService()
+        AddHandler service.Execute, Sub(sender, e) executed = DirectCast(sender, IOrders)
+        Dim expiry As New Date(2026, 6, 4)
+        service.ExecuteOrders({New EvtaTro.Tools.Common.Data.Order With {.PersonNumber = "1001", .Symbol = "EURUSD", .BuySell = EvtaTro.Tools.Common.UI.Data.BuySell.Sell,
+                                                                          .Type = EvtaTro.Tools.Common.UI.Data.Types.Call, .Expiry = expiry, .Strike = 1.1, .Quantity = 2}})
+
+        Dim order = DirectCast(Assert.Single(executed.Cast(Of IOrder)()), IOrderOpenOption)
+        Assert.Equal({"1001", "EURUSD", "2"}, {order.PersonNumber, order.Symbol, CStr(order.Quantity)})
+        Assert.Equal({BridgeTraderBuyIndicator.Sell, BridgeTraderOrderType.MARKET, BridgeTraderOptionType.Call}, {order.BuyIndicator, CType(order.OrderType, Object), order.OptionType})
+        Assert.Equal(1.1, order.Strike)
+        Assert.Equal(expiry, order.ExpireDate)
     End Sub
 
 End Class
