@@ -158,9 +158,10 @@ Namespace Base
                 Return quotes.Count
             End Function
 
+            ''' <summary>Strikes at 1 to Count; 0 gives the first as well, for what all share (symbol, expiry).</summary>
             Default Public ReadOnly Property Item(ByVal index As Integer) As IOptionQuote Implements IOptionQuoteRange.Item
                 Get
-                    Return quotes(index - 1)
+                    Return quotes(Math.Max(index, 1) - 1)
                 End Get
             End Property
 

@@ -18,6 +18,9 @@ Namespace Global.Models.Application
         ''' <summary>The symbols of the pricing server, by name.</summary>
         Public Shared Property SymbolsCompany As ISymbolCollection
 
+        ''' <summary>The pricing server's current company prices of the user's account.</summary>
+        Public Shared ReadOnly Property FxbRemoteCurrent As New CurrentCompanyPrices
+
         ''' <summary>The decimals of a symbol's prices; the symbol is its short or its long name.</summary>
         Public Shared Function GetSymbolDecimalPlaces(ByVal symbol As String) As Integer
             Dim found As ISymbol = SymbolsCompany(symbol)
@@ -213,6 +216,13 @@ Namespace Global.Models.Application
             Return GetStrikeFormatString(ApplicationModel.GetStrikeDecimalPlaces(symbol, strikes))
         End Function
 
+    End Class
+
+    ''' <summary>A symbol's company prices as the program's application has them now.</summary>
+    Public Class CurrentCompanyPrices
+        Public Function CompanyPrices(ByVal symbol As String) As ICompanyPrices
+            Return Global.ProTrader.Main.Main.ptApplication.GetCurrentPrice(symbol)
+        End Function
     End Class
 
 End Namespace

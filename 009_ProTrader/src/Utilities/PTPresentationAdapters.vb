@@ -908,7 +908,7 @@ Module PTPresentationAdapters
 
 
             Dim loadedOptions As IList(Of Instrument)
-            For Each instr In Instrument.CashInstrumentList
+            For Each instr As Instrument In Instrument.CashInstrumentList
                ' Only cash instruments with an expiry list get options.
                If Not Main.ptApplication.ExpiryList(instr.ID) Is Nothing Then
                   loadedOptions = GetOptions(instr).ToList
@@ -919,7 +919,7 @@ Module PTPresentationAdapters
 
             ' This really doesn't matter if this fails because this is only used for newley added instruments and if on opens one up before is ready then they will not see anything
             ' but they wont see that anyway
-            For Each instr In Instrument.OptionInstrumentList
+            For Each instr As Instrument In Instrument.OptionInstrumentList
                If instr.IsAvailable = False Then
                   mPendingOptionInstrumentList.Add(instr)
                End If
@@ -930,7 +930,7 @@ Module PTPresentationAdapters
             Dim companyPrices As ICompanyPrices = Nothing
             Dim firstupdateprice As ICompanyPrices = Nothing
 
-            For Each instr In Instrument.OptionInstrumentList
+            For Each instr As Instrument In Instrument.OptionInstrumentList
                companyPrices = ApplicationModel.FxbRemoteCurrent.CompanyPrices(instr.ID)
                If companyPrices IsNot Nothing Then
                   firstupdateprice = companyPrices
@@ -938,7 +938,7 @@ Module PTPresentationAdapters
                End If
             Next
 
-            For Each instr In Instrument.OptionInstrumentList
+            For Each instr As Instrument In Instrument.OptionInstrumentList
                ' Options are added per underlying, so consecutive entries usually share an ID. The
                ' last price is reused until the ID changes, compared without regard to case.
                If companyPrices Is Nothing OrElse _
@@ -1063,7 +1063,7 @@ Module PTPresentationAdapters
          Dim currentCompanyPrice As ICompanyPrices = Nothing
 
          SyncLock Instrument.SyncRoot
-            For Each instr In Instrument.OptionInstrumentList
+            For Each instr As Instrument In Instrument.OptionInstrumentList
 
                If currentCompanyPrice Is Nothing OrElse
                   currentCompanyPrice.Prices.Symbol.Equals(instr.ID, StringComparison.InvariantCultureIgnoreCase) _
