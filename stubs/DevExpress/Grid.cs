@@ -237,6 +237,9 @@ namespace DevExpress.XtraGrid.Columns
       set { if (sortOrder == value) return; sortOrder = value; View?.ColumnSortChanged(this); }
     }
 
+    /// <summary>The column's place among the sorted columns; -1 when it is not sorted.</summary>
+    public virtual int SortIndex => View == null ? -1 : View.SortInfo.Columns.ToList().IndexOf(this);
+
     /// <summary>Widens or narrows the column to fit its caption and the display texts of the rows.</summary>
     public virtual void BestFit() => View?.BestFitColumn(this);
   }

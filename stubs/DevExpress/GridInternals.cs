@@ -117,6 +117,8 @@ namespace DevExpress.XtraGrid.Views.Grid.Handler
     protected override bool OnMouseUp(MouseEventArgs ev)
     {
       var col = resizeColumn; resizeColumn = null;
+      // A resize by the mouse changes the width of the column's band once it ends.
+      if (col is BandedGrid.BandedGridColumn bc && bc.OwnerBand != null) (Grid as BandedGrid.BandedGridView)?.BandWidthChanged(bc.OwnerBand);
       if (base.OnMouseUp(ev) || col != null) return true;
       var v = Grid; var hi = v.CalcHitInfo(ev.Location);
       if (ev.Button == MouseButtons.Right)
@@ -768,11 +770,6 @@ namespace DevExpress.XtraGrid.Views.BandedGrid
     public new virtual BandedGridHitInfo CalcHitInfo(Point pt) => (BandedGridHitInfo)base.CalcHitInfo(pt);
     protected virtual void OnBandWidthChanged(GridBand band) => LayoutChanged();
     internal void BandWidthChanged(GridBand band) => OnBandWidthChanged(band);
-    internal override void ColumnWidthChanged(GridColumn c)
-    {
-      base.ColumnWidthChanged(c);
-      if (c is BandedGridColumn bc && bc.OwnerBand != null) OnBandWidthChanged(bc.OwnerBand);
-    }
     internal override void DrawBandHeader(EventArgs e) => RaiseCustomDrawBandHeader(e);
     protected virtual void RaiseCustomDrawBandHeader(EventArgs e) => (Events[bandHeader] as BandHeaderCustomDrawEventHandler)?.Invoke(this, (BandHeaderCustomDrawEventArgs)e);
     public event BandHeaderCustomDrawEventHandler CustomDrawBandHeader { add => Events.AddHandler(bandHeader, value); remove => Events.RemoveHandler(bandHeader, value); }
@@ -980,8 +977,8 @@ namespace DevExpress.XtraGrid.Columns
       owner.Controls.Add(edit);
       edit.EditValueChanged += (s, e) => view.ApplyColumnFilter(Column, edit.EditValue is object[] v && v.Length < values.Length ? v : null);
       edit.PopupClosedHook = () => { owner.Controls.Remove(edit); edit.Dispose(); };
-      (Item as RepositoryItemCheckedComboBoxEdit)?.RaisePopup(edit);
       edit.ShowPopup();
+      (Item as RepositoryItemCheckedComboBoxEdit)?.RaisePopup(edit);
       if (!edit.IsPopupOpen) edit.PopupClosedHook();
     }
 

@@ -22,7 +22,7 @@ Namespace Controls
         End Property
 
         Public Overrides Function CreateView(ByVal grid As DevExpress.XtraGrid.GridControl) As DevExpress.XtraGrid.Views.Base.BaseView
-            Return New PTGridDEBandedGridViewBase(grid)
+            Return New PTGridDEView(DirectCast(grid, PTGridDE), False)
         End Function
 
         Public Overrides Function CreateViewInfo(ByVal view As DevExpress.XtraGrid.Views.Base.BaseView) As DevExpress.XtraGrid.Views.Base.ViewInfo.BaseViewInfo

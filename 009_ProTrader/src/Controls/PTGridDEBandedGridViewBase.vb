@@ -1600,6 +1600,15 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
         AddHandler e.CheckedComboBox.Popup, AddressOf OnFilterPopupCheckedListBoxOpened
     End Sub
 
+    ''' <summary>The opened filter list draws its highlighted items in the window style.</summary>
+    Private Sub OnFilterPopupCheckedListBoxOpened(ByVal sender As Object, ByVal e As EventArgs)
+        Dim edit As PopupContainerEdit = TryCast(sender, PopupContainerEdit)
+        If edit Is Nothing OrElse edit.Properties.PopupControl Is Nothing Then Return
+        For Each list As BaseListBoxControl In edit.Properties.PopupControl.Controls.OfType(Of BaseListBoxControl)()
+            AddHandler list.DrawItem, AddressOf OnDrawFilterPopupDropDownItem
+        Next
+    End Sub
+
     Private Sub OnDrawFilterPopupDropDownItem(ByVal sender As Object, ByVal e As ListBoxDrawItemEventArgs)
         If (e.State And CType(-1, DrawItemState)) <> 0 OrElse (e.State And CType(-1, DrawItemState)) <> 0 Then
             e.Appearance.BackColor = Main.Main.workspace.styles.window.dropDownHighlightColor.ToColor
