@@ -322,6 +322,11 @@ Namespace Base
             If mBridgeTrader IsNot Nothing Then bridgeTrader.RecordTiming(screenName, category, variable, label, dateStart, dateEnd)
         End Sub
 
+        ''' <summary>Tells the trading server which screen the user is working in, with its size.</summary>
+        Public Sub RecordFormFocus(ByVal form As Forms.PTForm)
+            If mBridgeTrader IsNot Nothing Then bridgeTrader.RecordScreenView(form.ScreenName, form.Width, form.Height)
+        End Sub
+
 #End Region
 
 #Region "Prices"

@@ -148,7 +148,7 @@ Namespace Controls
             End Set
         End Property
 
-        Private Property IAccountManagerDataProvider_AccountOfficesCollection As System.Collections.Generic.IEnumerable(Of Models.PTAccountListItem) Implements IAccountManagerDataProvider(Of String).AccountOfficesCollection
+        Private Property AccountOfficesCollection As System.Collections.Generic.IEnumerable(Of Models.PTAccountListItem) Implements IAccountManagerDataProvider(Of String).AccountOfficesCollection
             Get
                 ' Returns Nothing when the data source is not a sequence of PTAccountListItem.
                 Return TryCast(cboOffices.DataSource, System.Collections.Generic.IEnumerable(Of Models.PTAccountListItem))
@@ -190,7 +190,7 @@ Namespace Controls
             End Set
         End Property
 
-        Private Property IAccountManagerDataProvider_PersonsCollection As System.Collections.Generic.IEnumerable(Of String) Implements IAccountManagerDataProvider(Of String).PersonsCollection
+        Private Property PersonsCollection As System.Collections.Generic.IEnumerable(Of String) Implements IAccountManagerDataProvider(Of String).PersonsCollection
             Get
                 Return cboPersons.Items.Cast(Of String)
             End Get
