@@ -60,9 +60,10 @@ Namespace Forms
                         "label.volatility.pricing.model.titlecase", "label.risk.manager.titlecase", "label.strategy.optimizer.titlecase")
             AddCommands(AddMenu("menu.dealer", DealerToolStrip), DealerToolStrip, "title.routes", "title.configurations")
             Dim settings As ToolStripMenuItem = AddMenu("menu.settings", SettingsToolStrip)
-            AddCommands(settings, SettingsToolStrip, "title.customize.display", "title.trading.defaults", "label.edit.lot.size.titlecase")
+            AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("title.customize.display"), AddressOf ShowPreferences)
+            AddCommands(settings, SettingsToolStrip, "title.trading.defaults", "label.edit.lot.size.titlecase")
             AddToolbarsMenu(settings)
-            AddCommand(AddMenu("menu.help", Nothing), Nothing, Main.Main.Strings.AboutTitle(Application.ProductName), Nothing)
+            AddCommand(AddMenu("menu.help", Nothing), Nothing, Main.Main.Strings.AboutTitle(Application.ProductName), AddressOf ShowAbout)
             For Each row As ToolStrip() In {New ToolStrip() {FileToolStrip, QuotesToolStrip, HistoryToolStrip},
                                             New ToolStrip() {AccountsToolStrip, OrdersToolStrip, ReportsToolStrip, ContractSpecToolStrip, ChartsToolStrip},
                                             New ToolStrip() {SettingsToolStrip, DealerToolStrip, DealFlowToolStrip, AdjustmentsToolStrip},
@@ -122,6 +123,20 @@ Namespace Forms
             Dim button As New ToolStripButton(item.Text) With {.Enabled = item.Enabled, .DisplayStyle = ToolStripItemDisplayStyle.Text}
             toolStrip.Items.Add(button)
             If click IsNot Nothing Then AddHandler button.Click, click
+        End Sub
+
+        ''' <summary>The product, its copyright and the modules the program has loaded.</summary>
+        Private Sub ShowAbout(ByVal sender As Object, ByVal e As EventArgs)
+            Using about As New PTFormAbout(False, False)
+                about.ShowDialog(Me)
+            End Using
+        End Sub
+
+        ''' <summary>Customise display, where it stood when it was last closed.</summary>
+        Private Sub ShowPreferences(ByVal sender As Object, ByVal e As EventArgs)
+            Using preferences As New PTFormPreferences(False, False) With {.workspaceWindow = Main.Main.workspace.preferencesForm}
+                preferences.ShowDialog(Me)
+            End Using
         End Sub
 
         ''' <summary>One checked item a tool strip: unchecking it hides the strip.</summary>
