@@ -107,7 +107,9 @@ Namespace Controls
         ''' Declares a column; CreateLayout shows it. bandPath names the bands above it (by
         ''' default one band named as the column); columnIndex places it among the shown columns
         ''' (-1: after those placed); customWidth fixes its width against best fits (-1: fitted);
-        ''' bestFitPaddingWidth widens its band after a best fit.
+        ''' bestFitPaddingWidth widens its band after a best fit. Whether cells take input is the
+        ''' view's (OptionsBehavior.Editable); editable, set for the product combo box column, asks
+        ''' nothing more of it.
         ''' </summary>
         Public Sub CreateDataColumn(ByVal name As String, ByVal type As Type, ByVal bandPath As String(), ByVal alignment As HorzAlignment,
                                     Optional ByVal cellType As ptGridColumnType = ptGridColumnType.Normal,
@@ -159,16 +161,10 @@ Namespace Controls
                     gc.AppearanceHeader.TextOptions.HAlignment = alignment
                     gc.DisplayFormat.FormatType = CType(dc.ExtendedProperties("formatType"), FormatType)
                     gc.DisplayFormat.FormatString = If(CStr(dc.ExtendedProperties("formatString")), "")
-                    Select Case CType(dc.ExtendedProperties("cellType"), ptGridColumnType)
-                        Case ptGridColumnType.Checkbox
-                            gc.ColumnEdit = New DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit
-                        Case ptGridColumnType.ProductCombobox
-                            gc.ColumnEdit = CreateProductComboBox()
-                        Case ptGridColumnType.NotShownInGrid
-                        Case Else
-                            shown.Add(dc)
-                    End Select
-                    If TypeOf gc.ColumnEdit Is DevExpress.XtraEditors.Repository.RepositoryItem Then shown.Add(dc)
+                    Dim cellType As ptGridColumnType = CType(dc.ExtendedProperties("cellType"), ptGridColumnType)
+                    If cellType = ptGridColumnType.Checkbox Then gc.ColumnEdit = New DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit
+                    If cellType = ptGridColumnType.ProductCombobox Then gc.ColumnEdit = CreateProductComboBox()
+                    If cellType <> ptGridColumnType.NotShownInGrid Then shown.Add(dc)
                     gc.Visible = False
                     Columns.Add(gc)
                     SetSummaryInfo(dc, gc)
