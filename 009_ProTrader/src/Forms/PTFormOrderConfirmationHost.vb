@@ -14,7 +14,7 @@ Namespace Forms
             mDetails.Columns.Add("", 120)
             mDetails.Columns.Add("", 220)
             Me.Controls.Add(mDetails)
-            Me.ClientSize = New Size(360, 120)
+            Me.ClientSize = New Size(480, 100)
         End Sub
 
         Protected Overrides ReadOnly Property DefaultTitle As String
@@ -37,6 +37,7 @@ Namespace Forms
                                          New String() {"col.time", confirmation.Time.ToString()}}
                 mDetails.Items.Add(New ListViewItem(New String() {mStrings.GetValue(row(0)), row(1)}))
             Next
+            mDetails.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
         End Sub
 
     End Class
