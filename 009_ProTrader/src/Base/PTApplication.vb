@@ -49,21 +49,25 @@ Namespace Base
             End Get
         End Property
 
-        Public ReadOnly Property BTRemotingClient As BTRemotingClient
+        ''' <summary>
+        ''' The trading link's remoting client (002's BTRemotingClient), untyped: the screens cast it
+        ''' or call its members late bound, such as its CConfiguration's GetConfigurationDisplay.
+        ''' </summary>
+        Public ReadOnly Property BTRemotingClient As Object
             Get
-                Return DirectCast(bridgeTrader.RemotingClient, BTRemotingClient)
+                Return bridgeTrader.RemotingClient
             End Get
         End Property
 
         Public ReadOnly Property ApplicationName As String
             Get
-                Return My.Application.Info.ProductName
+                Return Windows.Forms.Application.ProductName
             End Get
         End Property
 
         Public ReadOnly Property Copyright As String
             Get
-                Return My.Application.Info.Copyright
+                Return FileVersionInfo.GetVersionInfo(GetType(PTApplication).Assembly.Location).LegalCopyright
             End Get
         End Property
 
@@ -80,7 +84,7 @@ Namespace Base
             PTInternet.RaiseOnBeforeGetURL()
             Try
                 bridgeTrader.Login(ApplicationName, userName, password)
-                mRemotingClient = BTRemotingClient
+                mRemotingClient = DirectCast(bridgeTrader.RemotingClient, BTRemotingClient)
                 mPrices = DirectCast(bridgeTrader.ConfigureFxBRemote(), CPricesRemote)
             Catch
                 mBridgeTrader.Dispose()
@@ -156,7 +160,7 @@ Namespace Base
             Get
                 Dim list As New Dictionary(Of Integer, accountInfoStruct)
                 If mBridgeTrader Is Nothing Then Return list
-                Dim accounts As Hashtable = BTRemotingClient.GetAccounts()
+                Dim accounts As Hashtable = mRemotingClient.GetAccounts()
                 SyncLock accounts.SyncRoot
                     For Each entry As DictionaryEntry In accounts
                         list(CInt(entry.Key)) = CType(entry.Value, accountInfoStruct)
@@ -236,7 +240,7 @@ Namespace Base
 
         ''' <summary>The program's switches in the server's configuration of the user (category ProTrader): 1 is on.</summary>
         Private Function UserSetting(ByVal tag As String) As Boolean
-            Return BTRemotingClient.Configuration().GetConfigurationInt(UserNumber(), "", SettingsCategory, tag, 0) <> 0
+            Return mRemotingClient.Configuration().GetConfigurationInt(UserNumber(), "", SettingsCategory, tag, 0) <> 0
         End Function
 
         Private Const SettingsCategory As String = "ProTrader"

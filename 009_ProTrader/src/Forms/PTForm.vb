@@ -546,6 +546,10 @@ Namespace Forms
             nonNegative = 6
             positive = 14
             maxValue = 18
+            ''' <summary>A whole number of at least 0, such as a gap in pips.</summary>
+            VALIDATE_INT = required Or nonNegative
+            ''' <summary>An order size: above 0 and at most the maximum given.</summary>
+            VALIDATE_QUANTITY = required Or positive Or maxValue
         End Enum
 
         Public Shared Function IsDescendentOf(ByVal baseType As Type, ByVal ofType As Type) As Boolean

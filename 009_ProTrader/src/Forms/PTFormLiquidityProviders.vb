@@ -240,7 +240,7 @@ Public Class PTFormLiquidityProviders : Inherits PTForm
             matchrow("LPID") = lp.lpID
 
             Dim updaterow As New PTGridRow
-            UpdateRow(updaterow, lp)
+            Me.UpdateRow(updaterow, lp)
             rowsToMerge(lp.lpID) = New PTGridDEView.bulkMatchUpdateData(matchrow, updaterow, True)
 
         Next

@@ -58,10 +58,15 @@ Namespace Forms
             AddCommands(AddMenu("menu.charts", ChartsToolStrip), ChartsToolStrip, "menu.show.chart.titlecase")
             AddCommands(AddMenu("menu.tools", ToolsToolStrip), ToolsToolStrip, "label.option.calculator.titlecase", "label.margin.calculator.titlecase",
                         "label.volatility.pricing.model.titlecase", "label.risk.manager.titlecase", "label.strategy.optimizer.titlecase")
-            AddCommands(AddMenu("menu.dealer", DealerToolStrip), DealerToolStrip, "title.routes", "title.configurations")
+            Dim dealer As ToolStripMenuItem = AddMenu("menu.dealer", DealerToolStrip)
+            AddCommand(dealer, DealerToolStrip, Main.Main.Strings.GetValue("title.routes"),
+                       Sub() OpenPTFormInWorkspace(New PTFormLiquidityProviders(False, True), GetType(PTWorkspaceWinLiquidityProviders)))
+            AddCommand(dealer, DealerToolStrip, Main.Main.Strings.GetValue("title.configurations"),
+                       Sub() OpenPTFormInWorkspace(New PTFormConfiguration(False, True), GetType(PTWorkspaceWinConfiguration)))
             Dim settings As ToolStripMenuItem = AddMenu("menu.settings", SettingsToolStrip)
             AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("title.customize.display"), AddressOf ShowPreferences)
-            AddCommands(settings, SettingsToolStrip, "title.trading.defaults", "label.edit.lot.size.titlecase")
+            AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("title.trading.defaults"), Sub() ShowModal(New PTFormTradingDefaults(False, False)))
+            AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("label.edit.lot.size.titlecase"), Sub() ShowModal(New PTLotSizeEditDialog(False, False)))
             AddToolbarsMenu(settings)
             AddCommand(AddMenu("menu.help", Nothing), Nothing, Main.Main.Strings.AboutTitle(Application.ProductName), AddressOf ShowAbout)
             For Each row As ToolStrip() In {New ToolStrip() {FileToolStrip, QuotesToolStrip, HistoryToolStrip},
@@ -136,6 +141,13 @@ Namespace Forms
         Private Sub ShowPreferences(ByVal sender As Object, ByVal e As EventArgs)
             Using preferences As New PTFormPreferences(False, False) With {.workspaceWindow = Main.Main.workspace.preferencesForm}
                 preferences.ShowDialog(Me)
+            End Using
+        End Sub
+
+        ''' <summary>Shows the dialog over the main window, then disposes of it.</summary>
+        Private Sub ShowModal(ByVal dialog As Form)
+            Using dialog
+                dialog.ShowDialog(Me)
             End Using
         End Sub
 

@@ -37,7 +37,7 @@ Public Class PTFormTradingDefaults
     Protected Overrides Sub OnLoadCore()
         SetLanguage()
         mFormBorderStyle = Windows.Forms.FormBorderStyle.FixedDialog
-        mCurrentAcc = ProTrader.Main.Main.config.GetAccountInfo(PTUser.currentUser)
+        mCurrentAcc = ProTrader.Main.Main.config.GetAccountInfo(Base.PTUser.currentUser)
         TextBoxOrderSize.Text = mCurrentAcc.tradingDefaults.orderSize.ToString()
         TextBoxStopLimitGap.Text = mCurrentAcc.tradingDefaults.stopLimitGap.ToString()
         chkEnableBuyAndSellButtons.Checked = mCurrentAcc.tradingDefaults.buyAndSellEnabled

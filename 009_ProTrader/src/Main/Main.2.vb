@@ -33,7 +33,8 @@ Namespace Main
         End Sub
 
         ''' <summary>
-        ''' Logs in with the user and password given, asking for what is missing; a refusal is
+        ''' Logs in with the user and password given, asking for what is missing, while the
+        ''' please-wait window shows the connection and the symbols' prices loading; a refusal is
         ''' shown with the server's message and the prompt comes again. False when the user gives up.
         ''' </summary>
         Private Function LogIn(ByVal user As String, ByVal password As String) As Boolean
@@ -41,13 +42,30 @@ Namespace Main
                 If String.IsNullOrEmpty(user) OrElse password Is Nothing Then
                     If Not Forms.PTFormLogin.Ask(user, password) Then Return False
                 End If
-                Try
-                    ptApplication.Login(user, password)
-                    Return True
-                Catch ex As Exception
-                    MessageBox.Show(ex.Message, Strings.GetValue("title.login"), MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    password = Nothing
-                End Try
+                Dim refusal As String = Nothing
+                Using wait As New Forms.PTFormPleaseWait
+                    Dim progress As Base.PTApplication.OnPriceInitializationProgressEventHandler =
+                        Sub(caption, increment)
+                            wait.SetStatus(Forms.PTFormPleaseWait.PTFormPleaseWaitStatus.eStatusLoading)
+                            wait.percentageOfCompletion = Math.Min(100, wait.percentageOfCompletion + increment)
+                            Application.DoEvents()
+                        End Sub
+                    wait.Show()
+                    wait.SetStatus(Forms.PTFormPleaseWait.PTFormPleaseWaitStatus.eStatusConnecting)
+                    ' The log-in keeps this thread until it ends: the window is drawn first.
+                    Application.DoEvents()
+                    AddHandler ptApplication.OnPriceInitializationProgress, progress
+                    Try
+                        ptApplication.Login(user, password)
+                    Catch ex As Exception
+                        refusal = ex.Message
+                    Finally
+                        RemoveHandler ptApplication.OnPriceInitializationProgress, progress
+                    End Try
+                End Using
+                If refusal Is Nothing Then Return True
+                MessageBox.Show(refusal, Strings.GetValue("title.login"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                password = Nothing
             Loop
         End Function
 
