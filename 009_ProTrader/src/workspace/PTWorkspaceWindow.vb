@@ -73,9 +73,7 @@ Namespace workspace
 
         ''' <summary>
         ''' Every subclass in the program, for the XML serializer. Types that cannot load here (such
-        ''' as those built on WPF under Mono) are passed over. Only this namespace, where all of them
-        ''' are, is searched: under Mono, asking a screen that holds WPF controls for its base type
-        ''' leaves it, and My.Forms with it, unable to load.
+        ''' as those built on WPF under Mono) are passed over.
         ''' </summary>
         Friend Shared Function WindowTypes() As Type()
             Dim types As Type()
@@ -84,7 +82,7 @@ Namespace workspace
             Catch ex As Reflection.ReflectionTypeLoadException
                 types = ex.Types
             End Try
-            Return types.Where(Function(t) t IsNot Nothing AndAlso t.Namespace = GetType(PTWorkspaceWindow).Namespace AndAlso t.IsSubclassOf(GetType(PTWorkspaceWindow)) AndAlso Not t.IsAbstract).ToArray()
+            Return types.Where(Function(t) t IsNot Nothing AndAlso t.IsSubclassOf(GetType(PTWorkspaceWindow)) AndAlso Not t.IsAbstract).ToArray()
         End Function
 
     End Class
