@@ -141,16 +141,51 @@ Partial Public Class CBTAccount
     End Property
 
     ''' <summary>
-    ''' The margin of the account's filled positions in product, priced with the account's company
-    ''' prices for it around the underlying price (see CalculateSpanMargin).
+    ''' The margin of the account's filled positions in product, and of the new orders given, priced
+    ''' with the account's company prices for it around the underlying price (see CalculateSpanMargin).
     ''' </summary>
-    Public Function ProductMargin(ByVal product As String, ByVal prices As ICompanyPrices, ByVal underlying As Double) As Double
+    Public Function ProductMargin(ByVal product As String, ByVal prices As ICompanyPrices, ByVal underlying As Double, Optional ByVal newOrders As IEnumerable(Of IBTOpenPosition) = Nothing) As Double
         Dim container = OpenPositionsContainer
         Dim positions As List(Of IBTOpenPosition)
         SyncLock container.SyncRoot
             positions = container.SXnHLiZiPjyaBdrKehcQZQpPdOlbA(product).OfType(Of IBTOpenPosition).Where(Function(p) p.isFilled AndAlso p.AccountNumber = mAccountNumber).ToList()
         End SyncLock
+        If newOrders IsNot Nothing Then positions.AddRange(newOrders)
         Return CalculateSpanMargin(m_btl.SessionID, positions, prices, underlying)
+    End Function
+
+    ''' <summary>
+    ''' The account's balance as it would stand with the orders filled: its initial margin raised
+    ''' by what they add to the margin of their products, each order taken as a new position of the
+    ''' account at the product's mid price now, an option at its premium.
+    ''' </summary>
+    Public Function BalanceWithOrders(ByVal orders As IEnumerable(Of IOrderOpen)) As IBTAccountBalanceInfo
+        Dim added As Double = 0
+        For Each product As IGrouping(Of String, IOrderOpen) In orders.GroupBy(Function(o) o.Symbol)
+            Dim prices As ICompanyPrices = CType(m_btl, CBridgeTrader).BTConnector.AccountCompanyPrices(mAccountNumber, product.Key)
+            Dim underlying As Double = prices.Prices.PriceData(PriceValueTypes.Mid)
+            Dim newOrders As List(Of IBTOpenPosition) = product.Select(Function(o) NewOrderPosition(o, prices, underlying)).ToList()
+            added += ProductMargin(product.Key, prices, underlying, newOrders) - ProductMargin(product.Key, prices, underlying)
+        Next
+        Dim balance As CBTAccountBalanceInfo = CType(OpenPositionsContainer.OTVlgbmjgIKtlxAYgcZhmFkcClem(mAccountNumber), CBTAccountBalanceInfo)
+        Return balance.CreateWithAdjustments(0, added, 0, Nothing)
+    End Function
+
+    Private Function NewOrderPosition(ByVal order As IOrderOpen, ByVal prices As ICompanyPrices, ByVal underlying As Double) As IBTOpenPosition
+        Dim position As New CBTOpenPosition With {.NewOrder = True, .ReferenceOrder = order, .BTL = m_btl, .account_number = mAccountNumber,
+            .product = order.Symbol, .base_currency = m_btl.BaseCurrency, .txn_type = BridgeTraderTxnTypes.SpotTrade,
+            .buy_sell = If(order.BuyIndicator = BridgeTraderBuyIndicator.Buy, "B", "S"), .open_close = "O", .status = "F", .qty = order.Quantity,
+            .contract_size = If(order.ContractSizeOverride, prices.Settings.GetSAMData(SAMDataValues.lotSizeShares)),
+            .underlying_spot_price = underlying, .requested_price = underlying, .fill_price = underlying, .order_date = m_btl.ServerDateTime()}
+        Dim optionOrder As IOrderOpenOption = TryCast(order, IOrderOpenOption)
+        If optionOrder IsNot Nothing Then
+            position.txn_type = BridgeTraderTxnTypes.OptionTrade
+            position.option_type = optionOrder.OptionType
+            position.strike_price = optionOrder.Strike
+            position.expireDateStr = optionOrder.ExpireDate.ToString("yyyy-MM-dd HH:mm", Globalization.CultureInfo.InvariantCulture)
+            position.fill_price = position.OptionQuote.PriceData(If(position.isBuy, PriceValueTypes.Ask, PriceValueTypes.Bid))
+        End If
+        Return position
     End Function
 
     ''' <summary>The volatility scan range of the margin scenarios, in percent (setting "Volatility Scan Percent").</summary>

@@ -30,3 +30,15 @@ Friend Class MarginOutputParameters
 		Me.askBalanceInfo = askBalanceInfo
 	End Sub
 End Class
+
+''' <summary>
+''' The host's margin calculator of the FX tools: the order account's balance as it would stand
+''' after the sell orders (bid) and after the buy orders (ask), worked out at once on the caller's
+''' thread through the account's margin of new orders (002's CBTAccount.BalanceWithOrders).
+''' </summary>
+Friend Class MarginCalculatorExternalSynchronous
+	Public Function Calculate(input As MarginInputParameters) As MarginOutputParameters
+		Dim account As CBTAccount = CType(input.mOrderAccount, CBTAccount)
+		Return New MarginOutputParameters(account.BalanceWithOrders(input.mSellOrdersList.Cast(Of IOrderOpen)()), account.BalanceWithOrders(input.mBuyOrdersList.Cast(Of IOrderOpen)()))
+	End Function
+End Class

@@ -350,37 +350,51 @@ Namespace Base
                 Return mApplication.GetContractSize(personNumber, symbol)
             End Function
 
-            ''' <summary>The margin of orders not placed yet: the program holds no calculator for them so far.</summary>
+            ''' <summary>
+            ''' The person's account as it would stand after the sell orders (bid) and after the buy
+            ''' orders (ask), from the host's margin calculator; the user's own account when no
+            ''' person is given.
+            ''' </summary>
             Public Sub CalculateMargin(ByVal personNumber As String, ByVal sellOrders As Order(), ByVal buyOrders As Order(), ByRef bidBalanceInfo As IBTAccountBalanceInfo, ByRef askBalanceInfo As IBTAccountBalanceInfo) Implements IEvtaTroTraderService.CalculateMargin
-                Throw New NotSupportedException("The margin of orders not placed yet is not calculated")
+                Dim account As String = If(String.IsNullOrEmpty(personNumber), mApplication.bridgeTrader.UserID, personNumber)
+                Dim result As MarginOutputParameters = New MarginCalculatorExternalSynchronous().Calculate(New MarginInputParameters(
+                    New ArrayList(sellOrders.Select(AddressOf ProgramOrder).ToArray()), New ArrayList(buyOrders.Select(AddressOf ProgramOrder).ToArray()),
+                    mApplication.bridgeTrader.Accounts.GetAccount(account), account))
+                bidBalanceInfo = result.bidBalanceInfo
+                askBalanceInfo = result.askBalanceInfo
             End Sub
 
             ''' <summary>
-            ''' The tool's orders as the program's market orders (an option for a call or put, else
-            ''' spot), for the tool's account or else the user's own, handed on with Execute.
+            ''' The tool's orders as the program's market orders, for the tool's account or else the
+            ''' user's own, handed on with Execute.
             ''' </summary>
             Public Sub ExecuteOrders(ByVal orders As Order()) Implements IEvtaTroTraderService.ExecuteOrders
                 Dim programOrders As IOrders = New COrders
                 For Each item As Order In orders
-                    Dim order As IOrderOpen
-                    If item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call OrElse item.Type = EvtaTro.Tools.Common.UI.Data.Types.Put Then
-                        Dim optionOrder As IOrderOpenOption = New COrderOpenOption
-                        optionOrder.OptionType = If(item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call, BridgeTraderOptionType.Call, BridgeTraderOptionType.Put)
-                        optionOrder.Strike = item.Strike
-                        optionOrder.ExpireDate = item.Expiry
-                        order = optionOrder
-                    Else
-                        order = New COrderOpenSpot
-                    End If
-                    order.BuyIndicator = If(item.BuySell = EvtaTro.Tools.Common.UI.Data.BuySell.Buy, BridgeTraderBuyIndicator.Buy, BridgeTraderBuyIndicator.Sell)
-                    order.OrderType = BridgeTraderOrderType.MARKET
-                    order.Symbol = item.Symbol
-                    order.Quantity = item.Quantity
-                    order.PersonNumber = If(String.IsNullOrEmpty(item.PersonNumber), mApplication.bridgeTrader.UserID, item.PersonNumber)
-                    programOrders.Add(order)
+                    programOrders.Add(ProgramOrder(item))
                 Next
                 RaiseEvent Execute(programOrders, EventArgs.Empty)
             End Sub
+
+            ''' <summary>A tool's order as the program's market order: an option for a call or put, else spot.</summary>
+            Private Function ProgramOrder(ByVal item As Order) As IOrderOpen
+                Dim order As IOrderOpen
+                If item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call OrElse item.Type = EvtaTro.Tools.Common.UI.Data.Types.Put Then
+                    Dim optionOrder As IOrderOpenOption = New COrderOpenOption
+                    optionOrder.OptionType = If(item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call, BridgeTraderOptionType.Call, BridgeTraderOptionType.Put)
+                    optionOrder.Strike = item.Strike
+                    optionOrder.ExpireDate = item.Expiry
+                    order = optionOrder
+                Else
+                    order = New COrderOpenSpot
+                End If
+                order.BuyIndicator = If(item.BuySell = EvtaTro.Tools.Common.UI.Data.BuySell.Buy, BridgeTraderBuyIndicator.Buy, BridgeTraderBuyIndicator.Sell)
+                order.OrderType = BridgeTraderOrderType.MARKET
+                order.Symbol = item.Symbol
+                order.Quantity = item.Quantity
+                order.PersonNumber = If(String.IsNullOrEmpty(item.PersonNumber), mApplication.bridgeTrader.UserID, item.PersonNumber)
+                Return order
+            End Function
         End Class
 
         Public Sub RecordTiming(ByVal screenName As String, ByVal category As String, ByVal variable As String, ByVal label As String, ByVal dateStart As Date, ByVal dateEnd As Date)

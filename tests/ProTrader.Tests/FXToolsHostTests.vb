@@ -1,0 +1,69 @@
+Imports BridgeTraderInterfaces
+Imports EvtaTro.Tools.Common.Data
+Imports EvtaTro.Tools.Common.UI.Data
+Imports FxBPricesInterfaces
+Imports ProTrader.Base
+Imports Xunit
+
+''' <summary>
+''' The FX tools as the program hosts them, logged in to the stand-in trading server: the host's
+''' margin calculator.
+''' </summary>
+Public Class FXToolsHostTests
+    Implements IClassFixture(Of TradingServerTests.StandIn)
+
+    Private ReadOnly _standIn As TradingServerTests.StandIn
+
+    Public Sub New(standIn As TradingServerTests.StandIn)
+        _standIn = standIn
+    End Sub
+
+    ''' <summary>The program's side, in the client's application domain.</summary>
+    Public Class Program
+        Inherits MarshalByRefObject
+
+        Private Const Eur As String = "EUR" & FxBPrices.CExchangeRate.CExchangeRate_Base & "USD"
+        Private ReadOnly _application As New PTApplication
+
+        ''' <summary>
+        ''' With a 2% spot margin and lots of 100000 in account 1001's pricing settings of EUR/USD:
+        ''' the account's initial margin and cash excess now, after selling (bid) and after buying
+        ''' (ask) a spot lot as the margin calculator asks for them, and the pair's mid.
+        ''' </summary>
+        Public Function SpotLotMargin() As Double()
+            _application.Login("trader", "trader1")
+            Try
+                Dim settings As ICompanySettings = CType(_application.bridgeTrader, CBridgeTrader).AccountCompanyPrices("1001", Eur).Settings
+                settings.setSAMData(SAMDataValues.DefaultMarginPercentSpot, 2)
+                settings.setSAMData(SAMDataValues.lotSizeShares, 100000)
+                Dim service = _application.GetFxBTraderService()
+                Dim now As IBTAccountBalanceInfo = CType(_application.bridgeTrader.Accounts.GetAccount("1001").Balances()(0), IBTAccountBalanceInfo)
+                Dim bid As IBTAccountBalanceInfo = Nothing, ask As IBTAccountBalanceInfo = Nothing
+                service.CalculateMargin("1001", {Lot(BuySell.Sell)}, {Lot(BuySell.Buy)}, bid, ask)
+                Return {now.InitialMargin, now.CashExcess, bid.InitialMargin, bid.CashExcess, ask.InitialMargin, ask.CashExcess,
+                        _application.GetCurrentPrice(Eur).Prices.PriceData(PriceValueTypes.Mid)}
+            Finally
+                _application.Logoff()
+            End Try
+        End Function
+
+        Private Shared Function Lot(side As BuySell) As Order
+            Return New Order With {.PersonNumber = "1001", .Symbol = Eur, .BuySell = side, .Type = Types.Cash, .Quantity = 1}
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' The worst of the margin scenarios of one lot is the full move against it, 2% of its value,
+    ''' on either side; the cash excess falls by as much.
+    ''' </summary>
+    <Fact>
+    Public Sub TheMarginCalculatorAddsTheOrdersMarginToTheAccountsOnEitherSide()
+        Dim result As Double() = _standIn.InClientDomain(Of Program)().SpotLotMargin()
+        Dim lotMargin As Double = 0.02 * result(6) * 100000
+        For Each side As Integer In {2, 4}
+            Assert.InRange(result(side) - result(0), lotMargin - 5, lotMargin + 5)
+            Assert.Equal(result(1) - (result(side) - result(0)), result(side + 1), 2)
+        Next
+    End Sub
+
+End Class
