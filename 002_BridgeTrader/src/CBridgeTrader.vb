@@ -72,6 +72,8 @@ Partial Public Class CBridgeTrader
         mnDefaultInterval = 60000
         ' 600000 ms is ten minutes.
         nTimeoutMilliSec = 600000
+        ' Reports wait as long as the other requests until the host sets their own timeout.
+        _timeoutReports = nTimeoutMilliSec
         msMinimumServerVersion = MINIMUMSERVERVERSION
         mcFXCalendar = fxCalendar
         ' Days are loaded once here, and then again on every DaysReloaded event.

@@ -269,8 +269,8 @@ Namespace Base
 
         ''' <summary>
         ''' The browser environment of the reports screen, made on its first use with its data in
-        ''' the program's data folder. Under Mono no browser can be made, and nothing asks for it
-        ''' before that screen.
+        ''' the program's data folder; Nothing where no WebView2 browser can be made (under Mono,
+        ''' which has no WebView2 runtime). Nothing asks for it before that screen.
         ''' </summary>
         Public ReadOnly Property WV2Environment As CoreWebView2Environment
             Get
@@ -281,6 +281,7 @@ Namespace Base
                         Windows.Forms.Application.DoEvents()
                         Threading.Thread.Sleep(10)
                     Loop
+                    If creating.IsFaulted Then Return Nothing
                     mWV2Environment = creating.Result
                 End If
                 Return mWV2Environment
@@ -290,6 +291,11 @@ Namespace Base
         ''' <summary>A report browser asks for the site's pages as the trading link does, with its user agent.</summary>
         Public Sub InitializeWebView2(ByVal browser As Microsoft.Web.WebView2.WinForms.WebView2)
             browser.CoreWebView2.Settings.UserAgent = mBridgeTrader.GetUserAgent()
+        End Sub
+
+        ''' <summary>The same for the stand-in that shows a report's text where no WebView2 browser can be made.</summary>
+        Public Sub InitializeWebView2(ByVal browser As WebView2Text.TextWebView2)
+            browser.UserAgent = mBridgeTrader.GetUserAgent()
         End Sub
 
 #End Region

@@ -53,8 +53,10 @@ Namespace Forms
             AddCommands(AddMenu("menu.accounts", AccountsToolStrip), AccountsToolStrip, "title.accounts", "title.account.summary", "title.open.positions")
             AddCommands(AddMenu("menu.orders", OrdersToolStrip), OrdersToolStrip, "title.order.form", "title.alerts")
             Dim reports As ToolStripMenuItem = AddMenu("menu.reports", ReportsToolStrip)
-            AddCommands(reports, ReportsToolStrip, "title.reports")
-            AddCommands(reports, ContractSpecToolStrip, "ttip.tool.bar.button.report.contract.spec")
+            AddCommand(reports, ReportsToolStrip, Main.Main.Strings.GetValue("title.reports"),
+                       Sub() OpenPTFormInWorkspace(New PTFormReports(False, True), GetType(PTWorkspaceWinReports)))
+            AddCommand(reports, ContractSpecToolStrip, Main.Main.Strings.GetValue("ttip.tool.bar.button.report.contract.spec"),
+                       Sub() OpenPTFormInWorkspace(New PTFormReports(False, True) With {.contractSpecification = True}, GetType(PTWorkspaceWinReports)))
             AddCommands(AddMenu("menu.charts", ChartsToolStrip), ChartsToolStrip, "menu.show.chart.titlecase")
             AddCommands(AddMenu("menu.tools", ToolsToolStrip), ToolsToolStrip, "label.option.calculator.titlecase", "label.margin.calculator.titlecase",
                         "label.volatility.pricing.model.titlecase", "label.risk.manager.titlecase", "label.strategy.optimizer.titlecase")

@@ -3,7 +3,7 @@ Imports BridgeTraderInterfaces
 Imports ProTrader.Base.PTReports
 Imports ProTrader.Main
 Imports ProTrader.Base
-Imports ProTrader.Models
+Imports Models
 Imports Microsoft.Web.WebView2.Core
 
 Namespace Forms
@@ -24,6 +24,8 @@ Public Class PTFormReports
     Dim mPreviousLocationName As String
     Private mHyperlink As String
     Private mReportURL As String
+    ' Shows the report's text in the browser's place where no WebView2 browser can be made.
+    Private WithEvents mTextBrowser As WebView2Text.TextWebView2
 #End Region
 
 #Region "Initialization"
@@ -257,7 +259,11 @@ Public Class PTFormReports
             RequestTimer.Enabled = True
             ' The browser gets the URL from PTInternet.GetUniqueURL, while mReportURL keeps the
             ' plain URL for error messages.
-            ptWebBrowser.Source = New Uri(PTInternet.GetUniqueURL(URL))
+            If mTextBrowser IsNot Nothing Then
+                mTextBrowser.Source = New Uri(PTInternet.GetUniqueURL(URL))
+            Else
+                ptWebBrowser.Source = New Uri(PTInternet.GetUniqueURL(URL))
+            End If
         Else
             EnableButtons(True)
         End If
@@ -301,7 +307,15 @@ Public Class PTFormReports
     Private Sub DoOnCreate()
         ' Not awaited; CoreWebView2 stays Nothing until it completes, so Print and the popup hook
         ' depend on a finished init.
-        ptWebBrowser.EnsureCoreWebView2Async(Main.ptApplication.WV2Environment)
+        If Main.ptApplication.WV2Environment Is Nothing Then
+            ' No WebView2 browser can be made here (under Mono): the stand-in takes its place.
+            mTextBrowser = New WebView2Text.TextWebView2 With {.Dock = DockStyle.Fill}
+            Main.ptApplication.InitializeWebView2(mTextBrowser)
+            PanelBrowser.Controls.Remove(ptWebBrowser)
+            PanelBrowser.Controls.Add(mTextBrowser)
+        Else
+            ptWebBrowser.EnsureCoreWebView2Async(Main.ptApplication.WV2Environment)
+        End If
         InitializeAccountSelector(AccountSelector, ToolTip)
         mAccountManager = AccountSelector.AccountManager
         With mAccountManager
@@ -399,6 +413,7 @@ Public Class PTFormReports
     Protected Overrides Sub CancelOperationUI()
         Cursor = Cursors.Default
         ptWebBrowser.Stop()
+        mTextBrowser?.Stop()
         EnableButtons(True)
     End Sub
 #End Region
@@ -529,19 +544,27 @@ Public Class PTFormReports
     End Sub
 
     Private Sub ptWebBrowser_NavigationCompleted(ByVal sender As Object, ByVal e As CoreWebView2NavigationCompletedEventArgs) Handles ptWebBrowser.NavigationCompleted
-        If e.IsSuccess Then
+        NavigationCompleted(e.IsSuccess, e.WebErrorStatus, e.HttpStatusCode, ptWebBrowser.CoreWebView2.DocumentTitle, ptWebBrowser.Source)
+    End Sub
+
+    Private Sub mTextBrowser_NavigationCompleted(ByVal sender As Object, ByVal e As WebView2Text.TextNavigationCompletedEventArgs) Handles mTextBrowser.NavigationCompleted
+        NavigationCompleted(e.IsSuccess, e.WebErrorStatus, e.HttpStatusCode, mTextBrowser.DocumentTitle, mTextBrowser.Source)
+    End Sub
+
+    Private Sub NavigationCompleted(ByVal isSuccess As Boolean, ByVal webError As CoreWebView2WebErrorStatus, ByVal httpCode As Integer, ByVal documentTitle As String, ByVal source As Uri)
+        If isSuccess Then
             ' Buttons are re-enabled here only when a non-empty recorded title differs from the
             ' new one. The first page after a cleared location only records its title.
-            If mPreviousLocationName <> "" And mPreviousLocationName <> ptWebBrowser.CoreWebView2.DocumentTitle Then
+            If mPreviousLocationName <> "" And mPreviousLocationName <> documentTitle Then
                 EnableButtons(True)
             End If
 
             ' A blank page is not recorded, so it never counts as the previous location.
-            If Not ptWebBrowser.CoreWebView2.DocumentTitle.Equals("about:blank") Then
-                mPreviousLocationName = ptWebBrowser.CoreWebView2.DocumentTitle
+            If Not documentTitle.Equals("about:blank") Then
+                mPreviousLocationName = documentTitle
             End If
         Else
-            AlertBrowserError(e.WebErrorStatus, e.HttpStatusCode, ptWebBrowser.Source.ToString())
+            AlertBrowserError(webError, httpCode, source.ToString())
         End If
 
         ' After is raised on success and failure alike. Before is raised both in
@@ -566,6 +589,7 @@ Public Class PTFormReports
     Private Sub PTFormReports_FormClosing(ByVal sender As Object, ByVal e As CancelEventArgs) Handles Me.FormClosing
         Try
             ptWebBrowser.Stop()
+            mTextBrowser?.Stop()
             ' The timer is stopped so it cannot fire once the form is closing.
             RequestTimer.Enabled = False
         Catch ex As Exception

@@ -97,9 +97,20 @@ Namespace workspace
         Inherits PTWorkspaceWindow
     End Class
 
-    ''' <summary>A reports window.</summary>
+    ''' <summary>A reports window, and whether it shows the contract specifications.</summary>
     Public Class PTWorkspaceWinReports
         Inherits PTWorkspaceWindow
+
+        Public contractSpecification As Boolean
+
+        Protected Overrides Function CreateFormCore() As Form
+            Return New Forms.PTFormReports(True, True) With {.contractSpecification = contractSpecification}
+        End Function
+
+        Public Overrides Sub SetFrom(ByRef source As Form)
+            MyBase.SetFrom(source)
+            contractSpecification = CType(source, Forms.PTFormReports).contractSpecification
+        End Sub
     End Class
 
     ''' <summary>A chart window.</summary>
