@@ -103,13 +103,17 @@ Namespace workspace
 
         Public contractSpecification As Boolean
 
-        Protected Overrides Function CreateFormCore() As Form
-            Return New Forms.PTFormReports(True, True) With {.contractSpecification = contractSpecification}
-        End Function
+        ''' <summary>A window kept as the contract specifications opens as them again.</summary>
+        Protected Overrides Sub CopyToCore(ByVal target As Form)
+            MyBase.CopyToCore(target)
+            Dim reports As Forms.PTFormReports = TryCast(target, Forms.PTFormReports)
+            If reports IsNot Nothing AndAlso contractSpecification Then reports.contractSpecification = True
+        End Sub
 
         Public Overrides Sub SetFrom(ByRef source As Form)
             MyBase.SetFrom(source)
-            contractSpecification = CType(source, Forms.PTFormReports).contractSpecification
+            Dim reports As Forms.PTFormReports = TryCast(source, Forms.PTFormReports)
+            If reports IsNot Nothing Then contractSpecification = reports.contractSpecification
         End Sub
     End Class
 
