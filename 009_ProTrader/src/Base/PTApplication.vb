@@ -269,8 +269,8 @@ Namespace Base
 
         ''' <summary>
         ''' The browser environment of the reports screen, made on its first use with its data in
-        ''' the program's data folder. Under Mono no browser can be made, and nothing asks for it
-        ''' before that screen.
+        ''' the program's data folder; Nothing where no WebView2 browser can be made (under Mono,
+        ''' which has no WebView2 runtime). Nothing asks for it before that screen.
         ''' </summary>
         Public ReadOnly Property WV2Environment As CoreWebView2Environment
             Get
@@ -281,6 +281,7 @@ Namespace Base
                         Windows.Forms.Application.DoEvents()
                         Threading.Thread.Sleep(10)
                     Loop
+                    If creating.IsFaulted Then Return Nothing
                     mWV2Environment = creating.Result
                 End If
                 Return mWV2Environment
@@ -290,6 +291,11 @@ Namespace Base
         ''' <summary>A report browser asks for the site's pages as the trading link does, with its user agent.</summary>
         Public Sub InitializeWebView2(ByVal browser As Microsoft.Web.WebView2.WinForms.WebView2)
             browser.CoreWebView2.Settings.UserAgent = mBridgeTrader.GetUserAgent()
+        End Sub
+
+        ''' <summary>The same for the stand-in that shows a report's text where no WebView2 browser can be made.</summary>
+        Public Sub InitializeWebView2(ByVal browser As WebView2Text.TextWebView2)
+            browser.UserAgent = mBridgeTrader.GetUserAgent()
         End Sub
 
 #End Region
@@ -350,37 +356,51 @@ Namespace Base
                 Return mApplication.GetContractSize(personNumber, symbol)
             End Function
 
-            ''' <summary>The margin of orders not placed yet: the program holds no calculator for them so far.</summary>
+            ''' <summary>
+            ''' The person's account as it would stand after the sell orders (bid) and after the buy
+            ''' orders (ask), from the host's margin calculator; the user's own account when no
+            ''' person is given.
+            ''' </summary>
             Public Sub CalculateMargin(ByVal personNumber As String, ByVal sellOrders As Order(), ByVal buyOrders As Order(), ByRef bidBalanceInfo As IBTAccountBalanceInfo, ByRef askBalanceInfo As IBTAccountBalanceInfo) Implements IEvtaTroTraderService.CalculateMargin
-                Throw New NotSupportedException("The margin of orders not placed yet is not calculated")
+                Dim account As String = If(String.IsNullOrEmpty(personNumber), mApplication.bridgeTrader.UserID, personNumber)
+                Dim result As MarginOutputParameters = New MarginCalculatorExternalSynchronous().Calculate(New MarginInputParameters(
+                    New ArrayList(sellOrders.Select(AddressOf ProgramOrder).ToArray()), New ArrayList(buyOrders.Select(AddressOf ProgramOrder).ToArray()),
+                    mApplication.bridgeTrader.Accounts.GetAccount(account), account))
+                bidBalanceInfo = result.bidBalanceInfo
+                askBalanceInfo = result.askBalanceInfo
             End Sub
 
             ''' <summary>
-            ''' The tool's orders as the program's market orders (an option for a call or put, else
-            ''' spot), for the tool's account or else the user's own, handed on with Execute.
+            ''' The tool's orders as the program's market orders, for the tool's account or else the
+            ''' user's own, handed on with Execute.
             ''' </summary>
             Public Sub ExecuteOrders(ByVal orders As Order()) Implements IEvtaTroTraderService.ExecuteOrders
                 Dim programOrders As IOrders = New COrders
                 For Each item As Order In orders
-                    Dim order As IOrderOpen
-                    If item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call OrElse item.Type = EvtaTro.Tools.Common.UI.Data.Types.Put Then
-                        Dim optionOrder As IOrderOpenOption = New COrderOpenOption
-                        optionOrder.OptionType = If(item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call, BridgeTraderOptionType.Call, BridgeTraderOptionType.Put)
-                        optionOrder.Strike = item.Strike
-                        optionOrder.ExpireDate = item.Expiry
-                        order = optionOrder
-                    Else
-                        order = New COrderOpenSpot
-                    End If
-                    order.BuyIndicator = If(item.BuySell = EvtaTro.Tools.Common.UI.Data.BuySell.Buy, BridgeTraderBuyIndicator.Buy, BridgeTraderBuyIndicator.Sell)
-                    order.OrderType = BridgeTraderOrderType.MARKET
-                    order.Symbol = item.Symbol
-                    order.Quantity = item.Quantity
-                    order.PersonNumber = If(String.IsNullOrEmpty(item.PersonNumber), mApplication.bridgeTrader.UserID, item.PersonNumber)
-                    programOrders.Add(order)
+                    programOrders.Add(ProgramOrder(item))
                 Next
                 RaiseEvent Execute(programOrders, EventArgs.Empty)
             End Sub
+
+            ''' <summary>A tool's order as the program's market order: an option for a call or put, else spot.</summary>
+            Private Function ProgramOrder(ByVal item As Order) As IOrderOpen
+                Dim order As IOrderOpen
+                If item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call OrElse item.Type = EvtaTro.Tools.Common.UI.Data.Types.Put Then
+                    Dim optionOrder As IOrderOpenOption = New COrderOpenOption
+                    optionOrder.OptionType = If(item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call, BridgeTraderOptionType.Call, BridgeTraderOptionType.Put)
+                    optionOrder.Strike = item.Strike
+                    optionOrder.ExpireDate = item.Expiry
+                    order = optionOrder
+                Else
+                    order = New COrderOpenSpot
+                End If
+                order.BuyIndicator = If(item.BuySell = EvtaTro.Tools.Common.UI.Data.BuySell.Buy, BridgeTraderBuyIndicator.Buy, BridgeTraderBuyIndicator.Sell)
+                order.OrderType = BridgeTraderOrderType.MARKET
+                order.Symbol = item.Symbol
+                order.Quantity = item.Quantity
+                order.PersonNumber = If(String.IsNullOrEmpty(item.PersonNumber), mApplication.bridgeTrader.UserID, item.PersonNumber)
+                Return order
+            End Function
         End Class
 
         Public Sub RecordTiming(ByVal screenName As String, ByVal category As String, ByVal variable As String, ByVal label As String, ByVal dateStart As Date, ByVal dateEnd As Date)

@@ -97,9 +97,24 @@ Namespace workspace
         Inherits PTWorkspaceWindow
     End Class
 
-    ''' <summary>A reports window.</summary>
+    ''' <summary>A reports window, and whether it shows the contract specifications.</summary>
     Public Class PTWorkspaceWinReports
         Inherits PTWorkspaceWindow
+
+        Public contractSpecification As Boolean
+
+        ''' <summary>A window kept as the contract specifications opens as them again.</summary>
+        Protected Overrides Sub CopyToCore(ByVal target As Form)
+            MyBase.CopyToCore(target)
+            Dim reports As Forms.PTFormReports = TryCast(target, Forms.PTFormReports)
+            If reports IsNot Nothing AndAlso contractSpecification Then reports.contractSpecification = True
+        End Sub
+
+        Public Overrides Sub SetFrom(ByRef source As Form)
+            MyBase.SetFrom(source)
+            Dim reports As Forms.PTFormReports = TryCast(source, Forms.PTFormReports)
+            If reports IsNot Nothing Then contractSpecification = reports.contractSpecification
+        End Sub
     End Class
 
     ''' <summary>A chart window.</summary>
