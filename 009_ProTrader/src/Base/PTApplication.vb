@@ -307,6 +307,13 @@ Namespace Base
             Return bridgeTrader.ServerDateTime()
         End Function
 
+        ''' <summary>The first day of the pricing server's historic prices (the program's DatePricesBegan setting).</summary>
+        Public ReadOnly Property DatePricesBegan As Date
+            Get
+                Return Date.Parse(Configuration.ConfigurationManager.AppSettings("DatePricesBegan"), CultureInfo.InvariantCulture)
+            End Get
+        End Property
+
         Private mTraderService As TraderService
 
         ''' <summary>The trading server as the FX tools see it.</summary>
@@ -416,9 +423,12 @@ Namespace Base
 
 #Region "Prices"
 
-        ''' <summary>The company prices of the user's account for the symbol, kept up to date by the pricing server.</summary>
+        ''' <summary>
+        ''' The company prices of the user's account for the symbol (given by either name; the
+        ''' screens read it from their grids' long names), kept up to date by the pricing server.
+        ''' </summary>
         Public Function GetCurrentPrice(ByVal symbol As String) As ICompanyPrices
-            Return mPrices.AccountCompanyPrices(bridgeTrader.UserID, symbol)
+            Return mPrices.AccountCompanyPrices(bridgeTrader.UserID, If(Models.Application.ApplicationModel.SymbolShortName(symbol), symbol))
         End Function
 
         ''' <summary>The pricing settings of the tenor's expiry.</summary>

@@ -107,7 +107,7 @@ Public Class PTFormChartQuoteDisclaimer : Inherits PTForm
             mStrings.GetValue("paragraph.chart.quote.disclaimer.3"), _
             "", _
             mStrings.GetValueWithParms("paragraph.chart.quote.disclaimer.4", parms), _
-            Nothing
+            ""
         }
         With Me.RichTextBox
             .SelectionStart = 0

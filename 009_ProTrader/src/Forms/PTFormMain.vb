@@ -48,8 +48,15 @@ Namespace Forms
             AddCommands(FileMenuItem, FileToolStrip, "title.new.workspace")
             FileMenuItem.DropDownItems.Add(New ToolStripSeparator)
             AddCommand(FileMenuItem, Nothing, Main.Main.Strings.GetValue("menu.exit"), Sub() Close())
-            AddCommands(AddMenu("menu.quotes", QuotesToolStrip), QuotesToolStrip, "title.cash.control", "title.option.quotes", "title.option.quotes.sheet")
-            AddCommands(AddMenu("menu.history", HistoryToolStrip), HistoryToolStrip, "title.close.cancelled.positions", "title.historic.cash.quotes", "title.historic.option.quotes")
+            Dim quotes As ToolStripMenuItem = AddMenu("menu.quotes", QuotesToolStrip)
+            AddCommand(quotes, QuotesToolStrip, Main.Main.Strings.GetValue("title.cash.quotes"),
+                       Sub() OpenPTFormInWorkspace(New PTFormCashQuotes(False, True), GetType(PTWorkspaceWinCashQuotes)))
+            AddCommands(quotes, QuotesToolStrip, "title.option.quotes", "title.option.quotes.sheet")
+            Dim history As ToolStripMenuItem = AddMenu("menu.history", HistoryToolStrip)
+            AddCommands(history, HistoryToolStrip, "title.close.cancelled.positions")
+            AddCommand(history, HistoryToolStrip, Main.Main.Strings.GetValue("title.historic.cash.quotes"),
+                       Sub() OpenPTFormInWorkspace(New PTFormHistoricalCashQuote(False, True), GetType(PTWorkspaceWinHistoricalCashQuotes)))
+            AddCommands(history, HistoryToolStrip, "title.historic.option.quotes")
             AddCommands(AddMenu("menu.accounts", AccountsToolStrip), AccountsToolStrip, "title.accounts", "title.account.summary", "title.open.positions")
             AddCommands(AddMenu("menu.orders", OrdersToolStrip), OrdersToolStrip, "title.order.form", "title.alerts")
             Dim reports As ToolStripMenuItem = AddMenu("menu.reports", ReportsToolStrip)
@@ -57,7 +64,7 @@ Namespace Forms
                        Sub() OpenPTFormInWorkspace(New PTFormReports(False, True), GetType(PTWorkspaceWinReports)))
             AddCommand(reports, ContractSpecToolStrip, Main.Main.Strings.GetValue("ttip.tool.bar.button.report.contract.spec"),
                        Sub() OpenPTFormInWorkspace(New PTFormReports(False, True) With {.contractSpecification = True}, GetType(PTWorkspaceWinReports)))
-            AddCommands(AddMenu("menu.charts", ChartsToolStrip), ChartsToolStrip, "menu.show.chart.titlecase")
+            AddCommand(AddMenu("menu.charts", ChartsToolStrip), ChartsToolStrip, Main.Main.Strings.GetValue("menu.show.chart.titlecase"), AddressOf ShowChart)
             AddCommands(AddMenu("menu.tools", ToolsToolStrip), ToolsToolStrip, "label.option.calculator.titlecase", "label.margin.calculator.titlecase",
                         "label.volatility.pricing.model.titlecase", "label.risk.manager.titlecase", "label.strategy.optimizer.titlecase")
             Dim dealer As ToolStripMenuItem = AddMenu("menu.dealer", DealerToolStrip)
@@ -144,6 +151,15 @@ Namespace Forms
             Using preferences As New PTFormPreferences(False, False) With {.workspaceWindow = Main.Main.workspace.preferencesForm}
                 preferences.ShowDialog(Me)
             End Using
+        End Sub
+
+        ''' <summary>The company's products, under the mouse: the one picked opens its daily chart.</summary>
+        Private Sub ShowChart(ByVal sender As Object, ByVal e As EventArgs)
+            Dim products As New ContextMenuStrip
+            For Each symbol As Models.PTListItem(Of String) In Main.Main.ptApplication.companySymbols
+                products.Items.Add(symbol.display, Nothing, Sub() Utilities.PTChartManager.LaunchChart(symbol.value, Models.PriceBarDurationCommandIDs.Daily))
+            Next
+            products.Show(Cursor.Position)
         End Sub
 
         ''' <summary>Shows the dialog over the main window, then disposes of it.</summary>

@@ -117,9 +117,30 @@ Namespace workspace
         End Sub
     End Class
 
-    ''' <summary>A chart window.</summary>
+    ''' <summary>A chart window: its symbol, bar length and number of bars.</summary>
     Public Class PTWorkspaceWinChartFX
         Inherits PTWorkspaceWindow
+
+        Public symbol As String
+        Public priceBarDuration As Models.PriceBarDurationCommandIDs
+        Public bars As Integer
+
+        Protected Overrides Sub CopyToCore(ByVal target As Form)
+            MyBase.CopyToCore(target)
+            Dim chart As Forms.PTFormChartFX = CType(target, Forms.PTFormChartFX)
+            If symbol Is Nothing Then Return
+            chart.Symbol = symbol
+            chart.PriceBarDurationID = priceBarDuration
+            chart.Bars = bars
+        End Sub
+
+        Public Overrides Sub SetFrom(ByRef source As Form)
+            MyBase.SetFrom(source)
+            Dim chart As Forms.PTFormChartFX = CType(source, Forms.PTFormChartFX)
+            symbol = chart.Symbol
+            priceBarDuration = chart.PriceBarDurationID
+            bars = chart.Bars
+        End Sub
     End Class
 
     ''' <summary>An LP configuration window.</summary>

@@ -22,16 +22,23 @@ Namespace workspace
             Return Guid.NewGuid()
         End Function
 
-        ''' <summary>Adds a window of windowType for a form opened by the user.</summary>
+        ''' <summary>
+        ''' Adds a window of windowType for a form opened by the user. The form is tied to it once
+        ''' loaded: it loads as a new form, without a workspace window.
+        ''' </summary>
         Public Sub AddForm(ByVal form As Form, ByVal windowType As Type, ByVal id As Guid)
             Dim window As PTWorkspaceWindow = CType(Activator.CreateInstance(windowType), PTWorkspaceWindow)
             window.id = id
             window.formType = PTWorkspaceWindow.FormTypeName(form)
             windows.Add(window)
             Track(window, form)
+            AddHandler form.Load, Sub() window.Attach(form)
         End Sub
 
-        ''' <summary>Opens the form of each window the user may see, and hands it to display with its id.</summary>
+        ''' <summary>
+        ''' Opens the form of each window the user may see, and hands it to display with its id; a
+        ''' screen, once loaded, gets OnWorkspaceLoad.
+        ''' </summary>
         Public Sub OpenForms(ByVal display As Action(Of Form, Guid))
             loading = True
             Try
@@ -39,6 +46,8 @@ Namespace workspace
                     If window.IsWindowEnabled Then
                         Dim form As Form = window.CreateForm()
                         Track(window, form)
+                        Dim screen As Forms.PTForm = TryCast(form, Forms.PTForm)
+                        If screen IsNot Nothing Then AddHandler screen.Load, Sub() screen.OnWorkspaceLoad()
                         display(form, window.id)
                     End If
                 Next
@@ -62,7 +71,6 @@ Namespace workspace
         End Sub
 
         Private Sub Track(ByVal window As PTWorkspaceWindow, ByVal form As Form)
-            window.Attach(form)
             mForms(window) = form
             AddHandler form.FormClosed, Sub()
                                             mForms.Remove(window)

@@ -1,0 +1,104 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports FxBPricesInterfaces
+Imports ProTrader.config
+Imports ProTrader.Forms
+Imports ProTrader.workspace
+Imports Xunit
+
+''' <summary>
+''' The quote screens as the main window opens them, logged in to the stand-in trading server: the
+''' cash quotes follow the prices.
+''' </summary>
+Public Class QuoteScreensTests
+    Implements IClassFixture(Of TradingServerTests.StandIn)
+
+    Private ReadOnly _standIn As TradingServerTests.StandIn
+
+    Public Sub New(standIn As TradingServerTests.StandIn)
+        _standIn = standIn
+    End Sub
+
+    ''' <summary>The program, in the client's application domain.</summary>
+    Public Class Program
+        Inherits MarshalByRefObject
+
+        Private _main As PTFormMain
+
+        ''' <summary>Starts the program as Sub Main does, logged in, with its main window shown.</summary>
+        Private Sub Start()
+            PTConfiguration.DataFolder = Path.Combine(Path.GetTempPath(), "pt-quotes-" & Guid.NewGuid().ToString("N"))
+            ProTrader.Main.Main.config = PTConfiguration.Load()
+            ProTrader.Main.Main.Strings = New ProTrader.Strings.PTStrings(PTConfiguration.SettingsFolder, "en")
+            ProTrader.Main.Main.workspace = PTWorkspace.Load(ProTrader.Main.Main.config.userWorkspaceFile, ProTrader.Main.Main.config.defaultStylesFile)
+            ProTrader.Main.Main.ptApplication = New ProTrader.Base.PTApplication
+            ProTrader.Main.Main.ptApplication.Login("trader", "trader1")
+            _main = New PTFormMain
+            ProTrader.Main.Main.mainForm = _main
+            _main.Show()
+            Application.DoEvents()
+        End Sub
+
+        Private Sub [Stop]()
+            _main.Close()
+            ProTrader.Main.Main.ptApplication.Logoff()
+        End Sub
+
+        ''' <summary>Clicks the tool strip's button of that text and returns the screen it opened.</summary>
+        Private Function Open(Of T As Control)(strip As ToolStrip, text As String) As T
+            strip.Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text = text).PerformClick()
+            Application.DoEvents()
+            Return Application.OpenForms.Cast(Of Form)().Select(Function(f) Find(Of T)(f)).First(Function(f) f IsNot Nothing)
+        End Function
+
+        Private Shared Function Find(Of T As Control)(parent As Control) As T
+            For Each child As Control In parent.Controls
+                Dim found As T = If(TryCast(child, T), Find(Of T)(child))
+                If found IsNot Nothing Then Return found
+            Next
+            Return Nothing
+        End Function
+
+        Private Shared Function WaitFor(condition As Func(Of Boolean)) As Boolean
+            Dim until As Date = Date.UtcNow.AddSeconds(30)
+            Do Until condition() OrElse Date.UtcNow > until
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+            Return condition()
+        End Function
+
+        Private Shared Function Row(view As ProTrader.Controls.PTGridDEView, product As String) As Integer
+            Return Enumerable.Range(0, view.DataRowCount).Single(Function(i) view.GetRowCellDisplayText(i, "col.cross.rate") = product)
+        End Function
+
+        ''' <summary>
+        ''' Opens Cash quotes: whether the EUR/USD row showed the current bid and offer, the bid
+        ''' then, whether the bid moved, and whether the row then showed the new bid and offer.
+        ''' </summary>
+        Public Function CashQuotesFollowThePrice() As Object()
+            Start()
+            Try
+                Dim quotes As PTFormCashQuotes = Open(Of PTFormCashQuotes)(_main.QuotesToolStrip, "Cash quotes")
+                Dim view As ProTrader.Controls.PTGridDEView = quotes.PTQuoteGridView
+                Dim price As Func(Of PriceValueTypes, Double) = Function(type) ProTrader.Main.Main.ptApplication.GetCurrentPrice("EUR/USD").Prices.PriceData(type)
+                Dim shows As Func(Of Boolean) =
+                    Function() CDbl(view.GetRowCellValue(Row(view, "EUR/USD"), "col.bid")) = price(PriceValueTypes.Bid) AndAlso CDbl(view.GetRowCellValue(Row(view, "EUR/USD"), "col.ask")) = price(PriceValueTypes.Ask)
+                Dim first As Double = price(PriceValueTypes.Bid)
+                Dim shownFirst As Boolean = WaitFor(shows)
+                Dim moved As Boolean = WaitFor(Function() price(PriceValueTypes.Bid) <> first)
+                Return {shownFirst, moved, WaitFor(shows)}
+            Finally
+                [Stop]()
+            End Try
+        End Function
+
+    End Class
+
+    <Fact>
+    Public Sub TheCashQuotesShowASymbolsBidAndOfferAndFollowItsMoves()
+        Dim result As Object() = _standIn.InClientDomain(Of Program)().CashQuotesFollowThePrice()
+        Assert.Equal(New Object() {True, True, True}, result)
+    End Sub
+
+End Class
