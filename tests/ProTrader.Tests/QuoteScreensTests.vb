@@ -8,7 +8,7 @@ Imports Xunit
 
 ''' <summary>
 ''' The quote screens as the main window opens them, logged in to the stand-in trading server: the
-''' cash quotes follow the prices.
+''' cash quotes follow the prices and the option quotes show a tenor's calls and puts.
 ''' </summary>
 Public Class QuoteScreensTests
     Implements IClassFixture(Of TradingServerTests.StandIn)
@@ -93,12 +93,54 @@ Public Class QuoteScreensTests
             End Try
         End Function
 
+        ''' <summary>
+        ''' Opens Option quotes, picks EUR/USD and its second expiry: the title, the tenor's call
+        ''' strikes and bids, then (Puts clicked) its put strikes and bids.
+        ''' </summary>
+        Public Function OptionQuotesOfATenor() As Object()
+            Start()
+            Try
+                Dim quotes As PTFormOptionQuotes = Open(Of PTFormOptionQuotes)(_main.QuotesToolStrip, "Option quotes")
+                quotes.PTQuoteGridView.SetRowCellValue(0, quotes.PTQuoteGridView.Columns("col.cross.rate"), "EUR/USD")
+                WaitFor(Function() quotes.TabControlExpiries.TabPages.Count > 1)
+                quotes.TabControlExpiries.SelectedTabPageIndex = 1
+                Dim view As ProTrader.Controls.PTGridDEView = quotes.PtGridOptionView
+                Dim column As Func(Of String, Double()) = Function(name) Enumerable.Range(0, view.DataRowCount).Select(Function(i) CDbl(view.GetRowCellValue(i, name))).ToArray()
+                WaitFor(Function() view.DataRowCount > 0)
+                Dim calls As Object() = {column("col.strike"), column("col.bid")}
+                quotes.RadioButtonPuts.PerformClick()
+                Dim putBids As Double() = Nothing
+                WaitFor(Function()
+                            putBids = column("col.bid")
+                            Return putBids.Length > 0 AndAlso putBids.First() < putBids.Last()
+                        End Function)
+                Return {quotes.Text, quotes.selectedExpiry, calls(0), calls(1), column("col.strike"), putBids}
+            Finally
+                [Stop]()
+            End Try
+        End Function
+
     End Class
 
     <Fact>
     Public Sub TheCashQuotesShowASymbolsBidAndOfferAndFollowItsMoves()
         Dim result As Object() = _standIn.InClientDomain(Of Program)().CashQuotesFollowThePrice()
         Assert.Equal(New Object() {True, True, True}, result)
+    End Sub
+
+    <Fact>
+    Public Sub TheOptionQuotesShowCallsAndPutsForATenor()
+        Dim result As Object() = _standIn.InClientDomain(Of Program)().OptionQuotesOfATenor()
+        Assert.StartsWith("Option quotes - EUR/USD", CStr(result(0)))
+        Assert.EndsWith("(" & CStr(result(1)) & ")", CStr(result(0)))
+        Dim callStrikes As Double() = CType(result(2), Double()), callBids As Double() = CType(result(3), Double())
+        Dim putStrikes As Double() = CType(result(4), Double()), putBids As Double() = CType(result(5), Double())
+        Assert.True(callStrikes.Length > 10 AndAlso putStrikes.Length > 10)
+        Assert.Equal(callStrikes.OrderBy(Function(s) s), callStrikes)
+        Assert.Equal(putStrikes.OrderBy(Function(s) s), putStrikes)
+        ' Calls are worth less the higher their strike, puts more.
+        Assert.True(callBids.Zip(callBids.Skip(1), Function(a, b) a >= b).All(Function(x) x) AndAlso callBids.First() > callBids.Last())
+        Assert.True(putBids.Zip(putBids.Skip(1), Function(a, b) a <= b).All(Function(x) x) AndAlso putBids.First() < putBids.Last())
     End Sub
 
 End Class

@@ -113,7 +113,16 @@ Namespace FxBPrices
             Public NTD_synthetic As Double
             Public feedInfoUsed As OptionFeedInfo
             Public Premium As Double
+            ''' <summary>Why this feed's price does not trade (its settings too old); empty when it does.</summary>
+            Public StatusText As String = ""
             Public ReadOnly CreatedUtc As Date = Date.UtcNow
+
+            ''' <summary>The premium as a price level.</summary>
+            Public ReadOnly Property value As priceDataLevels
+                Get
+                    Return priceDataLevels.Create(New CPrices.spotPriceCacheBase(Premium, Premium, Premium), Premium, Nothing)
+                End Get
+            End Property
 
             ''' <summary>True once older than the timeout or than the last reset of the quote's caches.</summary>
             Public Function NeedsRecalculation(timeoutMilliseconds As Integer, quote As COptionQuote) As Boolean
@@ -318,6 +327,7 @@ Namespace FxBPrices
                     errors(spotType) = If(lastError, New Exception("No settings feed prices this option"))
                 ElseIf (list(0).DateOfOption - list(0).settingsDate).TotalMilliseconds > MaxTradeableSettingsAgeMilliseconds Then
                     errors(spotType) = New Exception("The settings are older than the tradeable age")
+                    list(0).StatusText = errors(spotType).Message
                 End If
             Next
 

@@ -307,9 +307,10 @@ Namespace Controls
             Return mTable.Rows.Cast(Of DataRow)().Where(Function(r) keys.All(Function(k) k.column IsNot Nothing AndAlso Object.Equals(r(k.column), k.value))).ToList()
         End Function
 
+        ''' <summary>The cell's value as the column's type; Nothing, and a price without data (001's Double.MinValue), leave the cell empty.</summary>
         Private Shared Function CellValue(ByVal column As DataColumn, ByVal cell As PTGridCell) As Object
             Dim value As Object = cell?.Value
-            If value Is Nothing OrElse TypeOf value Is DBNull Then Return DBNull.Value
+            If value Is Nothing OrElse TypeOf value Is DBNull OrElse Object.Equals(value, Double.MinValue) Then Return DBNull.Value
             If column Is Nothing OrElse column.DataType Is GetType(Object) OrElse column.DataType.IsInstanceOfType(value) OrElse Not TypeOf value Is IConvertible Then Return value
             Return Convert.ChangeType(value, column.DataType, Globalization.CultureInfo.InvariantCulture)
         End Function

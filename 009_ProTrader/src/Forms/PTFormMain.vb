@@ -51,12 +51,16 @@ Namespace Forms
             Dim quotes As ToolStripMenuItem = AddMenu("menu.quotes", QuotesToolStrip)
             AddCommand(quotes, QuotesToolStrip, Main.Main.Strings.GetValue("title.cash.quotes"),
                        Sub() OpenPTFormInWorkspace(New PTFormCashQuotes(False, True), GetType(PTWorkspaceWinCashQuotes)))
-            AddCommands(quotes, QuotesToolStrip, "title.option.quotes", "title.option.quotes.sheet")
+            AddCommand(quotes, QuotesToolStrip, Main.Main.Strings.GetValue("title.option.quotes"),
+                       Sub() OpenPTFormInWorkspace(New PTFormOptionQuotes(False, True), GetType(PTWorkspaceWinOptionQuotes)))
+            AddCommand(quotes, QuotesToolStrip, Main.Main.Strings.GetValue("title.option.quotes.sheet"),
+                       Sub() OpenPTFormInWorkspace(New PTFormOptionQuotesSheet(False, True), GetType(PTWorkspaceWinOptionQuotesSheet)))
             Dim history As ToolStripMenuItem = AddMenu("menu.history", HistoryToolStrip)
             AddCommands(history, HistoryToolStrip, "title.close.cancelled.positions")
             AddCommand(history, HistoryToolStrip, Main.Main.Strings.GetValue("title.historic.cash.quotes"),
                        Sub() OpenPTFormInWorkspace(New PTFormHistoricalCashQuote(False, True), GetType(PTWorkspaceWinHistoricalCashQuotes)))
-            AddCommands(history, HistoryToolStrip, "title.historic.option.quotes")
+            AddCommand(history, HistoryToolStrip, Main.Main.Strings.GetValue("title.historic.option.quotes"),
+                       Sub() OpenPTFormInWorkspace(New PTFormHistoricalOptionQuotes(False, True), GetType(PTWorkspaceWinHistoricalOptionQuotes)))
             AddCommands(AddMenu("menu.accounts", AccountsToolStrip), AccountsToolStrip, "title.accounts", "title.account.summary", "title.open.positions")
             AddCommands(AddMenu("menu.orders", OrdersToolStrip), OrdersToolStrip, "title.order.form", "title.alerts")
             Dim reports As ToolStripMenuItem = AddMenu("menu.reports", ReportsToolStrip)

@@ -1,6 +1,5 @@
 Imports FxBPricesInterfaces
-Imports ProTrader.FxBPrices.PricesDataProvider
-Imports Models = ProTrader.Models
+Imports ProTrader.PricesDataProvider
 Imports PTJabber
 
 Namespace Forms

@@ -14,6 +14,7 @@ Namespace Global.Models.Application
         Public Shared ReadOnly Property Logger As New ApplicationLogger
         Public Shared ReadOnly Property AppMsgBox As IMessageBox = New ApplicationMessageBox
         Public Shared ReadOnly Property FinancialDataFormatsInstance As New FinancialDataFormats
+        Public Shared ReadOnly Property FinancialDataOptionsTooltipInstance As New FinancialDataOptionsTooltip
 
         ''' <summary>The symbols of the pricing server, by name.</summary>
         Public Shared Property SymbolsCompany As ISymbolCollection
@@ -197,6 +198,27 @@ Namespace Global.Models.Application
                 ask()
             End If
         End Sub
+
+    End Class
+
+    ''' <summary>The tooltip of an option quote's price in the option grids.</summary>
+    Public Class FinancialDataOptionsTooltip
+
+        ''' <summary>
+        ''' The option (product, call or put, strike, expiry), the price of the side (the offer to
+        ''' buy at, the bid to sell at) in the decimals, its volatility and its delta.
+        ''' </summary>
+        Public Function GetOptionQuoteToolTip(ByVal quote As IOptionQuote, ByVal side As BridgeTraderInterfaces.BridgeTraderBuyIndicator, ByVal decimals As Integer) As String
+            Dim texts As ProTrader.Strings.PTStrings = ProTrader.Main.Main.Strings
+            Dim isBuy As Boolean = side = BridgeTraderInterfaces.BridgeTraderBuyIndicator.Buy
+            Return String.Join(Environment.NewLine, {
+                quote.SymbolLongName & " " & texts.GetValue(If(quote.OptionType = fxbOptionType.Put, "lbl.put", "lbl.call")),
+                texts.GetValue("lbl.strike") & ": " & ProTrader.Utilities.Format.FormatValueWithDecimals(quote.StrikePrice, decimals),
+                texts.GetValue("lbl.expiry") & ": " & quote.ExpirationDate.ToString("d", ProTrader.Main.Main.ptApplication.CurrentPTPCulture),
+                texts.GetValue(If(isBuy, "col.ask", "col.bid")) & ": " & ProTrader.Utilities.Format.FormatValueWithDecimals(quote.PriceData(If(isBuy, PriceValueTypes.Ask, PriceValueTypes.Bid)), decimals),
+                texts.GetValue("col.volatility.percent") & ": " & Microsoft.VisualBasic.Format(quote.OptionCalcData(OptionCalcValueTypes.volatility), "0.00 %"),
+                texts.GetValue("col.delta") & ": " & quote.GreekData(GreekValueTypes.delta).ToString("0.00")})
+        End Function
 
     End Class
 

@@ -92,9 +92,58 @@ Namespace workspace
         Inherits PTWorkspaceWindow
     End Class
 
-    ''' <summary>An option quotes window.</summary>
+    ''' <summary>An option quotes window: its product, expiry and whether it shows puts.</summary>
     Public Class PTWorkspaceWinOptionQuotes
         Inherits PTWorkspaceWindow
+
+        Public product As String
+        Public expiry As String
+        Public puts As Boolean
+
+        Protected Overrides Sub CopyToCore(ByVal target As Form)
+            MyBase.CopyToCore(target)
+            Dim quotes As Forms.PTFormOptionQuotes = CType(target, Forms.PTFormOptionQuotes)
+            If String.IsNullOrEmpty(product) Then Return
+            quotes.Product = product
+            quotes.RadioButtonCalls.Checked = Not puts
+            quotes.RadioButtonPuts.Checked = puts
+            quotes.selectedExpiry = expiry
+        End Sub
+
+        Public Overrides Sub SetFrom(ByRef source As Form)
+            MyBase.SetFrom(source)
+            Dim quotes As Forms.PTFormOptionQuotes = CType(source, Forms.PTFormOptionQuotes)
+            product = quotes.Product
+            expiry = quotes.selectedExpiry
+            puts = quotes.RadioButtonPuts.Checked
+        End Sub
+    End Class
+
+    ''' <summary>An option price sheet: its product, expiry and whether it shows puts.</summary>
+    Public Class PTWorkspaceWinOptionQuotesSheet
+        Inherits PTWorkspaceWindow
+
+        Public product As String
+        Public expiry As String
+        Public puts As Boolean
+
+        Protected Overrides Sub CopyToCore(ByVal target As Form)
+            MyBase.CopyToCore(target)
+            Dim sheet As Forms.PTFormOptionQuotesSheet = CType(target, Forms.PTFormOptionQuotesSheet)
+            If String.IsNullOrEmpty(product) Then Return
+            sheet.Product = product
+            sheet.RadioButtonCalls.Checked = Not puts
+            sheet.RadioButtonPuts.Checked = puts
+            sheet.selectedExpiry = expiry
+        End Sub
+
+        Public Overrides Sub SetFrom(ByRef source As Form)
+            MyBase.SetFrom(source)
+            Dim sheet As Forms.PTFormOptionQuotesSheet = CType(source, Forms.PTFormOptionQuotesSheet)
+            product = sheet.Product
+            expiry = sheet.selectedExpiry
+            puts = sheet.RadioButtonPuts.Checked
+        End Sub
     End Class
 
     ''' <summary>A reports window, and whether it shows the contract specifications.</summary>
