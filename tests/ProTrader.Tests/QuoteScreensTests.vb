@@ -8,7 +8,8 @@ Imports Xunit
 
 ''' <summary>
 ''' The quote screens as the main window opens them, logged in to the stand-in trading server: the
-''' cash quotes follow the prices and the option quotes show a tenor's calls and puts.
+''' cash quotes follow the prices, the option quotes show a tenor's calls and puts, and an alert
+''' added from a quote grid shows in Alerts.
 ''' </summary>
 Public Class QuoteScreensTests
     Implements IClassFixture(Of TradingServerTests.StandIn)
@@ -120,6 +121,31 @@ Public Class QuoteScreensTests
             End Try
         End Function
 
+        ''' <summary>
+        ''' Opens Cash quotes and Alerts, adds an alert from the EUR/USD row's menu (its bid cell) a
+        ''' little below the bid and saves it as a sell alert: the Alerts row's product, side and price.
+        ''' </summary>
+        Public Function AlertFromAQuoteGrid() As String()
+            Start()
+            Try
+                Dim quotes As PTFormCashQuotes = Open(Of PTFormCashQuotes)(_main.QuotesToolStrip, "Cash quotes")
+                Dim alerts As PTFormAlerts = Open(Of PTFormAlerts)(_main.OrdersToolStrip, "Alerts")
+                Dim view As ProTrader.Controls.PTGridDEView = quotes.PTQuoteGridView
+                view.MenuShownForRowHandle = Row(view, "EUR/USD")
+                view.FocusedColumn = view.Columns("col.bid")
+                view.ContextMenu.Items.Cast(Of ToolStripItem)().Single(Function(i) "menu.add.alert".Equals(i.Tag)).PerformClick()
+                Dim dialog As PTFormAlert = Application.OpenForms.OfType(Of PTFormAlert)().Single()
+                Application.DoEvents()
+                dialog.NumericUpDownLimit.Value = dialog.NumericUpDownLimit.Value - 0.001D
+                dialog.ButtonSell.PerformClick()
+                WaitFor(Function() alerts.PtGridView.DataRowCount > 0)
+                Return {alerts.PtGridView.GetRowCellDisplayText(0, "col.product"), alerts.PtGridView.GetRowCellDisplayText(0, "col.buy.or.sell"),
+                        alerts.PtGridView.GetRowCellDisplayText(0, "col.price"),
+                        ProTrader.Main.Main.workspace.priceAlerts.items.Single().price.ToString(Globalization.CultureInfo.InvariantCulture)}
+            Finally
+                [Stop]()
+            End Try
+        End Function
     End Class
 
     <Fact>
@@ -141,6 +167,14 @@ Public Class QuoteScreensTests
         ' Calls are worth less the higher their strike, puts more.
         Assert.True(callBids.Zip(callBids.Skip(1), Function(a, b) a >= b).All(Function(x) x) AndAlso callBids.First() > callBids.Last())
         Assert.True(putBids.Zip(putBids.Skip(1), Function(a, b) a <= b).All(Function(x) x) AndAlso putBids.First() < putBids.Last())
+    End Sub
+
+    <Fact>
+    Public Sub AnAlertAddedFromAQuoteGridShowsInAlerts()
+        Dim result As String() = _standIn.InClientDomain(Of Program)().AlertFromAQuoteGrid()
+        Assert.Equal("EUR/USD", result(0))
+        Assert.Equal("Sell", result(1))
+        Assert.Equal(CDbl(result(3)), Double.Parse(result(2), Globalization.CultureInfo.CurrentCulture))
     End Sub
 
 End Class

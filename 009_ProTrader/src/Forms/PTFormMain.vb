@@ -62,7 +62,10 @@ Namespace Forms
             AddCommand(history, HistoryToolStrip, Main.Main.Strings.GetValue("title.historic.option.quotes"),
                        Sub() OpenPTFormInWorkspace(New PTFormHistoricalOptionQuotes(False, True), GetType(PTWorkspaceWinHistoricalOptionQuotes)))
             AddCommands(AddMenu("menu.accounts", AccountsToolStrip), AccountsToolStrip, "title.accounts", "title.account.summary", "title.open.positions")
-            AddCommands(AddMenu("menu.orders", OrdersToolStrip), OrdersToolStrip, "title.order.form", "title.alerts")
+            Dim orders As ToolStripMenuItem = AddMenu("menu.orders", OrdersToolStrip)
+            AddCommands(orders, OrdersToolStrip, "title.order.form")
+            AddCommand(orders, OrdersToolStrip, Main.Main.Strings.GetValue("title.alerts"),
+                       Sub() OpenPTFormInWorkspace(New PTFormAlerts(False, True), GetType(PTWorkspaceWinAlerts)))
             Dim reports As ToolStripMenuItem = AddMenu("menu.reports", ReportsToolStrip)
             AddCommand(reports, ReportsToolStrip, Main.Main.Strings.GetValue("title.reports"),
                        Sub() OpenPTFormInWorkspace(New PTFormReports(False, True), GetType(PTWorkspaceWinReports)))

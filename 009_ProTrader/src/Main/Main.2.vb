@@ -24,6 +24,7 @@ Namespace Main
             ptApplication = New Base.PTApplication
             If Not LogIn(If(args.Length > 0, args(0), Nothing), If(args.Length > 1, args(1), Nothing)) Then Return
             ptApplication.priceAlertMger.Update(workspace.priceAlerts.items)
+            AddHandler ptApplication.priceAlertMger.OnPriceAlert, AddressOf PriceAlertReached
             Try
                 mainForm = New Forms.PTFormMain
                 Application.Run(mainForm)
@@ -68,6 +69,25 @@ Namespace Main
                 password = Nothing
             Loop
         End Function
+
+        ''' <summary>An alert's price was reached (on the price's thread): its notification is shown on the main window's.</summary>
+        Private Sub PriceAlertReached(ByVal alert As Base.PTPriceAlert)
+            If mainForm IsNot Nothing AndAlso mainForm.IsHandleCreated Then mainForm.BeginInvoke(New Action(Of Base.PTPriceAlert)(AddressOf ShowAlertNotification), alert)
+        End Sub
+
+        ''' <summary>
+        ''' The notification of the alert, over the main window. Once it closes, the alert manager
+        ''' watches the workspace's alerts again: reset, the alert may be announced again; dismissed,
+        ''' it is gone.
+        ''' </summary>
+        Friend Sub ShowAlertNotification(ByVal alert As Base.PTPriceAlert)
+            Dim popup As New Forms.PTFormAlertNotification(False, False) With {.alert = alert}
+            AddHandler popup.FormClosed, Sub()
+                                             If popup.result = Forms.PTFormAlertNotification.PTAlertNotificationResult.reset Then alert.popupShown = False
+                                             ptApplication.priceAlertMger.Update(workspace.priceAlerts.items)
+                                         End Sub
+            popup.ShowNonModalOnTop()
+        End Sub
 
         ''' <summary>The window style's button colour, font and text colour on a button.</summary>
         Public Sub ApplySimpleButtonStyle(ByVal button As DevExpress.XtraEditors.SimpleButton, ByVal style As workspace.PTWindowStyle)

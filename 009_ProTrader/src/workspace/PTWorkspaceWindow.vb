@@ -146,6 +146,11 @@ Namespace workspace
         End Sub
     End Class
 
+    ''' <summary>The price alerts window.</summary>
+    Public Class PTWorkspaceWinAlerts
+        Inherits PTWorkspaceWindow
+    End Class
+
     ''' <summary>A reports window, and whether it shows the contract specifications.</summary>
     Public Class PTWorkspaceWinReports
         Inherits PTWorkspaceWindow
