@@ -89,6 +89,11 @@ Namespace Main
             popup.ShowNonModalOnTop()
         End Sub
 
+        ''' <summary>What the user's tickets open for: a new order.</summary>
+        Public Function GetUserOperationType() As Models.PTOrderOperationType
+            Return Models.PTOrderOperationType.newOrder
+        End Function
+
         ''' <summary>The window style's button colour, font and text colour on a button.</summary>
         Public Sub ApplySimpleButtonStyle(ByVal button As DevExpress.XtraEditors.SimpleButton, ByVal style As workspace.PTWindowStyle)
             button.Appearance.BackColor = style.buttonBackColor.ToColor
