@@ -384,7 +384,7 @@ Public Module modBridgeTraderHelper
     ''' Inverse of GetPositionType, so Stop positions map back to MarketIfTouched. Unlisted position
     ''' types return the enum's zero value.
     ''' </summary>
-    Friend Function GetOrderType(ByVal positionType As BridgeTraderInterfaces.BridgeTraderPositionType) As BridgeTraderInterfaces.BridgeTraderOrderType
+    Public Function GetOrderType(ByVal positionType As BridgeTraderInterfaces.BridgeTraderPositionType) As BridgeTraderInterfaces.BridgeTraderOrderType
         Dim retVal As BridgeTraderInterfaces.BridgeTraderOrderType
         Select Case positionType
             Case BridgeTraderInterfaces.BridgeTraderPositionType.Market
@@ -408,7 +408,7 @@ Public Module modBridgeTraderHelper
         Return retVal
     End Function
 
-    Friend Function GetTimeInForce(ByVal positionType As BridgeTraderInterfaces.BridgeTraderPositionType) As BridgeTraderInterfaces.BridgeTraderTimeInForce
+    Public Function GetTimeInForce(ByVal positionType As BridgeTraderInterfaces.BridgeTraderPositionType) As BridgeTraderInterfaces.BridgeTraderTimeInForce
         Dim retVal As BridgeTraderInterfaces.BridgeTraderTimeInForce = BridgeTraderInterfaces.BridgeTraderTimeInForce.None
         Select Case positionType
             Case BridgeTraderInterfaces.BridgeTraderPositionType.Market

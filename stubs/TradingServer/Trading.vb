@@ -158,19 +158,29 @@ Public Class Trading
     ''' <summary>
     ''' An account's rows, as CBTPosition writes them: its open positions and waiting orders after
     ''' a first row (order 0) with its balances; or, closed, its closed and cancelled ones from a
-    ''' date on, newest first, at most limit of them.
+    ''' date on, newest first, at most limit of them. The user's own person number stands for all
+    ''' the accounts the user holds.
     ''' </summary>
     Public Function Positions(accountNumber As String, closed As Boolean, from As Date, limit As Integer) As String
         Dim account As Account = Nothing
-        If Not Integer.TryParse(accountNumber, Nothing) OrElse Not Accounts.TryGetValue(CInt(accountNumber), account) Then Return ErrorPage("No account " & accountNumber)
+        Dim held As IEnumerable(Of Account)
+        If accountNumber = _user.@person Then
+            held = Accounts.Values
+        ElseIf Integer.TryParse(accountNumber, Nothing) AndAlso Accounts.TryGetValue(CInt(accountNumber), account) Then
+            held = {account}
+        Else
+            Return ErrorPage("No account " & accountNumber)
+        End If
         Dim page As New CBTAccount.XmlPositions With {.Rows = New List(Of CBTPosition)}
         SyncLock SyncRoot
             If closed Then
-                page.Rows.AddRange(account.Closed.Where(Function(p) p.order_date >= from).Reverse().Take(limit))
+                page.Rows.AddRange(held.SelectMany(Function(a) a.Closed).Where(Function(p) p.order_date >= from).OrderByDescending(Function(p) p.order_date).Take(limit))
             Else
-                page.Rows.Add(New CBTPosition With {.account_number = accountNumber, .base_currency = account.Currency, .EndBalance = account.Balance,
-                    .CreditLine = Market.Num(account.Data, "creditline"), .TotalInitialMargin = Margin(account), .multiplierStr = "1", .isDemoInt = CInt(account.Data.@demo)})
-                page.Rows.AddRange(account.Open)
+                For Each account In held
+                    page.Rows.Add(New CBTPosition With {.account_number = CStr(account.Number), .base_currency = account.Currency, .EndBalance = account.Balance,
+                        .CreditLine = Market.Num(account.Data, "creditline"), .TotalInitialMargin = Margin(account), .multiplierStr = "1", .isDemoInt = CInt(account.Data.@demo)})
+                    page.Rows.AddRange(account.Open)
+                Next
             End If
             Return WriteXml(_pageSerializer, page)
         End SyncLock

@@ -3,7 +3,7 @@ Imports BridgeTraderInterfaces
 Imports ProTrader.Base
 Imports ProTrader.Models
 Imports ProTrader.Utilities
-Imports ProTrader.Models.Application.ApplicationModel
+Imports Models.Application.ApplicationModel
 Imports ProTrader.Controls
 Imports FxBPricesInterfaces
 Imports DevExpress.Utils

@@ -56,14 +56,18 @@ Namespace Forms
             AddCommand(quotes, QuotesToolStrip, Main.Main.Strings.GetValue("title.option.quotes.sheet"),
                        Sub() OpenPTFormInWorkspace(New PTFormOptionQuotesSheet(False, True), GetType(PTWorkspaceWinOptionQuotesSheet)))
             Dim history As ToolStripMenuItem = AddMenu("menu.history", HistoryToolStrip)
-            AddCommands(history, HistoryToolStrip, "title.close.cancelled.positions")
+            AddCommand(history, HistoryToolStrip, Main.Main.Strings.GetValue("title.close.cancelled.positions"),
+                       Sub() OpenPTFormInWorkspace(New PTFormClosedCancelledPositions(False, True), GetType(PTWorkspaceWinAccountsGrid)))
             AddCommand(history, HistoryToolStrip, Main.Main.Strings.GetValue("title.historic.cash.quotes"),
                        Sub() OpenPTFormInWorkspace(New PTFormHistoricalCashQuote(False, True), GetType(PTWorkspaceWinHistoricalCashQuotes)))
             AddCommand(history, HistoryToolStrip, Main.Main.Strings.GetValue("title.historic.option.quotes"),
                        Sub() OpenPTFormInWorkspace(New PTFormHistoricalOptionQuotes(False, True), GetType(PTWorkspaceWinHistoricalOptionQuotes)))
-            AddCommands(AddMenu("menu.accounts", AccountsToolStrip), AccountsToolStrip, "title.accounts", "title.account.summary", "title.open.positions")
+            Dim accounts As ToolStripMenuItem = AddMenu("menu.accounts", AccountsToolStrip)
+            AddCommand(accounts, AccountsToolStrip, Main.Main.Strings.GetValue("title.accounts"), Sub() OpenPTFormInWorkspace(New PTFormAccounts(False, True), GetType(PTWorkspaceWinAccountsGrid)))
+            AddCommand(accounts, AccountsToolStrip, Main.Main.Strings.GetValue("title.account.summary"), Sub() OpenPTFormInWorkspace(New PTFormAccountSummary(False, True), GetType(PTWorkspaceWinAccountsGrid)))
+            AddCommand(accounts, AccountsToolStrip, Main.Main.Strings.GetValue("title.open.positions"), Sub() OpenPTFormInWorkspace(New PTFormOpenPositions(False, True), GetType(PTWorkspaceWinOpenPositions)))
             Dim orders As ToolStripMenuItem = AddMenu("menu.orders", OrdersToolStrip)
-            AddCommands(orders, OrdersToolStrip, "title.order.form")
+            AddCommand(orders, OrdersToolStrip, Main.Main.Strings.GetValue("title.order.form"), AddressOf ShowOrderForm)
             AddCommand(orders, OrdersToolStrip, Main.Main.Strings.GetValue("title.alerts"),
                        Sub() OpenPTFormInWorkspace(New PTFormAlerts(False, True), GetType(PTWorkspaceWinAlerts)))
             Dim reports As ToolStripMenuItem = AddMenu("menu.reports", ReportsToolStrip)
@@ -144,6 +148,18 @@ Namespace Forms
             Dim button As New ToolStripButton(item.Text) With {.Enabled = item.Enabled, .DisplayStyle = ToolStripItemDisplayStyle.Text}
             toolStrip.Items.Add(button)
             If click IsNot Nothing Then AddHandler button.Click, click
+        End Sub
+
+        ''' <summary>A new order ticket, to be set up (IOrderForm.InitializeForm) and shown (DisplayForm) in the workspace.</summary>
+        Public Function GetOrderForm() As Base.IOrderForm
+            Return New PTFormOrder(False, True)
+        End Function
+
+        ''' <summary>A ticket for any product, cash or option, buying or selling.</summary>
+        Private Sub ShowOrderForm(ByVal sender As Object, ByVal e As EventArgs)
+            Dim ticket As Base.IOrderForm = GetOrderForm()
+            ticket.InitializeForm(Models.PTOrderOperationType.CashBuySellJump)
+            ticket.DisplayForm()
         End Sub
 
         ''' <summary>The product, its copyright and the modules the program has loaded.</summary>

@@ -910,7 +910,7 @@ Public Class PTFormOpenPositions
         'Check to see if the user is an options trader or a cash trader
         If (ptUser.currentUser.AllowOptionTrading = False) And (ptUser.currentUser.AllowCashTrading = False) Then Exit Sub
 
-        Dim dr As PTGridRow = e.Row
+        Dim dr As DataRow = e.Row
 
         If dr Is Nothing OrElse dr("pos") Is Nothing Then Exit Sub
 

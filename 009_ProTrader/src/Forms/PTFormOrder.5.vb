@@ -431,10 +431,10 @@ SuppressLabelStatusEmpty:
             ' operationType argument. When closing, the gap is raised to the minimum trading
             ' increment if it is not already larger.
             If mOperation = PTOrderOperationType.AMMEND_LIMIT_PRICE_ORDER Then
-                minPips = price.SettingsModels.Item(0).GetSAMData(SAMDataValues.MinTradingIncrement)
+                minPips = price.SettingsModels(0).GetSAMData(SAMDataValues.MinTradingIncrement)
 
                 If lStopLimitGap <= minPips Then
-                    lStopLimitGap = price.SettingsModels.Item(0).GetSAMData(SAMDataValues.MinTradingIncrement)
+                    lStopLimitGap = price.SettingsModels(0).GetSAMData(SAMDataValues.MinTradingIncrement)
                 End If
 
             End If

@@ -116,7 +116,7 @@ Namespace Forms
             ' threshold above was reached.
             If Not NoLimitStrikeChoice And IsOption And Not mOperation = PTOrderOperationType.close Then
                 Dim cp As ICompanyPrices = mApplication.GetCurrentPrice(product)
-                Dim tenor As String = CType(cboTenor.SelectedItem, PTListItem(Of ProTrader.Models.Application.ExpiryDisplay)).valueObject.tenor
+                Dim tenor As String = CType(cboTenor.SelectedItem, PTListItem(Of Models.Application.ExpiryDisplay)).valueObject.tenor
 
                 diff = mApplication.GetCurrentPricesSettings(cp, tenor).SettingsData(SettingValueTypes.strikeStep)
 
@@ -210,7 +210,7 @@ Namespace Forms
 
         '--------------------------------------------------------------------------------------------------------------------------------
         Private Function GetIntConfigurationValue(ByVal personNumber As Integer, ByVal category As String, ByVal tag As String, ByVal defaultValue As Integer) As Integer
-            Return CType(Main.ptApplication.BTRemotingClient, BTRemotingClient).Configuration().GetConfigurationInt(personNumber, ProTrader.Models.Application.ApplicationModel.SymbolLongName(product), category, tag, defaultValue)
+            Return CType(Main.ptApplication.BTRemotingClient, BTRemotingClient).Configuration().GetConfigurationInt(personNumber, Models.Application.ApplicationModel.SymbolLongName(product), category, tag, defaultValue)
         End Function
 
         '---------------------------------------------------------------------------------------------------

@@ -228,7 +228,7 @@ Public Class PTFormOrderResult
                'it is all right.  Position might have been closed already whether sucessuflly or successfully
             End Try
             Try
-               data("col.product") = Application.ApplicationModel.SymbolLongName(openposition.Product)
+               data("col.product") = ApplicationModel.SymbolLongName(openposition.Product)
             Catch ex As Exception
                'it is all right.  Position might have been closed already whether sucessuflly or successfully
             End Try
@@ -256,12 +256,12 @@ Public Class PTFormOrderResult
          Else
             OrderStatusString = "lbl.order.sell"
          End If
-         data("col.product") = Application.ApplicationModel.SymbolLongName(openOrder.Symbol)
+         data("col.product") = ApplicationModel.SymbolLongName(openOrder.Symbol)
          data("col.requested.price") = openOrder.RequestedPrice.GetValueOrDefault
          If TypeOf openOrder Is BridgeTraderInterfaces.IOrderOpenOption Then
             Dim ot As BridgeTraderInterfaces.IOrderOpenOption = DirectCast(openOrder, BridgeTraderInterfaces.IOrderOpenOption)
             ' Decimal places depend on both symbol and expiry.
-            data("strike_precision") = Application.ApplicationModel.GetStrikeDecimalPlaces(ot.Symbol, ot.ExpireDate)
+            data("strike_precision") = ApplicationModel.GetStrikeDecimalPlaces(ot.Symbol, ot.ExpireDate)
             data("col.strike") = ot.Strike
             data("col.expiry") = ot.ExpireDate
             Dim OptionType As String = ""
@@ -459,7 +459,7 @@ Public Class PTFormOrderResult
                If TypeOf (order) Is BridgeTraderInterfaces.IOrderOpen Then
                   Dim o_open As BridgeTraderInterfaces.IOrderOpen = DirectCast(order, BridgeTraderInterfaces.IOrderOpen)
                   Dim openedProduct As String = String.Empty
-                  If Not o_open Is Nothing Then openedProduct = Application.ApplicationModel.SymbolLongName(o_open.Symbol.Trim())
+                  If Not o_open Is Nothing Then openedProduct = ApplicationModel.SymbolLongName(o_open.Symbol.Trim())
                   If openedProduct = companyPrice.Prices.SymbolLongName.Trim() Then
                      Dim isBuy As Boolean
                      If o_open.BuyIndicator = BridgeTraderInterfaces.BridgeTraderBuyIndicator.Buy Then

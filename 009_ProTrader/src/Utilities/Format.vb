@@ -1,4 +1,5 @@
 Imports System.Globalization
+Imports BridgeTraderInterfaces
 
 Namespace Utilities
 
@@ -38,6 +39,39 @@ Namespace Utilities
 
         Public Function DoubleToStr(ByVal value As Double, ByVal format As String) As String
             Return value.ToString(format, CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>The price rounded to its symbol's decimals.</summary>
+        Public Function RoundPrice(ByVal value As Double, ByVal symbol As String) As Double
+            Return Math.Round(value, Models.Application.ApplicationModel.GetSymbolDecimalPlaces(symbol), MidpointRounding.AwayFromZero)
+        End Function
+
+        ''' <summary>A position's order type, with its time in force when it has one: "Limit, Good until cancelled".</summary>
+        Public Function FormatOrderType(ByVal position As IBTPosition) As String
+            Dim orderType As BridgeTraderOrderType
+            Dim timeInForce As BridgeTraderTimeInForce
+            Dim positionType As String = CType(position, CBTPosition).orderTypeStr
+            Base.PTPosition.GetOrderTypeAndTimeInForceFromString(positionType, orderType, timeInForce)
+            Dim key As String
+            Select Case orderType
+                Case BridgeTraderOrderType.MarketOrder : key = "lbl.order.market"
+                Case BridgeTraderOrderType.LimitOrder : key = "lbl.order.limit"
+                Case BridgeTraderOrderType.StopOrder, BridgeTraderOrderType.MarketIfTouched : key = "lbl.order.stop"
+                Case Else : Return positionType
+            End Select
+            Dim text As String = Main.Main.Strings.GetValue(key)
+            If timeInForce = BridgeTraderTimeInForce.GTC Then text &= ", " & Main.Main.Strings.GetValue("lbl.order.good.until.cancel")
+            Return text
+        End Function
+
+        ''' <summary>A position in one line for its row's tool tip: number, side, quantity, product and fill; empty for none.</summary>
+        Public Function FormatToolTip(ByVal position As IBTPosition) As String
+            If position Is Nothing Then Return String.Empty
+            Dim strings As Strings.PTStrings = Main.Main.Strings
+            Dim text As String = strings.GetValue("lbl.order.number") & " " & position.OrderNumber & ": " &
+                strings.GetValue(If(position.isBuy, "lbl.order.buy", "lbl.order.sell")) & " " & position.Quantity & " " & position.Product
+            If position.isFilled Then text &= " " & strings.GetValue("lbl.at.symbol") & " " & FormatPrice(position.Filled, position.Product, False)
+            Return text
         End Function
 
         Private Function PlainFormatString(ByVal decimals As Integer) As String

@@ -42,9 +42,13 @@ Namespace Utilities
             End Get
         End Property
 
-        ''' <summary>Lists the offices of the application's user, and again whenever its accounts are updated.</summary>
+        ''' <summary>
+        ''' Lists the offices of the application's user, and again whenever its accounts are
+        ''' updated. The pickers are shown to a user who may trade for others.
+        ''' </summary>
         Public Sub Initialize(ByVal app As Base.PTApplication)
             mApplication = app
+            DataProvider.Visible = app.bridgeTrader.CanTradeForOthers
             AddHandler app.OnAccountInfoUpdate, AddressOf OnAccountInfoUpdate
             UpdateOfficeListing()
         End Sub
@@ -90,13 +94,14 @@ Namespace Utilities
             End Set
         End Property
 
-        ''' <summary>The chosen person, or the text typed for it.</summary>
+        ''' <summary>The chosen person, or the text typed for it; Nothing while neither is there.</summary>
         Public Property SelectedPerson As String
             Get
                 If mPersonIsTextBox Then Return DataProvider.PersonTextBoxText
                 Dim person As T = DataProvider.SelectedPerson
                 If person IsNot Nothing Then Return GetPersonValue(person)
-                Return DataProvider.PersonComboBoxText
+                Dim text As String = DataProvider.PersonComboBoxText
+                Return If(String.IsNullOrEmpty(text), Nothing, text)
             End Get
             Set(ByVal value As String)
                 If mPersonIsTextBox Then
