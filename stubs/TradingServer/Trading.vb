@@ -474,7 +474,7 @@ Public Class Trading
         changed(account.Number).Add(orderNumber)
     End Sub
 
-    Private Shared Function Result(order As IOrder, row As CBTPosition, text As String, transaction As Long, openOrder As Long) As XElement
+    Private Function Result(order As IOrder, row As CBTPosition, text As String, transaction As Long, openOrder As Long) As XElement
         Return <orderresult>
                    <activity_success>1</activity_success>
                    <activity_success_text><%= text %></activity_success_text>
@@ -483,7 +483,7 @@ Public Class Trading
                    <open_order_number><%= openOrder %></open_order_number>
                    <settled_price><%= row.fill_price %></settled_price>
                    <person_number><%= row.account_number %></person_number>
-                   <currency_symbol><%= row.base_currency %></currency_symbol>
+                   <currency_symbol><%= Prices.Find(row.product).Record.SymbolLongName %></currency_symbol>
                    <buyind><%= CInt(If(row.isBuy Xor row.isClose, BridgeTraderBuyIndicator.Buy, BridgeTraderBuyIndicator.Sell)) %></buyind>
                    <client_order_id><%= order.ClientOrderID %></client_order_id>
                </orderresult>

@@ -27,6 +27,16 @@ Public Class AccountScreensTests
 
         Public Sub Start()
             config.PTConfiguration.DataFolder = Path.Combine(Path.GetTempPath(), "pt-accounts-" & Guid.NewGuid().ToString("N"))
+            Open()
+        End Sub
+
+        ''' <summary>The program closed (its main window saves the workspace) and started again.</summary>
+        Public Sub Restart()
+            [Stop]()
+            Open()
+        End Sub
+
+        Private Sub Open()
             ProTrader.Main.Main.config = config.PTConfiguration.Load()
             ProTrader.Main.Main.Strings = New Strings.PTStrings(config.PTConfiguration.SettingsFolder, "en")
             ProTrader.Main.Main.workspace = workspace.PTWorkspace.Load(ProTrader.Main.Main.config.userWorkspaceFile, ProTrader.Main.Main.config.defaultStylesFile)
@@ -39,8 +49,12 @@ Public Class AccountScreensTests
             Application.DoEvents()
         End Sub
 
+        ''' <summary>Closes the main window, which saves the workspace, then the windows left, as the program's end does.</summary>
         Public Sub [Stop]()
             _main.Close()
+            For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                form.Close()
+            Next
             ProTrader.Main.Main.ptApplication.Logoff()
         End Sub
 
@@ -53,9 +67,9 @@ Public Class AccountScreensTests
             Application.DoEvents()
         End Sub
 
-        ''' <summary>The first control of the type in the program's windows, docked or floating.</summary>
+        ''' <summary>The newest control of the type in the program's windows (each opens floating).</summary>
         Private Shared Function Find(Of T As Control)() As T
-            Return Application.OpenForms.Cast(Of Form)().SelectMany(Function(f) New Control() {f}.Concat(All(f))).OfType(Of T)().FirstOrDefault()
+            Return Application.OpenForms.Cast(Of Form)().SelectMany(Function(f) New Control() {f}.Concat(All(f))).OfType(Of T)().LastOrDefault()
         End Function
 
         Private Shared Function All(ByVal parent As Control) As IEnumerable(Of Control)
@@ -108,12 +122,59 @@ Public Class AccountScreensTests
             Return form.LabelStatus.Text
         End Function
 
-        ''' <summary>Open positions opened from the menu: each row's account, product, side, quantity and status.</summary>
+        ''' <summary>Open positions opened from the menu: each row's order number, account, product, side, quantity and status.</summary>
         Public Function OpenPositionsRows() As String()
             ClickMenu("title.open.positions")
             Dim positions As PTFormOpenPositions = Find(Of PTFormOpenPositions)()
             WaitFor(Function() Rows(positions.PTOpenPositionsGridView).Count > 0)
-            Return Rows(positions.PTOpenPositionsGridView).Select(Function(r) Cells(r, "col.account", "col.product", "col.buy.or.sell", "col.quantity", "col.status")).ToArray()
+            Return Rows(positions.PTOpenPositionsGridView).Select(Function(r) Cells(r, "col.order.number", "col.account", "col.product", "col.buy.or.sell", "col.quantity", "col.status")).ToArray()
+        End Function
+
+        ''' <summary>
+        ''' Open positions opened from the menu; the order's row double-clicked as the grid hands it
+        ''' on, which opens the ticket on its position; the ticket's side sent (a buy is closed by a
+        ''' sell). Gives the ticket's status and whether the window still lists the order.
+        ''' </summary>
+        Public Function CloseFromOpenPositions(ByVal orderNumber As Integer) As String()
+            ClickMenu("title.open.positions")
+            Dim positions As PTFormOpenPositions = Find(Of PTFormOpenPositions)()
+            Dim view As PTGridDEView = positions.PTOpenPositionsGridView
+            WaitFor(Function() Listed(view, orderNumber))
+            Dim handle As Integer = Enumerable.Range(0, view.RowCount).Select(Function(i) view.GetRowHandle(i)).First(Function(h) CInt(view.GetDataRow(h)("col.order.number")) = orderNumber)
+            view.OnDoubleClickRowCell(New PTGridDEBandedGridViewBase.rowCellClickArgs With {.Row = view.GetDataRow(handle)})
+            Application.DoEvents()
+            Dim ticket As PTFormOrderTicketView = Find(Of PTFormOrderTicketView)()
+            WaitFor(Function() ticket.ButtonSell.Enabled)
+            ticket.ButtonSell.PerformClick()
+            WaitFor(Function() ticket.LabelStatus.Text.Contains("("))
+            WaitFor(Function() Not Listed(view, orderNumber))
+            Return {ticket.LabelStatus.Text, CStr(Listed(view, orderNumber))}
+        End Function
+
+        Private Shared Function Listed(ByVal view As PTGridDEView, ByVal orderNumber As Integer) As Boolean
+            Return Rows(view).Any(Function(r) CInt(DirectCast(r("col.order.number"), PTGridCell).Value) = orderNumber)
+        End Function
+
+        ''' <summary>Opens the four account screens from the menu, as windows of the workspace.</summary>
+        Public Sub OpenAccountScreens()
+            For Each key As String In {"title.accounts", "title.account.summary", "title.open.positions", "title.close.cancelled.positions"}
+                ClickMenu(key)
+            Next
+        End Sub
+
+        ''' <summary>The screens the workspace opened (their form's name), and the number of rows Accounts then shows.</summary>
+        Public Function RestoredScreens() As String()
+            WaitFor(Function() Find(Of PTFormAccounts)() IsNot Nothing AndAlso Rows(Find(Of PTFormAccounts)().PTAccountGridView).Count > 0)
+            Dim screens As IEnumerable(Of String) = Application.OpenForms.Cast(Of Form)().SelectMany(Function(f) New Control() {f}.Concat(All(f))).OfType(Of PTForm)().Distinct().Select(Function(f) f.GetType().Name).OrderBy(Function(n) n)
+            Return screens.Concat({CStr(Rows(Find(Of PTFormAccounts)().PTAccountGridView).Count)}).ToArray()
+        End Function
+
+        ''' <summary>Closed and cancelled positions opened from the menu: each row's order number, account, side, quantity and status.</summary>
+        Public Function ClosedRows() As String()
+            ClickMenu("title.close.cancelled.positions")
+            Dim closed As PTFormClosedCancelledPositions = Find(Of PTFormClosedCancelledPositions)()
+            WaitFor(Function() Rows(closed.PTClosedPositionsGridView).Count > 0)
+            Return Rows(closed.PTClosedPositionsGridView).Select(Function(r) Cells(r, "col.order.number", "col.account", "col.buy.or.sell", "col.quantity", "col.status")).ToArray()
         End Function
     End Class
 
@@ -136,7 +197,36 @@ Public Class AccountScreensTests
         program.Start()
         Try
             Assert.Contains("Processed", program.BuyFromTicket("EUR/USD", "1001", 2))
-            Assert.Contains("1001 EUR/USD lbl.order.buy 2 lbl.order.status.open", program.OpenPositionsRows())
+            Assert.Contains(program.OpenPositionsRows(), Function(r) r.EndsWith(" 1001 EUR/USD lbl.order.buy 2 lbl.order.status.open"))
+        Finally
+            program.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ClosingAPositionFromOpenPositionsMovesItToClosedAndCancelledPositions()
+        Dim program As Program = _standIn.InClientDomain(Of Program)()
+        program.Start()
+        Try
+            Dim bought As String = program.BuyFromTicket("USD/JPY", "1002", 1)
+            Dim orderNumber As Integer = CInt(bought.Split("("c, ")"c)(1))
+            Dim statusAndListed As String() = program.CloseFromOpenPositions(orderNumber)
+            Assert.Contains("Processed", statusAndListed(0))
+            Assert.Equal("False", statusAndListed(1))
+            Assert.Contains(orderNumber & " 1002 lbl.order.buy 1 lbl.order.status.closed", program.ClosedRows())
+        Finally
+            program.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AWorkspaceSavedWithTheAccountScreensOpenRestoresThem()
+        Dim program As Program = _standIn.InClientDomain(Of Program)()
+        program.Start()
+        Try
+            program.OpenAccountScreens()
+            program.Restart()
+            Assert.Equal({"PTFormAccounts", "PTFormAccountSummary", "PTFormClosedCancelledPositions", "PTFormOpenPositions", "2"}, program.RestoredScreens())
         Finally
             program.Stop()
         End Try

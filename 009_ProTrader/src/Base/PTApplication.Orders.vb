@@ -13,6 +13,18 @@ Namespace Base
             Return presets.Select(Function(p) New Models.PTListItem(Of Long)(p, CStr(p))).ToList()
         End Function
 
+        ''' <summary>
+        ''' The server tells whose positions and margin changed (an order filled, closed or was
+        ''' cancelled): that person's account and the user's, which holds it, load again, and the
+        ''' screens showing them follow.
+        ''' </summary>
+        Private Sub RemotingClient_PersonMarginUpdate(ByVal personNumber As Integer) Handles mRemotingClient.PersonMarginUpdate
+            If Not running Then Return
+            For Each number As String In {CStr(personNumber), bridgeTrader.UserID}.Distinct()
+                bridgeTrader.Accounts.GetAccount(number).Reload()
+            Next
+        End Sub
+
     End Class
 
 End Namespace

@@ -103,7 +103,9 @@ Public Class PTGridDE
 			' scrollbar.
 			If Me.m_ptViewInfo.ViewRects.ColumnTotalWidth > Me.Width Then
 				Me.PTGridView.OptionsView.ColumnAutoWidth = False
-				If Me.Height < nYOffset Then
+				' A grid docked to fill keeps its parent's height: raising it would only lay the
+				' parent out again, which docks it back and resizes it, without end.
+				If Me.Height < nYOffset AndAlso Me.Dock <> DockStyle.Fill Then
 					Me.Height = nYOffset
 				End If
 			Else

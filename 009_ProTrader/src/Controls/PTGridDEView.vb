@@ -106,7 +106,7 @@ Namespace Controls
         ''' <summary>
         ''' Declares a column; CreateLayout shows it. bandPath names the bands above it (by
         ''' default one band named as the column); columnIndex places it among the shown columns
-        ''' (-1: after those placed); customWidth fixes its width against best fits (-1: fitted);
+        ''' (-1: after those placed); customWidth fixes its width against best fits (-1 or 0: fitted);
         ''' bestFitPaddingWidth widens its band after a best fit. Whether cells take input is the
         ''' view's (OptionsBehavior.Editable); editable, set for the product combo box column, asks
         ''' nothing more of it.
@@ -177,7 +177,7 @@ Namespace Controls
                     gc.Visible = True
                     item.dc.ExtendedProperties("bandDepthKey") = String.Join("|", mBandPaths(item.dc.ColumnName))
                     Dim customWidth As Integer = CInt(item.dc.ExtendedProperties("customWidth"))
-                    If customWidth >= 0 Then gc.Width = customWidth
+                    If customWidth > 0 Then gc.Width = customWidth
                 Next
                 If GridControl IsNot Nothing Then
                     Dim binding As BindingSource = TryCast(GridControl.DataSource, BindingSource)
@@ -326,7 +326,7 @@ Namespace Controls
             MyBase.BestFitColumns()
             For Each dc As DataColumn In mTable.Columns
                 Dim customWidth As Integer = CInt(dc.ExtendedProperties("customWidth"))
-                If customWidth >= 0 AndAlso Columns(dc.ColumnName) IsNot Nothing Then Columns(dc.ColumnName).Width = customWidth
+                If customWidth > 0 AndAlso Columns(dc.ColumnName) IsNot Nothing Then Columns(dc.ColumnName).Width = customWidth
             Next
         End Sub
 

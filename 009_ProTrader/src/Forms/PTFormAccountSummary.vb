@@ -444,7 +444,7 @@ Public Class PTFormAccountSummary
             ButtonUpdate.Enabled = False
             ' If we already have an account for an initialized person (with no account number set)
             ' or from the same person just reload the account
-            If (mAccount IsNot Nothing AndAlso (Not AccountSelector.Visible OrElse mAccount.AccountNumber = mAccountManager.SelectedPerson)) Then
+            If (mAccount IsNot Nothing AndAlso (Not AccountSelector.Visible OrElse mAccountManager.SelectedPerson Is Nothing OrElse mAccount.AccountNumber = mAccountManager.SelectedPerson)) Then
                 ButtonUpdate_Click_SameAccount()
                 Exit Sub
             End If

@@ -528,7 +528,7 @@ Partial Public Class PTFormOrder
             Try
                 Select Case mOperation
                     Case PTOrderOperationType.close, PTOrderOperationType.change
-                        Return Me.DefaultTitle & If(mOpenPosition IsNot Nothing, Me.OrderNumberText, "")
+                        Return Me.DefaultTitle & If(mOpenPosition IsNot Nothing, " " & Me.OrderNumberText, "")
                     Case Else
                         Return Me.DefaultTitle
                 End Select

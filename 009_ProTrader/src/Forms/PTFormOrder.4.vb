@@ -92,6 +92,12 @@ Partial Public Class PTFormOrder
         SetStatus(mStrings.GetValue(statusToken))
     End Sub
 
+    ''' <summary>Once an order is done or refused, the buttons that placing it disabled are set again for the ticket.</summary>
+    Protected Overrides Sub ResetFormUI()
+        MyBase.ResetFormUI()
+        BuySellButtonEnabled()
+    End Sub
+
     Private Sub ButtonDismiss_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonDismiss.Click
         ' A docked form closes its dock window. If the Tag is FormSettings but has no dock window,
         ' nothing closes.
@@ -503,11 +509,12 @@ Partial Public Class PTFormOrder
         Dim tenor As String
         If IsDate(GetSelectedLookUpItem(cboTenor)) Then
             tenor = GetSelectedLookUpItem(cboTenor).ToString
-        Else
+        ElseIf GetSelectedLookUpItem(cboTenor) IsNot Nothing Then
             tenor = CType(GetSelectedLookUpItem(cboTenor), Models.PTListItem(Of Models.Application.ExpiryDisplay)).valueObject.tenor
         End If
 
-        ' An empty tenor returns before the strike control or the limit increment are touched.
+        ' An empty tenor, or none (a position without expiry), returns before the strike control or
+        ' the limit increment are touched.
         If tenor = "" Then 'occurs at initialization 
             Return
         End If

@@ -8,12 +8,16 @@ Namespace Global.Models.Application
 
     End Class
 
-    ''' <summary>The orders the screens send on a position of the account: its cancel or its close.</summary>
+    ''' <summary>
+    ''' The orders the screens send on a position of the account: its cancel or its close, each
+    ''' with a client order id of its own, by which the screens tell its answer from the others'.
+    ''' </summary>
     Public Class OrderBuilder
 
         ''' <summary>Cancels the waiting order of that number.</summary>
         Public Function GetCancelOrder(ByVal orderNumber As Integer) As IOrderCancel
             Dim order As IOrderCancel = New COrderCancel
+            order.ClientOrderID = Guid.NewGuid().ToString()
             order.OpenTransactionNumber = CStr(orderNumber)
             Return order
         End Function
@@ -21,6 +25,7 @@ Namespace Global.Models.Application
         ''' <summary>Closes quantity of the position of order orderNumber at market, asking the price.</summary>
         Public Function GetCloseOrder(ByVal quantity As Integer, ByVal orderNumber As Integer, ByVal requestedPrice As Double) As IOrderClose
             Dim order As IOrderClose = New COrderClose
+            order.ClientOrderID = Guid.NewGuid().ToString()
             order.OpenTransactionNumber = CStr(orderNumber)
             order.OrderType = BridgeTraderOrderType.MarketOrder
             order.Quantity = quantity

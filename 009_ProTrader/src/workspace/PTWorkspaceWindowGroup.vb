@@ -47,7 +47,7 @@ Namespace workspace
                         Dim form As Form = window.CreateForm()
                         Track(window, form)
                         Dim screen As Forms.PTForm = TryCast(form, Forms.PTForm)
-                        If screen IsNot Nothing Then AddHandler screen.Load, Sub() screen.OnWorkspaceLoad()
+                        If screen IsNot Nothing Then AddHandler screen.Load, Sub() screen.BeginInvoke(New MethodInvoker(AddressOf screen.OnWorkspaceLoad))
                         display(form, window.id)
                     End If
                 Next
