@@ -680,7 +680,7 @@ namespace DevExpress.XtraGrid.Views.BandedGrid
     public GridBand() { Children = new GridBandCollection(null, this); AppearanceHeader.Changed += (s, e) => View?.Invalidate(); }
     public virtual int BandLevel => Parent == null ? 0 : Parent.BandLevel + 1;
     public virtual AppearanceObjectEx AppearanceHeader { get; } = new AppearanceObjectEx();
-    public virtual string Caption { get => caption; set { caption = value ?? ""; View?.Invalidate(); } }
+    public virtual string Caption { get => caption; set { if (caption == (value ?? "")) return; caption = value ?? ""; View?.Invalidate(); } }
     public virtual GridBandCollection Children { get; }
     public virtual BandedGridColumnReadOnlyCollection Columns => new BandedGridColumnReadOnlyCollection(View == null ? new BandedGridColumn[0] : View.BandColumns(this));
     public virtual FixedStyle Fixed { get; set; }

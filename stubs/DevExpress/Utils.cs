@@ -26,11 +26,11 @@ namespace DevExpress.Utils
   {
     internal AppearanceObject Owner;
     bool back, fore, font, border, text;
-    public virtual bool UseBackColor { get => back; set { back = value; Owner?.OnChanged(); } }
-    public virtual bool UseForeColor { get => fore; set { fore = value; Owner?.OnChanged(); } }
-    public virtual bool UseFont { get => font; set { font = value; Owner?.OnChanged(); } }
-    public virtual bool UseBorderColor { get => border; set { border = value; Owner?.OnChanged(); } }
-    public virtual bool UseTextOptions { get => text; set { text = value; Owner?.OnChanged(); } }
+    public virtual bool UseBackColor { get => back; set { if (back == value) return; back = value; Owner?.OnChanged(); } }
+    public virtual bool UseForeColor { get => fore; set { if (fore == value) return; fore = value; Owner?.OnChanged(); } }
+    public virtual bool UseFont { get => font; set { if (font == value) return; font = value; Owner?.OnChanged(); } }
+    public virtual bool UseBorderColor { get => border; set { if (border == value) return; border = value; Owner?.OnChanged(); } }
+    public virtual bool UseTextOptions { get => text; set { if (text == value) return; text = value; Owner?.OnChanged(); } }
   }
 
   public class TextOptions
