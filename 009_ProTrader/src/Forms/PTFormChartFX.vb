@@ -45,14 +45,19 @@ Namespace Forms
             End Get
         End Property
 
-        ''' <summary>The disclaimer (once a session; the chart closes when it is refused), then the bars.</summary>
+        ''' <summary>Once the form has loaded (and the workspace opened all its windows), the disclaimer and the bars.</summary>
         Protected Overrides Sub OnLoadCore()
+            BeginInvoke(New MethodInvoker(AddressOf Start))
+        End Sub
+
+        ''' <summary>The disclaimer (once a session; the chart closes when it is refused), then the bars.</summary>
+        Private Sub Start()
             If Not mDisclaimerAgreed Then
                 Using disclaimer As New PTFormChartQuoteDisclaimer(False, False)
                     mDisclaimerAgreed = disclaimer.ShowDialog(Me) = DialogResult.Yes
                 End Using
                 If Not mDisclaimerAgreed Then
-                    BeginInvoke(New MethodInvoker(AddressOf CloseChart))
+                    CloseChart()
                     Return
                 End If
             End If

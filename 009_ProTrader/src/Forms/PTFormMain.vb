@@ -71,7 +71,7 @@ Namespace Forms
                        Sub() OpenPTFormInWorkspace(New PTFormReports(False, True), GetType(PTWorkspaceWinReports)))
             AddCommand(reports, ContractSpecToolStrip, Main.Main.Strings.GetValue("ttip.tool.bar.button.report.contract.spec"),
                        Sub() OpenPTFormInWorkspace(New PTFormReports(False, True) With {.contractSpecification = True}, GetType(PTWorkspaceWinReports)))
-            AddCommand(AddMenu("menu.charts", ChartsToolStrip), ChartsToolStrip, Main.Main.Strings.GetValue("menu.show.chart.titlecase"), AddressOf ShowChart)
+            AddChartCommand(AddMenu("menu.charts", ChartsToolStrip))
             AddCommands(AddMenu("menu.tools", ToolsToolStrip), ToolsToolStrip, "label.option.calculator.titlecase", "label.margin.calculator.titlecase",
                         "label.volatility.pricing.model.titlecase", "label.risk.manager.titlecase", "label.strategy.optimizer.titlecase")
             Dim dealer As ToolStripMenuItem = AddMenu("menu.dealer", DealerToolStrip)
@@ -160,13 +160,20 @@ Namespace Forms
             End Using
         End Sub
 
-        ''' <summary>The company's products, under the mouse: the one picked opens its daily chart.</summary>
-        Private Sub ShowChart(ByVal sender As Object, ByVal e As EventArgs)
-            Dim products As New ContextMenuStrip
-            For Each symbol As Models.PTListItem(Of String) In Main.Main.ptApplication.companySymbols
-                products.Items.Add(symbol.display, Nothing, Sub() Utilities.PTChartManager.LaunchChart(symbol.value, Models.PriceBarDurationCommandIDs.Daily))
-            Next
-            products.Show(Cursor.Position)
+        ''' <summary>Show chart in the menu and on the tool strip: the company's products, each opening its daily chart.</summary>
+        Private Sub AddChartCommand(ByVal menu As ToolStripMenuItem)
+            Dim item As New ToolStripMenuItem(Main.Main.Strings.GetValue("menu.show.chart.titlecase"))
+            Dim button As New ToolStripDropDownButton(item.Text) With {.DisplayStyle = ToolStripItemDisplayStyle.Text}
+            Dim trading As Base.PTApplication = Main.Main.ptApplication
+            If trading IsNot Nothing Then
+                For Each symbol As Models.PTListItem(Of String) In trading.companySymbols
+                    Dim product As String = symbol.value
+                    item.DropDownItems.Add(symbol.display, Nothing, Sub() Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily))
+                    button.DropDownItems.Add(symbol.display, Nothing, Sub() Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily))
+                Next
+            End If
+            menu.DropDownItems.Add(item)
+            ChartsToolStrip.Items.Add(button)
         End Sub
 
         ''' <summary>Shows the dialog over the main window, then disposes of it.</summary>

@@ -9,7 +9,7 @@ Namespace workspace
     ''' <summary>The price alerts the user set, kept with the workspace.</summary>
     Public Class PTWorkspacePriceAlerts
 
-        ''' <summary>Raised when an alert is added or removed.</summary>
+        ''' <summary>Raised when an alert is added, changed or removed.</summary>
         Public Event OnChange()
 
         <XmlElement("alert")>
@@ -17,7 +17,13 @@ Namespace workspace
 
         Public Sub Add(ByVal alert As Base.PTPriceAlert)
             items.Add(alert)
+            Watch(alert)
             RaiseEvent OnChange()
+        End Sub
+
+        ''' <summary>The alert's changes (an edit saved) are the list's.</summary>
+        Friend Sub Watch(ByVal alert As Base.PTPriceAlert)
+            AddHandler alert.OnChange, Sub() RaiseEvent OnChange()
         End Sub
 
         Public Sub Remove(ByVal alert As Base.PTPriceAlert)

@@ -84,6 +84,7 @@ Namespace workspace
             If workspace.mainWindow Is Nothing Then workspace.mainWindow = New PTWorkspaceWinMain
             If workspace.preferencesForm Is Nothing Then workspace.preferencesForm = New PTWorkspaceWinPreferences
             workspace.styles.Initialize()
+            workspace.priceAlerts.items.ForEach(AddressOf workspace.priceAlerts.Watch)
             Return workspace
         End Function
 
