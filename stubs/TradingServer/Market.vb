@@ -6,7 +6,8 @@ Imports FxBPricesInterfaces
 ''' <summary>
 ''' Stand-in trading server (stubs/TradingServer), not the product's server: the symbols of its
 ''' data file and their prices. Every price interval each mid moves a random step of its
-''' volatility; bid and ask stand half the spread either side. Each price is kept, for the
+''' volatility; bid and ask stand half the spread either side; the open is the first bid, the
+''' last close the mid then, the last the mid now. Each price is kept, for the
 ''' historic prices, and handed to PriceChanged. The pricing settings of each symbol are built
 ''' with 001's own CCompanySettings and CPricesSettings and exported as 001 exports them.
 ''' </summary>
@@ -18,6 +19,8 @@ Public Class Market
         Public Volatility As Double
         Public ContractSize As Double
         Public Bid As Double
+        ''' <summary>The bid the server started with: the day's open; the mid then is the last close.</summary>
+        Public Open As Double
         Public High As Double
         Public Low As Double
         Public SettingsXml As String
@@ -51,6 +54,7 @@ Public Class Market
                 .Spread = Num(symbol, "spread"), .Volatility = Num(symbol, "volatility"), .ContractSize = Num(symbol, "contractsize"), .Bid = Num(symbol, "bid")}
             item.High = item.Bid
             item.Low = item.Bid
+            item.Open = item.Bid
             item.SettingsXml = SettingsXml(symbol.<settings>, calendar, today)
             item.History.Add(Snapshot(item))
             Instruments(item.Record.Symbol) = item
@@ -96,6 +100,9 @@ Public Class Market
         record.Values(PriceValueTypes.Mid) = (item.Bid + item.Ask) / 2
         record.Values(PriceValueTypes.high) = item.High
         record.Values(PriceValueTypes.low) = item.Low
+        record.Values(PriceValueTypes.open) = item.Open
+        record.Values(PriceValueTypes.ePriceClose) = item.Open + item.Spread / 2
+        record.Values(PriceValueTypes.last) = (item.Bid + item.Ask) / 2
         Return record
     End Function
 
