@@ -2,12 +2,13 @@ Imports BridgeTraderInterfaces
 Imports EvtaTro.Tools.Common.Data
 Imports EvtaTro.Tools.Common.UI.Data
 Imports FxBPricesInterfaces
+Imports System.Windows.Forms
 Imports ProTrader.Base
 Imports Xunit
 
 ''' <summary>
-''' The FX tools as the program hosts them, logged in to the stand-in trading server: the host's
-''' margin calculator.
+''' The FX tools as the program hosts them, logged in to the stand-in trading server: a tool opened
+''' from the main window, and the host's margin calculator.
 ''' </summary>
 Public Class FXToolsHostTests
     Implements IClassFixture(Of TradingServerTests.StandIn)
@@ -47,10 +48,63 @@ Public Class FXToolsHostTests
             End Try
         End Function
 
+        ''' <summary>
+        ''' Starts the program as Sub Main does, logged in, then opens the margin calculator from the
+        ''' main window's Tools menu: the window's title and, once the tool has loaded, the texts
+        ''' of its account and symbol choices.
+        ''' </summary>
+        Public Function MarginCalculatorFromTheMenu() As String()
+            ProTrader.config.PTConfiguration.DataFolder = IO.Path.Combine(IO.Path.GetTempPath(), "pt-tools-" & Guid.NewGuid().ToString("N"))
+            ProTrader.Main.Main.config = ProTrader.config.PTConfiguration.Load()
+            ProTrader.Main.Main.Strings = New ProTrader.Strings.PTStrings(ProTrader.config.PTConfiguration.SettingsFolder, "en")
+            ProTrader.Main.Main.workspace = ProTrader.workspace.PTWorkspace.Load(ProTrader.Main.Main.config.userWorkspaceFile, ProTrader.Main.Main.config.defaultStylesFile)
+            ProTrader.Main.Main.ptApplication = _application
+            _application.Login("trader", "trader1")
+            Dim main As New ProTrader.Forms.PTFormMain
+            ProTrader.Main.Main.mainForm = main
+            Try
+                main.Show()
+                Application.DoEvents()
+                Dim tools As ToolStripMenuItem = main.MainFormMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(m) m.Text = ProTrader.Main.Main.Strings.GetValue("menu.tools"))
+                tools.DropDownItems(ProTrader.Forms.PTFormFXTools.FXToolTypes.MarginCalculator).PerformClick()
+                Dim choices As EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit() = {}
+                Dim until As Date = Date.UtcNow.AddSeconds(30)
+                Do
+                    Application.DoEvents()
+                    Dim tool As Control = Find(Of EvtaTro.Tools.MarginCalculator.UI.DevEx.MarginCalculatorUserControl)()
+                    If tool IsNot Nothing Then choices = All(Of EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit)(tool).ToArray()
+                Loop Until (choices.Length > 1 AndAlso choices(1).Text <> "") OrElse Date.UtcNow > until
+                Return {Find(Of ProTrader.Forms.PTFormFXTools)().Text, choices(0).Text, choices(1).Text, Eur}
+            Finally
+                main.Close()
+                _application.Logoff()
+            End Try
+        End Function
+
+        ''' <summary>The first control of the type in the program's windows (a docked window or a floating one).</summary>
+        Private Shared Function Find(Of T As Control)() As T
+            Return Application.OpenForms.Cast(Of Form).SelectMany(Function(f) If(TypeOf f Is T, {DirectCast(CObj(f), T)}, All(Of T)(f))).FirstOrDefault()
+        End Function
+
+        Private Shared Iterator Function All(Of T As Control)(parent As Control) As IEnumerable(Of T)
+            For Each child As Control In parent.Controls
+                If TypeOf child Is T Then Yield DirectCast(child, T)
+                For Each found As T In All(Of T)(child)
+                    Yield found
+                Next
+            Next
+        End Function
+
         Private Shared Function Lot(side As BuySell) As Order
             Return New Order With {.PersonNumber = "1001", .Symbol = Eur, .BuySell = side, .Type = Types.Cash, .Quantity = 1}
         End Function
     End Class
+
+    <Fact>
+    Public Sub TheMarginCalculatorOpensFromTheToolsMenuWithTheUsersAccountsAndSymbols()
+        Dim result As String() = _standIn.InClientDomain(Of Program)().MarginCalculatorFromTheMenu()
+        Assert.Equal({"Margin Calculator", "1001", result(3)}, result.Take(3))
+    End Sub
 
     ''' <summary>
     ''' The worst of the margin scenarios of one lot is the full move against it, 2% of its value,

@@ -238,6 +238,11 @@ Namespace Base
             End Get
         End Property
 
+        ''' <summary>Whether the user may open the FX tool: the server's switch Show and the tool's name (ShowRiskManager).</summary>
+        Public Function FXToolTypeVisible(ByVal toolType As Forms.PTFormFXTools.FXToolTypes) As Boolean
+            Return UserSetting("Show" & toolType.ToString())
+        End Function
+
         ''' <summary>The program's switches in the server's configuration of the user (category ProTrader): 1 is on.</summary>
         Private Function UserSetting(ByVal tag As String) As Boolean
             Return mRemotingClient.Configuration().GetConfigurationInt(UserNumber(), "", SettingsCategory, tag, 0) <> 0

@@ -58,8 +58,18 @@ Namespace Forms
             AddCommand(reports, ContractSpecToolStrip, Main.Main.Strings.GetValue("ttip.tool.bar.button.report.contract.spec"),
                        Sub() OpenPTFormInWorkspace(New PTFormReports(False, True) With {.contractSpecification = True}, GetType(PTWorkspaceWinReports)))
             AddCommands(AddMenu("menu.charts", ChartsToolStrip), ChartsToolStrip, "menu.show.chart.titlecase")
-            AddCommands(AddMenu("menu.tools", ToolsToolStrip), ToolsToolStrip, "label.option.calculator.titlecase", "label.margin.calculator.titlecase",
-                        "label.volatility.pricing.model.titlecase", "label.risk.manager.titlecase", "label.strategy.optimizer.titlecase")
+            Dim tools As ToolStripMenuItem = AddMenu("menu.tools", ToolsToolStrip)
+            Dim toolKeys As String() = {"label.option.calculator.titlecase", "label.margin.calculator.titlecase",
+                                        "label.volatility.pricing.model.titlecase", "label.risk.manager.titlecase", "label.strategy.optimizer.titlecase"}
+            For Each toolType As PTFormFXTools.FXToolTypes In [Enum].GetValues(GetType(PTFormFXTools.FXToolTypes))
+                Dim tool As PTFormFXTools.FXToolTypes = toolType
+                Dim open As EventHandler = Nothing
+                ' A tool the user may not see stays disabled.
+                If Main.Main.ptApplication IsNot Nothing AndAlso Main.Main.ptApplication.running AndAlso Main.Main.ptApplication.FXToolTypeVisible(tool) Then
+                    open = Sub() OpenPTFormInWorkspace(New PTFormFXTools(False, True, tool, String.Empty), GetType(PTWorkspaceWinFXTools))
+                End If
+                AddCommand(tools, ToolsToolStrip, Main.Main.Strings.GetValue(toolKeys(tool)), open)
+            Next
             Dim dealer As ToolStripMenuItem = AddMenu("menu.dealer", DealerToolStrip)
             AddCommand(dealer, DealerToolStrip, Main.Main.Strings.GetValue("title.routes"),
                        Sub() OpenPTFormInWorkspace(New PTFormLiquidityProviders(False, True), GetType(PTWorkspaceWinLiquidityProviders)))
