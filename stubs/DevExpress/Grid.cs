@@ -125,7 +125,8 @@ namespace DevExpress.XtraGrid
       var v = e.Button != MouseButtons.None && MouseView != null ? MouseView : ViewAt(e.Location);
       v?.Handler.DoMouseMove(Args(e));
     }
-    protected override void OnMouseClick(MouseEventArgs e) { base.OnMouseClick(e); ViewAt(e.Location)?.Handler.DoClick(Args(e)); }
+    // A right click is the menu's (OnMouseUp): only a left click reaches the view's click.
+    protected override void OnMouseClick(MouseEventArgs e) { base.OnMouseClick(e); if (e.Button == MouseButtons.Left) ViewAt(e.Location)?.Handler.DoClick(Args(e)); }
     protected override void OnMouseDoubleClick(MouseEventArgs e) { base.OnMouseDoubleClick(e); ViewAt(e.Location)?.Handler.DoDoubleClick(Args(e)); }
     protected override void OnMouseLeave(EventArgs e) { base.OnMouseLeave(e); mainView?.Handler.DoMouseLeave(e); }
     protected override void OnMouseWheel(MouseEventArgs e) { base.OnMouseWheel(e); (ViewAt(e.Location) as Views.Grid.GridView)?.ScrollRows(-Math.Sign(e.Delta) * 3); }
