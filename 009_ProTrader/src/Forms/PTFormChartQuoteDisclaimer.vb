@@ -98,7 +98,7 @@ Public Class PTFormChartQuoteDisclaimer : Inherits PTForm
         Dim parms(0) As Object : parms(0) = Main.ptApplication.siteName
 
         Me.RichTextBox.Lines = New String(){
-            Me.Text, _
+            Me.Title, _
             "", _
             mStrings.GetValueWithParms("paragraph.chart.quote.disclaimer.1", parms), _
             "", _
@@ -111,10 +111,10 @@ Public Class PTFormChartQuoteDisclaimer : Inherits PTForm
         }
         With Me.RichTextBox
             .SelectionStart = 0
-            ' Bolds the title only: Lines starts with Me.Text, so its first Me.Text.Length
+            ' Bolds the title only: Lines starts with Me.Title, so its first Me.Title.Length
             ' characters are the title. This must follow the Lines assignment, which replaces all
             ' text and formatting.
-            .SelectionLength = Me.Text.Length
+            .SelectionLength = Me.Title.Length
             .SelectionFont = New Font("arial", 12, FontStyle.Bold)
         End With
     End Sub
