@@ -2,9 +2,10 @@ Namespace FxBPricesInterfaces
 
     ''' <summary>
     ''' Which price of a symbol or option. Members that stand on one line are spellings of one value.
+    ''' The bid is 0: the order ticket reads a symbol's first price as PriceData(0).
     ''' </summary>
     Public Enum PriceValueTypes
-        NoPriceValueType = 0
+        NoPriceValueType = -1
         Bid
         pvBid = Bid : BidPrice = Bid : PriceValueBid = Bid : fxbBestBidPrice = Bid : ptPrice_Bid = Bid
         Ask
