@@ -775,11 +775,11 @@ Public Class PTFormOptionQuotes
             optType = MibeVanPricesInterfaces.fxbOptionType.Put
         End If
         Dim orderOp As Models.PTOrderOperationType
-        ' Ask opens buyIfDone and bid opens sell. Any other link column opens a new order.
+        ' Ask opens an option buy and bid an option sell. Any other link column opens a new order.
         If e.col.FieldName = "col.ask" Then
-            orderOp = Models.PTOrderOperationType.buyIfDone
+            orderOp = Models.PTOrderOperationType.buyCall
         ElseIf e.col.FieldName = "col.bid" Then
-            orderOp = Models.PTOrderOperationType.sell
+            orderOp = Models.PTOrderOperationType.sellCall
         Else
             orderOp = Models.PTOrderOperationType.newOrder
         End If

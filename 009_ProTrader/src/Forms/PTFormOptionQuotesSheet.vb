@@ -146,10 +146,10 @@ Public Class PTFormOptionQuotesSheet
         ' Clicking the bid sells and clicking the ask buys; the hover tooltip uses the same
         ' mapping.
         If fieldName = "col.bid" Then
-            opType = Models.PTOrderOperationType.Sell
+            opType = Models.PTOrderOperationType.sellCall
             priceType = PriceValueTypes.BidPrice
         ElseIf fieldName = "col.ask" Then
-            opType = Models.PTOrderOperationType.Buy
+            opType = Models.PTOrderOperationType.buyCall
             priceType = PriceValueTypes.AskPrice
         Else
             opType = Models.PTOrderOperationType.Margin

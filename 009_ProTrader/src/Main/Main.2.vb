@@ -89,9 +89,9 @@ Namespace Main
             popup.ShowNonModalOnTop()
         End Sub
 
-        ''' <summary>What the user's tickets open for: a new order.</summary>
+        ''' <summary>What the user's tickets from the option map open for: an option buy (both sides where the user's defaults enable them).</summary>
         Public Function GetUserOperationType() As Models.PTOrderOperationType
-            Return Models.PTOrderOperationType.newOrder
+            Return Models.PTOrderOperationType.buyCall
         End Function
 
         ''' <summary>The window style's button colour, font and text colour on a button.</summary>
