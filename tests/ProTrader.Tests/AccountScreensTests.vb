@@ -1,4 +1,3 @@
-Imports System.IO
 Imports System.Windows.Forms
 Imports BridgeTraderInterfaces
 Imports ProTrader.Base
@@ -21,77 +20,13 @@ Public Class AccountScreensTests
 
     ''' <summary>The program started as Sub Main starts it, in the client's application domain.</summary>
     Public Class Program
-        Inherits MarshalByRefObject
-
-        Private _main As PTFormMain
-
-        Public Sub Start()
-            config.PTConfiguration.DataFolder = Path.Combine(Path.GetTempPath(), "pt-accounts-" & Guid.NewGuid().ToString("N"))
-            Open()
-        End Sub
+        Inherits ScreenProgram
 
         ''' <summary>The program closed (its main window saves the workspace) and started again.</summary>
         Public Sub Restart()
             [Stop]()
-            Open()
+            Launch()
         End Sub
-
-        Private Sub Open()
-            ProTrader.Main.Main.config = config.PTConfiguration.Load()
-            ProTrader.Main.Main.Strings = New Strings.PTStrings(config.PTConfiguration.SettingsFolder, "en")
-            ProTrader.Main.Main.workspace = workspace.PTWorkspace.Load(ProTrader.Main.Main.config.userWorkspaceFile, ProTrader.Main.Main.config.defaultStylesFile)
-            ProTrader.Main.Main.ptApplication = New PTApplication
-            ProTrader.Main.Main.ptApplication.Login("trader", "trader1")
-            WaitFor(Function() ProTrader.Main.Main.ptApplication.CurrentAccountList.Count > 0)
-            _main = New PTFormMain
-            ProTrader.Main.Main.mainForm = _main
-            _main.Show()
-            Application.DoEvents()
-        End Sub
-
-        ''' <summary>Closes the main window, which saves the workspace, then the windows left, as the program's end does.</summary>
-        Public Sub [Stop]()
-            _main.Close()
-            For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                form.Close()
-            Next
-            ProTrader.Main.Main.ptApplication.Logoff()
-        End Sub
-
-        ''' <summary>Clicks the item of the main window's menu that has the text of the key.</summary>
-        Private Sub ClickMenu(ByVal key As String)
-            Dim text As String = ProTrader.Main.Main.Strings.GetValue(key)
-            Dim item As ToolStripMenuItem = _main.MainFormMenuStrip.Items.OfType(Of ToolStripMenuItem)().SelectMany(Function(m) m.DropDownItems.OfType(Of ToolStripMenuItem)()).First(Function(i) i.Text = text)
-            Assert.True(item.Enabled, key)
-            item.PerformClick()
-            Application.DoEvents()
-        End Sub
-
-        ''' <summary>The newest control of the type in the program's windows (each opens floating).</summary>
-        Private Shared Function Find(Of T As Control)() As T
-            Return Application.OpenForms.Cast(Of Form)().SelectMany(Function(f) New Control() {f}.Concat(All(f))).OfType(Of T)().LastOrDefault()
-        End Function
-
-        Private Shared Function All(ByVal parent As Control) As IEnumerable(Of Control)
-            Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) New Control() {c}.Concat(All(c)))
-        End Function
-
-        Private Shared Sub WaitFor(ByVal condition As Func(Of Boolean))
-            Dim until As Date = Date.UtcNow.AddSeconds(30)
-            Do Until condition() OrElse Date.UtcNow > until
-                Application.DoEvents()
-                Threading.Thread.Sleep(50)
-            Loop
-        End Sub
-
-        ''' <summary>The cells of the row, empty where a cell is, between spaces.</summary>
-        Private Shared Function Cells(ByVal row As PTGridRow, ByVal ParamArray columns As String()) As String
-            Return String.Join(" ", columns.Select(Function(c) Convert.ToString(DirectCast(row(c), PTGridCell).Value, Globalization.CultureInfo.InvariantCulture)))
-        End Function
-
-        Private Shared Function Rows(ByVal view As PTGridDEBandedGridViewBase) As PTGridTable
-            Return view.DataQueryRows("")
-        End Function
 
         ''' <summary>
         ''' Accounts opened from the menu: each row's account, balance and required margin, then
@@ -165,7 +100,7 @@ Public Class AccountScreensTests
         ''' <summary>The screens the workspace opened (their form's name), and the number of rows Accounts then shows.</summary>
         Public Function RestoredScreens() As String()
             WaitFor(Function() Find(Of PTFormAccounts)() IsNot Nothing AndAlso Rows(Find(Of PTFormAccounts)().PTAccountGridView).Count > 0)
-            Dim screens As IEnumerable(Of String) = Application.OpenForms.Cast(Of Form)().SelectMany(Function(f) New Control() {f}.Concat(All(f))).OfType(Of PTForm)().Distinct().Select(Function(f) f.GetType().Name).OrderBy(Function(n) n)
+            Dim screens As IEnumerable(Of String) = All().OfType(Of PTForm)().Distinct().Select(Function(f) f.GetType().Name).OrderBy(Function(n) n)
             Return screens.Concat({CStr(Rows(Find(Of PTFormAccounts)().PTAccountGridView).Count)}).ToArray()
         End Function
 

@@ -19,7 +19,7 @@ Public Class AccountSelectorTests
 
     ''' <summary>The program's selector and application, in the client's application domain.</summary>
     Public Class Program
-        Inherits MarshalByRefObject
+        Inherits ScreenProgram
 
         Private ReadOnly _application As New PTApplication
 
@@ -37,10 +37,7 @@ Public Class AccountSelectorTests
             ProTrader.Main.Main.Strings = New ProTrader.Strings.PTStrings(ProTrader.config.PTConfiguration.SettingsFolder, "en")
             ProTrader.Main.Main.workspace = PTWorkspace.Load(Nothing, Nothing)
             _application.Login("trader", "trader1")
-            Dim until As Date = Date.UtcNow.AddSeconds(30)
-            Do Until _application.CurrentAccountList.Count > 0 OrElse Date.UtcNow > until
-                Threading.Thread.Sleep(50)
-            Loop
+            WaitFor(Function() _application.CurrentAccountList.Count > 0)
             Try
                 Dim selector As New PTAccountSelector
                 selector.Initialize(_application, New System.Windows.Forms.ToolTip, Models.Application.ApplicationModel.AppMsgBox)

@@ -21,7 +21,7 @@ Public Class FXToolsHostTests
 
     ''' <summary>The program's side, in the client's application domain.</summary>
     Public Class Program
-        Inherits MarshalByRefObject
+        Inherits ScreenProgram
 
         Private Const Eur As String = "EUR" & FxBPrices.CExchangeRate.CExchangeRate_Base & "USD"
         Private ReadOnly _application As New PTApplication
@@ -54,45 +54,20 @@ Public Class FXToolsHostTests
         ''' of its account and symbol choices.
         ''' </summary>
         Public Function MarginCalculatorFromTheMenu() As String()
-            ProTrader.config.PTConfiguration.DataFolder = IO.Path.Combine(IO.Path.GetTempPath(), "pt-tools-" & Guid.NewGuid().ToString("N"))
-            ProTrader.Main.Main.config = ProTrader.config.PTConfiguration.Load()
-            ProTrader.Main.Main.Strings = New ProTrader.Strings.PTStrings(ProTrader.config.PTConfiguration.SettingsFolder, "en")
-            ProTrader.Main.Main.workspace = ProTrader.workspace.PTWorkspace.Load(ProTrader.Main.Main.config.userWorkspaceFile, ProTrader.Main.Main.config.defaultStylesFile)
-            ProTrader.Main.Main.ptApplication = _application
-            _application.Login("trader", "trader1")
-            Dim main As New ProTrader.Forms.PTFormMain
-            ProTrader.Main.Main.mainForm = main
+            Start()
             Try
-                main.Show()
-                Application.DoEvents()
-                Dim tools As ToolStripMenuItem = main.MainFormMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(m) m.Text = ProTrader.Main.Main.Strings.GetValue("menu.tools"))
+                Dim tools As ToolStripMenuItem = _main.MainFormMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(m) m.Text = ProTrader.Main.Main.Strings.GetValue("menu.tools"))
                 tools.DropDownItems(ProTrader.Forms.PTFormFXTools.FXToolTypes.MarginCalculator).PerformClick()
                 Dim choices As EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit() = {}
-                Dim until As Date = Date.UtcNow.AddSeconds(30)
-                Do
-                    Application.DoEvents()
-                    Dim tool As Control = Find(Of EvtaTro.Tools.MarginCalculator.UI.DevEx.MarginCalculatorUserControl)()
-                    If tool IsNot Nothing Then choices = All(Of EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit)(tool).ToArray()
-                Loop Until (choices.Length > 1 AndAlso choices(1).Text <> "") OrElse Date.UtcNow > until
+                WaitFor(Function()
+                            Dim tool As Control = Find(Of EvtaTro.Tools.MarginCalculator.UI.DevEx.MarginCalculatorUserControl)()
+                            If tool IsNot Nothing Then choices = All(tool).OfType(Of EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit)().ToArray()
+                            Return choices.Length > 1 AndAlso choices(1).Text <> ""
+                        End Function)
                 Return {Find(Of ProTrader.Forms.PTFormFXTools)().Text, choices(0).Text, choices(1).Text, Eur}
             Finally
-                main.Close()
-                _application.Logoff()
+                [Stop]()
             End Try
-        End Function
-
-        ''' <summary>The first control of the type in the program's windows (a docked window or a floating one).</summary>
-        Private Shared Function Find(Of T As Control)() As T
-            Return Application.OpenForms.Cast(Of Form).SelectMany(Function(f) If(TypeOf f Is T, {DirectCast(CObj(f), T)}, All(Of T)(f))).FirstOrDefault()
-        End Function
-
-        Private Shared Iterator Function All(Of T As Control)(parent As Control) As IEnumerable(Of T)
-            For Each child As Control In parent.Controls
-                If TypeOf child Is T Then Yield DirectCast(child, T)
-                For Each found As T In All(Of T)(child)
-                    Yield found
-                Next
-            Next
         End Function
 
         Private Shared Function Lot(side As BuySell) As Order

@@ -1,4 +1,3 @@
-Imports System.IO
 Imports System.Windows.Forms
 Imports ProTrader.Controls
 Imports ProTrader.Forms
@@ -18,48 +17,7 @@ Public Class OptionTicketTests
     End Sub
 
     Public Class Program
-        Inherits MarshalByRefObject
-
-        Private _main As PTFormMain
-
-        Private Sub Start()
-            config.PTConfiguration.DataFolder = Path.Combine(Path.GetTempPath(), "pt-optionticket-" & Guid.NewGuid().ToString("N"))
-            ProTrader.Main.Main.config = config.PTConfiguration.Load()
-            ProTrader.Main.Main.Strings = New Strings.PTStrings(config.PTConfiguration.SettingsFolder, "en")
-            ProTrader.Main.Main.workspace = workspace.PTWorkspace.Load(ProTrader.Main.Main.config.userWorkspaceFile, ProTrader.Main.Main.config.defaultStylesFile)
-            ProTrader.Main.Main.ptApplication = New Base.PTApplication
-            ProTrader.Main.Main.ptApplication.Login("trader", "trader1")
-            WaitFor(Function() ProTrader.Main.Main.ptApplication.CurrentAccountList.Count > 0)
-            _main = New PTFormMain
-            ProTrader.Main.Main.mainForm = _main
-            _main.Show()
-            Application.DoEvents()
-        End Sub
-
-        Private Sub [Stop]()
-            _main.Close()
-            For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                form.Close()
-            Next
-            ProTrader.Main.Main.ptApplication.Logoff()
-        End Sub
-
-        Private Shared Function Find(Of T As Control)() As T
-            Return Application.OpenForms.Cast(Of Form)().SelectMany(Function(f) New Control() {f}.Concat(All(f))).OfType(Of T)().LastOrDefault()
-        End Function
-
-        Private Shared Function All(ByVal parent As Control) As IEnumerable(Of Control)
-            Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) New Control() {c}.Concat(All(c)))
-        End Function
-
-        Private Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-            Dim until As Date = Date.UtcNow.AddSeconds(30)
-            Do Until condition() OrElse Date.UtcNow > until
-                Application.DoEvents()
-                Threading.Thread.Sleep(50)
-            Loop
-            Return condition()
-        End Function
+        Inherits ScreenProgram
 
         ''' <summary>
         ''' Opens Option quotes on EUR/USD, clicks the ask of the call whose strike is nearest the
@@ -69,9 +27,7 @@ Public Class OptionTicketTests
         Public Function BuyTheClickedCall() As String()
             Start()
             Try
-                _main.QuotesToolStrip.Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "Option quotes").PerformClick()
-                Application.DoEvents()
-                Dim quotes As PTFormOptionQuotes = Find(Of PTFormOptionQuotes)()
+                Dim quotes As PTFormOptionQuotes = Open(Of PTFormOptionQuotes)(_main.QuotesToolStrip, "Option quotes")
                 quotes.PTQuoteGridView.SetRowCellValue(0, quotes.PTQuoteGridView.Columns("col.cross.rate"), "EUR/USD")
                 Dim view As PTGridDEView = quotes.PtGridOptionView
                 WaitFor(Function() view.DataRowCount > 0)
@@ -90,14 +46,12 @@ Public Class OptionTicketTests
                 WaitFor(Function() ticket.LabelStatus.Text.Contains("("))
                 Dim orderNumber As String = ticket.LabelStatus.Text.Split("("c, ")"c)(1)
 
-                _main.MainFormMenuStrip.Items.OfType(Of ToolStripMenuItem)().SelectMany(Function(m) m.DropDownItems.OfType(Of ToolStripMenuItem)()).First(Function(i) i.Text = ProTrader.Main.Main.Strings.GetValue("title.open.positions")).PerformClick()
-                Application.DoEvents()
+                ClickMenu("title.open.positions")
                 Dim positions As PTFormOpenPositions = Find(Of PTFormOpenPositions)()
-                Dim cell As Func(Of PTGridRow, String, String) = Function(r, c) Convert.ToString(DirectCast(r(c), PTGridCell).Value, Globalization.CultureInfo.InvariantCulture)
-                Dim row As Func(Of PTGridRow) = Function() positions.PTOpenPositionsGridView.DataQueryRows("").FirstOrDefault(Function(r) cell(r, "col.order.number") = orderNumber)
+                Dim row As Func(Of PTGridRow) = Function() Rows(positions.PTOpenPositionsGridView).FirstOrDefault(Function(r) Cells(r, "col.order.number") = orderNumber)
                 WaitFor(Function() row() IsNot Nothing)
-                Dim cells As String = String.Join(" ", {"col.product", "col.buy.or.sell", "col.type", "col.strike"}.Select(Function(c) cell(row(), c)))
-                Return {String.Format(Globalization.CultureInfo.InvariantCulture, "True {0} {1}", quotes.selectedExpiry, strike), shown, ticket.LabelStatus.Text, cells}
+                Return {String.Format(Globalization.CultureInfo.InvariantCulture, "True {0} {1}", quotes.selectedExpiry, strike), shown, ticket.LabelStatus.Text,
+                        Cells(row(), "col.product", "col.buy.or.sell", "col.type", "col.strike")}
             Finally
                 [Stop]()
             End Try

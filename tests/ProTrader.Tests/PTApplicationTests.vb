@@ -18,7 +18,7 @@ Public Class PTApplicationTests
 
     ''' <summary>The program's PTApplication, in the client's application domain.</summary>
     Public Class Program
-        Inherits MarshalByRefObject
+        Inherits ScreenProgram
 
         Private ReadOnly _application As New PTApplication
         Private ReadOnly _updated As New List(Of ICompanyPrices)
@@ -88,13 +88,6 @@ Public Class PTApplicationTests
             Dim quote As IOptionQuote = _application.bridgeTrader.AccountOptionQuote(_application.bridgeTrader.UserID, symbol, first.expiryDate, spot, False, OptionStrategies.Vanilla, 0)
             Return {String.Join(",", expiries.Select(Function(e) e.valueObject.tenor)), quote.ExpirationDate = first.expiryDate, quote.Status(), quote.PriceData(PriceValueTypes.Ask)}
         End Function
-
-        Private Shared Sub WaitFor(condition As Func(Of Boolean))
-            Dim until As Date = Date.UtcNow.AddSeconds(30)
-            Do Until condition() OrElse Date.UtcNow > until
-                Threading.Thread.Sleep(50)
-            Loop
-        End Sub
     End Class
 
     Private Function LoggedIn() As Program

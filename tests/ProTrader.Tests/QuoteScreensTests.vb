@@ -1,9 +1,6 @@
-Imports System.IO
 Imports System.Windows.Forms
 Imports FxBPricesInterfaces
-Imports ProTrader.config
 Imports ProTrader.Forms
-Imports ProTrader.workspace
 Imports Xunit
 
 ''' <summary>
@@ -22,52 +19,7 @@ Public Class QuoteScreensTests
 
     ''' <summary>The program, in the client's application domain.</summary>
     Public Class Program
-        Inherits MarshalByRefObject
-
-        Private _main As PTFormMain
-
-        ''' <summary>Starts the program as Sub Main does, logged in, with its main window shown.</summary>
-        Private Sub Start()
-            PTConfiguration.DataFolder = Path.Combine(Path.GetTempPath(), "pt-quotes-" & Guid.NewGuid().ToString("N"))
-            ProTrader.Main.Main.config = PTConfiguration.Load()
-            ProTrader.Main.Main.Strings = New ProTrader.Strings.PTStrings(PTConfiguration.SettingsFolder, "en")
-            ProTrader.Main.Main.workspace = PTWorkspace.Load(ProTrader.Main.Main.config.userWorkspaceFile, ProTrader.Main.Main.config.defaultStylesFile)
-            ProTrader.Main.Main.ptApplication = New ProTrader.Base.PTApplication
-            ProTrader.Main.Main.ptApplication.Login("trader", "trader1")
-            _main = New PTFormMain
-            ProTrader.Main.Main.mainForm = _main
-            _main.Show()
-            Application.DoEvents()
-        End Sub
-
-        Private Sub [Stop]()
-            _main.Close()
-            ProTrader.Main.Main.ptApplication.Logoff()
-        End Sub
-
-        ''' <summary>Clicks the tool strip's button of that text and returns the screen it opened.</summary>
-        Private Function Open(Of T As Control)(strip As ToolStrip, text As String) As T
-            strip.Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text = text).PerformClick()
-            Application.DoEvents()
-            Return Application.OpenForms.Cast(Of Form)().Select(Function(f) Find(Of T)(f)).First(Function(f) f IsNot Nothing)
-        End Function
-
-        Private Shared Function Find(Of T As Control)(parent As Control) As T
-            For Each child As Control In parent.Controls
-                Dim found As T = If(TryCast(child, T), Find(Of T)(child))
-                If found IsNot Nothing Then Return found
-            Next
-            Return Nothing
-        End Function
-
-        Private Shared Function WaitFor(condition As Func(Of Boolean)) As Boolean
-            Dim until As Date = Date.UtcNow.AddSeconds(30)
-            Do Until condition() OrElse Date.UtcNow > until
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            Loop
-            Return condition()
-        End Function
+        Inherits ScreenProgram
 
         Private Shared Function Row(view As ProTrader.Controls.PTGridDEView, product As String) As Integer
             Return Enumerable.Range(0, view.DataRowCount).Single(Function(i) view.GetRowCellDisplayText(i, "col.cross.rate") = product)

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Windows.Forms
-Imports ProTrader.config
-Imports ProTrader.workspace
 Imports Xunit
 
 ''' <summary>
@@ -19,7 +15,7 @@ Public Class ReportsScreenTests
 
     ''' <summary>The program, in the client's application domain.</summary>
     Public Class Program
-        Inherits MarshalByRefObject
+        Inherits ScreenProgram
 
         ''' <summary>
         ''' Starts the program as Sub Main does, logged in, then clicks the main window's contract
@@ -27,37 +23,18 @@ Public Class ReportsScreenTests
         ''' report came.
         ''' </summary>
         Public Function ContractSpecifications() As String()
-            PTConfiguration.DataFolder = Path.Combine(Path.GetTempPath(), "pt-reports-" & Guid.NewGuid().ToString("N"))
-            ProTrader.Main.Main.config = PTConfiguration.Load()
-            ProTrader.Main.Main.Strings = New ProTrader.Strings.PTStrings(PTConfiguration.SettingsFolder, "en")
-            ProTrader.Main.Main.workspace = PTWorkspace.Load(ProTrader.Main.Main.config.userWorkspaceFile, ProTrader.Main.Main.config.defaultStylesFile)
-            ProTrader.Main.Main.ptApplication = New ProTrader.Base.PTApplication
-            ProTrader.Main.Main.ptApplication.Login("trader", "trader1")
-            Dim main As New ProTrader.Forms.PTFormMain
-            ProTrader.Main.Main.mainForm = main
+            Start()
             Try
-                main.Show()
-                Application.DoEvents()
-                main.ContractSpecToolStrip.Items(0).PerformClick()
+                _main.ContractSpecToolStrip.Items(0).PerformClick()
                 Dim browser As WebView2Text.TextWebView2 = Nothing
-                Dim until As Date = Date.UtcNow.AddSeconds(30)
-                Do
-                    Application.DoEvents()
-                    browser = Find(Of WebView2Text.TextWebView2)(main)
-                Loop Until (browser IsNot Nothing AndAlso browser.Text <> "") OrElse Date.UtcNow > until
-                Return {Find(Of ProTrader.Forms.PTFormReports)(main).Text, browser?.Text}
+                WaitFor(Function()
+                            browser = Find(Of WebView2Text.TextWebView2)()
+                            Return browser IsNot Nothing AndAlso browser.Text <> ""
+                        End Function)
+                Return {Find(Of ProTrader.Forms.PTFormReports)().Text, browser?.Text}
             Finally
-                main.Close()
-                ProTrader.Main.Main.ptApplication.Logoff()
+                [Stop]()
             End Try
-        End Function
-
-        Private Shared Function Find(Of T As Control)(parent As Control) As T
-            For Each child As Control In parent.Controls
-                Dim found As T = If(TryCast(child, T), Find(Of T)(child))
-                If found IsNot Nothing Then Return found
-            Next
-            Return Nothing
         End Function
     End Class
 
