@@ -763,15 +763,9 @@ namespace DevExpress.XtraEditors
 
   public class ListBoxDrawItemEventArgs : EventArgs
   {
-    internal ListBoxDrawItemEventArgs(GraphicsCache cache, AppearanceObject appearance, Rectangle bounds, object item, int index, DrawItemState state)
-    { Cache = cache; Appearance = appearance; Bounds = bounds; Item = item; Index = index; State = state; }
+    internal ListBoxDrawItemEventArgs(AppearanceObject appearance, DrawItemState state) { Appearance = appearance; State = state; }
     public AppearanceObject Appearance { get; }
     public DrawItemState State { get; }
-    internal GraphicsCache Cache { get; }
-    internal Rectangle Bounds { get; }
-    internal object Item { get; }
-    internal int Index { get; }
-    internal bool Handled { get; set; }
   }
   public delegate void ListBoxDrawItemEventHandler(object sender, ListBoxDrawItemEventArgs e);
 }

@@ -273,21 +273,18 @@ namespace DevExpress.XtraGrid.Columns
 
   public class GridColumnSortInfo
   {
-    internal GridColumnSortInfo(GridColumn column, ColumnSortOrder order) { Column = column; SortOrder = order; }
-    internal GridColumn Column { get; }
-    internal ColumnSortOrder SortOrder { get; }
+    internal GridColumnSortInfo() { }
   }
 
   /// <summary>The sorted columns of a view, in sort priority.</summary>
   public class GridColumnSortInfoCollection : CollectionBase
   {
-    readonly ColumnView view;
-    internal GridColumnSortInfoCollection(ColumnView view) { this.view = view; }
+    internal GridColumnSortInfoCollection() { }
     public GridColumnSortInfo Add(GridColumn column, ColumnSortOrder sortOrder)
     {
       column.SortOrder = ColumnSortOrder.None;
       column.SortOrder = sortOrder;
-      return new GridColumnSortInfo(column, sortOrder);
+      return new GridColumnSortInfo();
     }
     internal IEnumerable<GridColumn> Columns => InnerList.Cast<GridColumn>();
     internal void Set(GridColumn c) { InnerList.Remove(c); if (c.SortOrder != ColumnSortOrder.None) InnerList.Add(c); }
@@ -405,7 +402,7 @@ namespace DevExpress.XtraGrid.Views.Base
     public ColumnView()
     {
       Columns = CreateColumns();
-      SortInfo = new GridColumnSortInfoCollection(this);
+      SortInfo = new GridColumnSortInfoCollection();
     }
     internal virtual GridColumnCollection CreateColumns() => new GridColumnCollection(this);
 
@@ -552,7 +549,7 @@ namespace DevExpress.XtraGrid.Views.Base
     {
       var ri = column.ColumnEdit;
       string text = ri != null && !(ri is RepositoryItemCheckEdit) && (column.DisplayFormat.FormatType == FormatType.None) ? ri.GetDisplayText(value) : column.DisplayFormat.GetDisplayText(value);
-      var e = new CustomColumnDisplayTextEventArgs(column, rowHandle, value, text, rowHandle >= 0 && rowHandle < handles.Length ? handles[rowHandle] : -1);
+      var e = new CustomColumnDisplayTextEventArgs(column, rowHandle, value, text);
       RaiseCustomColumnDisplayText(e);
       return e.DisplayText;
     }
@@ -651,12 +648,11 @@ namespace DevExpress.XtraGrid.Views.Base
 
   public class CustomColumnDisplayTextEventArgs : EventArgs
   {
-    internal CustomColumnDisplayTextEventArgs(GridColumn column, int rowHandle, object value, string text, int listIndex) { Column = column; RowHandle = rowHandle; Value = value; DisplayText = text; ListSourceRowIndex = listIndex; }
+    internal CustomColumnDisplayTextEventArgs(GridColumn column, int rowHandle, object value, string text) { Column = column; RowHandle = rowHandle; Value = value; DisplayText = text; }
     public GridColumn Column { get; }
     public string DisplayText { get; set; }
     public int RowHandle { get; }
     public object Value { get; }
-    internal int ListSourceRowIndex { get; }
   }
   public delegate void CustomColumnDisplayTextEventHandler(object sender, CustomColumnDisplayTextEventArgs e);
 

@@ -124,18 +124,15 @@ namespace DevExpress.XtraGrid.Views.Grid.Handler
       if (ev.Button == MouseButtons.Right)
       {
         var menu = new GridViewMenu();
-        var type = GridMenuType.User;
         if (hi.InColumnPanel && hi.Column != null)
         {
-          type = GridMenuType.Column;
           bool allow = v.OptionsCustomization.AllowSort && hi.Column.OptionsColumn.AllowSort;
           var c = hi.Column;
           menu.Items.Add(new DXMenuItem("Sort Ascending", (s, e) => { v.ClearSorting(); c.SortOrder = ColumnSortOrder.Ascending; }) { Enabled = allow });
           menu.Items.Add(new DXMenuItem("Sort Descending", (s, e) => { v.ClearSorting(); c.SortOrder = ColumnSortOrder.Descending; }) { Enabled = allow });
           menu.Items.Add(new DXMenuItem("Clear Sorting", (s, e) => c.SortOrder = ColumnSortOrder.None) { Enabled = allow && c.SortOrder != ColumnSortOrder.None });
         }
-        else if (hi.InRow) type = GridMenuType.Row;
-        v.ShowMenu(new GridMenuEventArgs(menu, hi, ev.Location, type));
+        v.ShowMenu(new GridMenuEventArgs(menu, hi, ev.Location));
         return true;
       }
       var pressed = pressedColumn; pressedColumn = null;
@@ -658,7 +655,7 @@ namespace DevExpress.XtraGrid.Drawing
         var cr = new Rectangle(ci.Bounds.X + 1, r.Y + 2, ci.Bounds.Width - 2, Math.Min(r.Height - 4, vi.RowHeight));
         var ca = AppearanceObject.Combine(ci.Column.AppearanceCell, v.Appearance.FooterPanel);
         ca.Font = ca.FontOr(vi.RowFont);
-        var fe = new FooterCellCustomDrawEventArgs(cache, cr, ca, ci.Column, text);
+        var fe = new FooterCellCustomDrawEventArgs(cache, cr, ca);
         v.DrawFooterCell(fe);
         if (fe.Handled) continue;
         cache.Graphics.DrawRectangle(SystemPens.ControlDark, cr.X, cr.Y, cr.Width - 1, cr.Height - 1);

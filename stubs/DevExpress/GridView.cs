@@ -20,7 +20,6 @@ using DevExpress.XtraGrid.Views.Grid.ViewInfo;
 
 namespace DevExpress.XtraGrid.Views.Grid
 {
-  public enum GridMenuType { User, Summary, Column, Group, Row }
   public enum DetailExpandButtonMode { Default, AlwaysEnabled, CheckDefaultDetail, CheckAllDetails }
   public enum DrawFocusRectStyle { None, CellFocus, RowFocus, RowFullFocus }
 
@@ -202,7 +201,7 @@ namespace DevExpress.XtraGrid.Views.Grid
     internal AppearanceObject StyleCell(int rowHandle, GridColumn column, GridRowCellState state, AppearanceObject a) => RaiseGetRowCellStyle(rowHandle, column, state, a);
     protected virtual AppearanceObject RaiseGetRowCellStyle(int rowHandle, GridColumn column, GridRowCellState state, AppearanceObject appearance)
     {
-      (Events[rowCellStyle] as RowCellStyleEventHandler)?.Invoke(this, new RowCellStyleEventArgs(rowHandle, column, state, appearance));
+      (Events[rowCellStyle] as RowCellStyleEventHandler)?.Invoke(this, new RowCellStyleEventArgs(rowHandle, column, appearance));
       return appearance;
     }
     internal void DrawCell(RowCellCustomDrawEventArgs e) => RaiseCustomDrawCell(e);
@@ -251,7 +250,7 @@ namespace DevExpress.XtraGrid.Views.Grid
     public virtual bool IsMasterRowEmpty(int rowHandle) => IsMasterRowEmptyEx(rowHandle, 0);
     public virtual bool IsMasterRowEmptyEx(int rowHandle, int relationIndex)
     {
-      var e = new MasterRowEmptyEventArgs(rowHandle, relationIndex) { IsEmpty = GetRelationCount(rowHandle) <= relationIndex };
+      var e = new MasterRowEmptyEventArgs(rowHandle) { IsEmpty = GetRelationCount(rowHandle) <= relationIndex };
       (Events[masterEmpty] as MasterRowEmptyEventHandler)?.Invoke(this, e);
       return e.IsEmpty;
     }
@@ -261,9 +260,9 @@ namespace DevExpress.XtraGrid.Views.Grid
       if (!IsValidRow(rowHandle) || expand == expanded.Contains(rowHandle)) return;
       if (!expand) { expanded.Remove(rowHandle); Details.Remove(rowHandle); LayoutChanged(); return; }
       if (IsMasterRowEmpty(rowHandle)) return;
-      var childList = new MasterRowGetChildListEventArgs(rowHandle, 0);
+      var childList = new MasterRowGetChildListEventArgs(rowHandle);
       (Events[childListKey] as MasterRowGetChildListEventHandler)?.Invoke(this, childList);
-      var level = new MasterRowGetLevelDefaultViewEventArgs(rowHandle, 0);
+      var level = new MasterRowGetLevelDefaultViewEventArgs(rowHandle);
       (Events[levelView] as MasterRowGetLevelDefaultViewEventHandler)?.Invoke(this, level);
       var pattern = level.DefaultView;
       var detail = pattern != null && GridControl != null ? GridControl.CreateView(((ColumnView)pattern).ViewNameCore) ?? new GridView() : new GridView();
@@ -289,7 +288,7 @@ namespace DevExpress.XtraGrid.Views.Grid
 
     // ---- filter popup ----
     internal override void OnFilterPopup(CheckedColumnFilterPopup popup) =>
-      (Events[filterPopupKey] as FilterPopupCheckedListBoxEventHandler)?.Invoke(this, new FilterPopupCheckedListBoxEventArgs(popup.Column, popup.Item as RepositoryItemCheckedComboBoxEdit));
+      (Events[filterPopupKey] as FilterPopupCheckedListBoxEventHandler)?.Invoke(this, new FilterPopupCheckedListBoxEventArgs(popup.Item as RepositoryItemCheckedComboBoxEdit));
 
     // ---- events ----
     static readonly object rowCellStyle = new object(), customDrawCell = new object(), customDrawRowIndicator = new object(), customDrawFooter = new object(),
@@ -311,22 +310,20 @@ namespace DevExpress.XtraGrid.Views.Grid
 
   public class GridMenuEventArgs : EventArgs
   {
-    internal GridMenuEventArgs(GridViewMenu menu, GridHitInfo hitInfo, Point point, GridMenuType type) { Menu = menu; HitInfo = hitInfo; Point = point; MenuType = type; }
+    internal GridMenuEventArgs(GridViewMenu menu, GridHitInfo hitInfo, Point point) { Menu = menu; HitInfo = hitInfo; Point = point; }
     public bool Allow { get; set; } = true;
     public GridHitInfo HitInfo { get; }
     public GridViewMenu Menu { get; set; }
     public Point Point { get; }
-    internal GridMenuType MenuType { get; }
   }
   public delegate void GridMenuEventHandler(object sender, GridMenuEventArgs e);
 
   public class RowCellStyleEventArgs : EventArgs
   {
-    internal RowCellStyleEventArgs(int rowHandle, GridColumn column, GridRowCellState state, AppearanceObject appearance) { RowHandle = rowHandle; Column = column; State = state; Appearance = appearance; }
+    internal RowCellStyleEventArgs(int rowHandle, GridColumn column, AppearanceObject appearance) { RowHandle = rowHandle; Column = column; Appearance = appearance; }
     public AppearanceObject Appearance { get; }
     public GridColumn Column { get; }
     public int RowHandle { get; }
-    internal GridRowCellState State { get; }
   }
   public delegate void RowCellStyleEventHandler(object sender, RowCellStyleEventArgs e);
 
@@ -340,38 +337,33 @@ namespace DevExpress.XtraGrid.Views.Grid
 
   public class FooterCellCustomDrawEventArgs : CustomDrawObjectEventArgs
   {
-    internal FooterCellCustomDrawEventArgs(GraphicsCache cache, Rectangle bounds, AppearanceObject appearance, GridColumn column, string text)
-      : base(cache, bounds, appearance, null, null) { Column = column; Text = text; }
-    internal GridColumn Column { get; }
-    internal string Text { get; }
+    internal FooterCellCustomDrawEventArgs(GraphicsCache cache, Rectangle bounds, AppearanceObject appearance)
+      : base(cache, bounds, appearance, null, null) { }
   }
   public delegate void FooterCellCustomDrawEventHandler(object sender, FooterCellCustomDrawEventArgs e);
   public delegate void RowObjectCustomDrawEventHandler(object sender, RowObjectCustomDrawEventArgs e);
 
   public class MasterRowEmptyEventArgs : EventArgs
   {
-    internal MasterRowEmptyEventArgs(int rowHandle, int relationIndex) { RowHandle = rowHandle; RelationIndex = relationIndex; }
+    internal MasterRowEmptyEventArgs(int rowHandle) { RowHandle = rowHandle; }
     public bool IsEmpty { get; set; }
     public int RowHandle { get; }
-    internal int RelationIndex { get; }
   }
   public delegate void MasterRowEmptyEventHandler(object sender, MasterRowEmptyEventArgs e);
 
   public class MasterRowGetChildListEventArgs : EventArgs
   {
-    internal MasterRowGetChildListEventArgs(int rowHandle, int relationIndex) { RowHandle = rowHandle; RelationIndex = relationIndex; }
+    internal MasterRowGetChildListEventArgs(int rowHandle) { RowHandle = rowHandle; }
     public IList ChildList { get; set; }
     public int RowHandle { get; }
-    internal int RelationIndex { get; }
   }
   public delegate void MasterRowGetChildListEventHandler(object sender, MasterRowGetChildListEventArgs e);
 
   public class MasterRowGetLevelDefaultViewEventArgs : EventArgs
   {
-    internal MasterRowGetLevelDefaultViewEventArgs(int rowHandle, int relationIndex) { RowHandle = rowHandle; RelationIndex = relationIndex; }
+    internal MasterRowGetLevelDefaultViewEventArgs(int rowHandle) { RowHandle = rowHandle; }
     public BaseView DefaultView { get; set; }
     internal int RowHandle { get; }
-    internal int RelationIndex { get; }
   }
   public delegate void MasterRowGetLevelDefaultViewEventHandler(object sender, MasterRowGetLevelDefaultViewEventArgs e);
 
@@ -385,17 +377,15 @@ namespace DevExpress.XtraGrid.Views.Grid
 
   public class MasterRowGetRelationNameEventArgs : EventArgs
   {
-    internal MasterRowGetRelationNameEventArgs(int rowHandle, int relationIndex) { RowHandle = rowHandle; RelationIndex = relationIndex; }
+    internal MasterRowGetRelationNameEventArgs(int rowHandle) { RowHandle = rowHandle; }
     public string RelationName { get; set; }
     public int RowHandle { get; }
-    internal int RelationIndex { get; }
   }
   public delegate void MasterRowGetRelationNameEventHandler(object sender, MasterRowGetRelationNameEventArgs e);
 
   public class FilterPopupCheckedListBoxEventArgs : EventArgs
   {
-    internal FilterPopupCheckedListBoxEventArgs(GridColumn column, RepositoryItemCheckedComboBoxEdit item) { Column = column; CheckedComboBox = item; }
-    internal GridColumn Column { get; }
+    internal FilterPopupCheckedListBoxEventArgs(RepositoryItemCheckedComboBoxEdit item) { CheckedComboBox = item; }
     public RepositoryItemCheckedComboBoxEdit CheckedComboBox { get; }
   }
   public delegate void FilterPopupCheckedListBoxEventHandler(object sender, FilterPopupCheckedListBoxEventArgs e);

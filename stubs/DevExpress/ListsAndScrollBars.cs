@@ -107,7 +107,6 @@ namespace DevExpress.XtraEditors
       UpdateScroll();
       var baseApp = ViewAppearance;
       using (var b = new SolidBrush(baseApp.BackOr(SystemColors.Window))) e.Graphics.FillRectangle(b, ClientRectangle);
-      var cache = new GraphicsCache(e.Graphics);
       int right = scrollInfo.VScroll.Visible ? scrollInfo.VScroll.Left : Width;
       for (int i = topIndex; i < ItemList.Count && (i - topIndex) * ItemHeight < Height; i++)
       {
@@ -117,9 +116,7 @@ namespace DevExpress.XtraEditors
         if (i == selectedIndex) { state |= DrawItemState.Selected; a.BackColor = SystemColors.Highlight; a.ForeColor = SystemColors.HighlightText; }
         if (i == hotIndex) state |= DrawItemState.HotLight;
         if (!Enabled) state |= DrawItemState.Disabled;
-        var args = new ListBoxDrawItemEventArgs(cache, a, r, ItemList[i], i, state);
-        RaiseDrawItem(args);
-        if (args.Handled) continue;
+        RaiseDrawItem(new ListBoxDrawItemEventArgs(a, state));
         using (var b = new SolidBrush(a.BackOr(SystemColors.Window))) e.Graphics.FillRectangle(b, r);
         PaintItem(e.Graphics, a, r, i);
       }
