@@ -559,10 +559,9 @@ namespace DevExpress.XtraGrid.Views.Base
       return c == null ? Convert.ToString(GetRowCellValue(rowHandle, fieldName)) : GetDisplayText(rowHandle, c, GetRowCellValue(rowHandle, c));
     }
 
-    static readonly object customText = new object(), focusedChanged = new object(), cellChanged = new object(), filterEditor = new object();
+    static readonly object customText = new object(), cellChanged = new object(), filterEditor = new object();
     public event FilterControlEventHandler FilterEditorCreated { add => Events.AddHandler(filterEditor, value); remove => Events.RemoveHandler(filterEditor, value); }
     public event CustomColumnDisplayTextEventHandler CustomColumnDisplayText { add => Events.AddHandler(customText, value); remove => Events.RemoveHandler(customText, value); }
-    public event FocusedRowChangedEventHandler FocusedRowChanged { add => Events.AddHandler(focusedChanged, value); remove => Events.RemoveHandler(focusedChanged, value); }
     public event CellValueChangedEventHandler CellValueChanged { add => Events.AddHandler(cellChanged, value); remove => Events.RemoveHandler(cellChanged, value); }
     protected virtual void RaiseCustomColumnDisplayText(CustomColumnDisplayTextEventArgs e) => (Events[customText] as CustomColumnDisplayTextEventHandler)?.Invoke(this, e);
     internal void RaiseCellValueChangedEvent(CellValueChangedEventArgs e) => (Events[cellChanged] as CellValueChangedEventHandler)?.Invoke(this, e);
@@ -578,7 +577,6 @@ namespace DevExpress.XtraGrid.Views.Base
         CloseEditor();
         int old = focusedRow; focusedRow = value;
         OnFocusedRowChanged(old);
-        (Events[focusedChanged] as FocusedRowChangedEventHandler)?.Invoke(this, new FocusedRowChangedEventArgs(old, value));
         Invalidate();
       }
     }
@@ -690,14 +688,6 @@ namespace DevExpress.XtraGrid.Views.Base
     public object Cell { get; }
   }
   public delegate void RowCellCustomDrawEventHandler(object sender, RowCellCustomDrawEventArgs e);
-
-  public class FocusedRowChangedEventArgs : EventArgs
-  {
-    internal FocusedRowChangedEventArgs(int prev, int focused) { PrevFocusedRowHandle = prev; FocusedRowHandle = focused; }
-    public int PrevFocusedRowHandle { get; }
-    public int FocusedRowHandle { get; }
-  }
-  public delegate void FocusedRowChangedEventHandler(object sender, FocusedRowChangedEventArgs e);
 
   public class CellValueChangedEventArgs : EventArgs
   {

@@ -208,9 +208,9 @@ namespace DevExpress.XtraGrid.Views.Grid
     protected virtual void RaiseCustomDrawCell(RowCellCustomDrawEventArgs e) => (Events[customDrawCell] as RowCellCustomDrawEventHandler)?.Invoke(this, e);
     internal void DrawRowIndicator(RowIndicatorCustomDrawEventArgs e) => (Events[customDrawRowIndicator] as RowIndicatorCustomDrawEventHandler)?.Invoke(this, e);
     internal void DrawFooter(RowObjectCustomDrawEventArgs e) => RaiseCustomDrawFooter(e);
-    protected virtual void RaiseCustomDrawFooter(RowObjectCustomDrawEventArgs e) => (Events[customDrawFooter] as RowObjectCustomDrawEventHandler)?.Invoke(this, e);
+    protected virtual void RaiseCustomDrawFooter(RowObjectCustomDrawEventArgs e) { }
     internal void DrawFooterCell(FooterCellCustomDrawEventArgs e) => RaiseCustomDrawFooterCell(e);
-    protected virtual void RaiseCustomDrawFooterCell(FooterCellCustomDrawEventArgs e) => (Events[customDrawFooterCell] as FooterCellCustomDrawEventHandler)?.Invoke(this, e);
+    protected virtual void RaiseCustomDrawFooterCell(FooterCellCustomDrawEventArgs e) { }
     internal void DrawFilterPanel(CustomDrawObjectEventArgs e) => RaiseCustomDrawFilterPanel(e);
     protected virtual void RaiseCustomDrawFilterPanel(CustomDrawObjectEventArgs e) { }
     protected virtual void RaiseDragObjectDrop(DragObjectDropEventArgs e) { }
@@ -291,14 +291,12 @@ namespace DevExpress.XtraGrid.Views.Grid
       (Events[filterPopupKey] as FilterPopupCheckedListBoxEventHandler)?.Invoke(this, new FilterPopupCheckedListBoxEventArgs(popup.Item as RepositoryItemCheckedComboBoxEdit));
 
     // ---- events ----
-    static readonly object rowCellStyle = new object(), customDrawCell = new object(), customDrawRowIndicator = new object(), customDrawFooter = new object(),
-      customDrawFooterCell = new object(), showGridMenu = new object(), masterEmpty = new object(), childListKey = new object(), levelView = new object(),
+    static readonly object rowCellStyle = new object(), customDrawCell = new object(), customDrawRowIndicator = new object(),
+      showGridMenu = new object(), masterEmpty = new object(), childListKey = new object(), levelView = new object(),
       relationCount = new object(), relationName = new object(), filterPopupKey = new object();
     public event RowCellStyleEventHandler RowCellStyle { add => Events.AddHandler(rowCellStyle, value); remove => Events.RemoveHandler(rowCellStyle, value); }
     public event RowCellCustomDrawEventHandler CustomDrawCell { add => Events.AddHandler(customDrawCell, value); remove => Events.RemoveHandler(customDrawCell, value); }
     public event RowIndicatorCustomDrawEventHandler CustomDrawRowIndicator { add => Events.AddHandler(customDrawRowIndicator, value); remove => Events.RemoveHandler(customDrawRowIndicator, value); }
-    public event RowObjectCustomDrawEventHandler CustomDrawFooter { add => Events.AddHandler(customDrawFooter, value); remove => Events.RemoveHandler(customDrawFooter, value); }
-    public event FooterCellCustomDrawEventHandler CustomDrawFooterCell { add => Events.AddHandler(customDrawFooterCell, value); remove => Events.RemoveHandler(customDrawFooterCell, value); }
     public event GridMenuEventHandler ShowGridMenu { add => Events.AddHandler(showGridMenu, value); remove => Events.RemoveHandler(showGridMenu, value); }
     public event MasterRowEmptyEventHandler MasterRowEmpty { add => Events.AddHandler(masterEmpty, value); remove => Events.RemoveHandler(masterEmpty, value); }
     public event MasterRowGetChildListEventHandler MasterRowGetChildList { add => Events.AddHandler(childListKey, value); remove => Events.RemoveHandler(childListKey, value); }
@@ -340,8 +338,6 @@ namespace DevExpress.XtraGrid.Views.Grid
     internal FooterCellCustomDrawEventArgs(GraphicsCache cache, Rectangle bounds, AppearanceObject appearance)
       : base(cache, bounds, appearance, null, null) { }
   }
-  public delegate void FooterCellCustomDrawEventHandler(object sender, FooterCellCustomDrawEventArgs e);
-  public delegate void RowObjectCustomDrawEventHandler(object sender, RowObjectCustomDrawEventArgs e);
 
   public class MasterRowEmptyEventArgs : EventArgs
   {

@@ -79,7 +79,6 @@ namespace Telerik.WinControls.UI.Docking
     }
 
     public class ToolWindow : DockWindow { }
-    public class DocumentWindow : DockWindow { }
 
     /// <summary>Made by RadDock.DockControl around a control; a form loses its own frame.</summary>
     public class HostWindow : DockWindow
@@ -439,7 +438,6 @@ namespace Telerik.WinControls.UI.Docking
 
         public virtual HostWindow DockControl(Control control, DockPosition position) => Place(new HostWindow(control), null, position);
         public virtual HostWindow DockControl(Control control, DockTabStrip target, DockPosition position) => Place(new HostWindow(control), target, position);
-        public virtual void AddDocument(DockWindow window) => Place(window, documents, DockPosition.Fill);
 
         public virtual void FloatWindow(DockWindow window, Rectangle bounds)
         {
