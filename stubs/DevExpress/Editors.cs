@@ -141,7 +141,7 @@ namespace DevExpress.XtraEditors
       set
       {
         if (Equals(editValue, value)) return;
-        var e = new ChangingEventArgs(editValue, value);
+        var e = new ChangingEventArgs(value);
         EditValueChanging?.Invoke(this, e);
         if (e.Cancel) { OnEditValueSet(); return; }
         editValue = e.NewValue;

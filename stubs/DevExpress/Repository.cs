@@ -93,8 +93,7 @@ namespace DevExpress.XtraEditors.Controls
 
   public class ChangingEventArgs : CancelEventArgs
   {
-    public ChangingEventArgs(object oldValue, object newValue) { OldValue = oldValue; NewValue = newValue; }
-    internal object OldValue { get; }
+    public ChangingEventArgs(object newValue) { NewValue = newValue; }
     public object NewValue { get; set; }
   }
   public delegate void ChangingEventHandler(object sender, ChangingEventArgs e);

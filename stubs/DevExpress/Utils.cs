@@ -330,16 +330,12 @@ namespace DevExpress.Utils.Controls
 {
   public class BaseOptionChangedEventArgs : EventArgs
   {
-    public BaseOptionChangedEventArgs(string name, object oldValue, object newValue) { Name = name; OldValue = oldValue; NewValue = newValue; }
-    internal string Name { get; }
-    internal object OldValue { get; }
-    internal object NewValue { get; }
+    public BaseOptionChangedEventArgs(string name, object oldValue, object newValue) { }
   }
 
   /// <summary>A set of options; Assign copies every read/write option the source shares with this set.</summary>
   public class BaseOptions
   {
-    internal event EventHandler Changed;
     public virtual void Assign(BaseOptions options)
     {
       if (options == null) return;
@@ -350,7 +346,7 @@ namespace DevExpress.Utils.Controls
           mine.SetValue(this, p.GetValue(options));
       }
     }
-    protected virtual void OnChanged(BaseOptionChangedEventArgs e) => Changed?.Invoke(this, e);
+    protected virtual void OnChanged(BaseOptionChangedEventArgs e) { }
   }
 }
 
@@ -400,8 +396,7 @@ namespace DevExpress.Skins
 
   public class SkinElementInfo : ObjectInfoArgs
   {
-    public SkinElementInfo(SkinElement element, Rectangle bounds) { Element = element; Bounds = bounds; }
-    internal SkinElement Element { get; }
+    public SkinElementInfo(SkinElement element, Rectangle bounds) { Bounds = bounds; }
     public int ImageIndex { get; set; }
   }
 
