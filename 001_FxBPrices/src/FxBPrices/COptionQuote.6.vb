@@ -407,13 +407,15 @@ Namespace FxBPrices
             data.settingsDate = If(near Is Nothing, data.DateOfOption, near.Settings.EntryDate)
 
             Dim overrideSpot As Object = OverrideUnderlyingValue
+            ' The company's prices are read once: each read copies them, or asks the pricing server.
+            Dim spot As IPrices = If(overrideSpot Is Nothing, _companyPrices.Prices, Nothing)
             For Each side As PriceValueTypes In {PriceValueTypes.Bid, PriceValueTypes.Ask}
-                data.underlying(side) = If(overrideSpot Is Nothing, _companyPrices.Prices.PriceData(side), CDbl(overrideSpot))
+                data.underlying(side) = If(overrideSpot Is Nothing, spot.PriceData(side), CDbl(overrideSpot))
             Next
             ' A put's bid is priced from the spot ask and its ask from the spot bid.
             Dim spotSide As PriceValueTypes = spotType
             If internalOptionType <> fxbOptionType.Call_ AndAlso spotType <> PriceValueTypes.Mid Then spotSide = If(spotType = PriceValueTypes.Bid, PriceValueTypes.Ask, PriceValueTypes.Bid)
-            data.underlyingRate = If(overrideSpot Is Nothing, _companyPrices.Prices.PriceData(spotSide), CDbl(overrideSpot))
+            data.underlyingRate = If(overrideSpot Is Nothing, spot.PriceData(spotSide), CDbl(overrideSpot))
 
             Dim rates As InterestRates = PointRates(leg, data.daysToExpire)
             If OverrideDomesticInterest.HasValue OrElse OverrideForeignInterest.HasValue Then
