@@ -143,9 +143,9 @@ Public Class Trading
 
     ''' <summary>A person: an account's holder or the user.</summary>
     Public Function Person(number As String) As String
-        Dim account As Account = Nothing
+        Dim account As Account = FindAccount(number)
         Dim holder As XElement
-        If Integer.TryParse(number, Nothing) AndAlso Accounts.TryGetValue(CInt(number), account) Then
+        If account IsNot Nothing Then
             holder = <person personnumber=<%= account.Number %> firstname=<%= account.Data.@firstname %> lastname=<%= account.Data.@lastname %> persontype="1" fee="0"/>
         ElseIf number = _user.@person Then
             holder = <person personnumber=<%= number %> lastname=<%= _user.@fullname %> persontype=<%= _user.<site>.<persontype>.Value %> fee="0"/>
@@ -162,11 +162,11 @@ Public Class Trading
     ''' the accounts the user holds.
     ''' </summary>
     Public Function Positions(accountNumber As String, closed As Boolean, from As Date, limit As Integer) As String
-        Dim account As Account = Nothing
+        Dim account As Account = FindAccount(accountNumber)
         Dim held As IEnumerable(Of Account)
         If accountNumber = _user.@person Then
             held = Accounts.Values
-        ElseIf Integer.TryParse(accountNumber, Nothing) AndAlso Accounts.TryGetValue(CInt(accountNumber), account) Then
+        ElseIf account IsNot Nothing Then
             held = {account}
         Else
             Return ErrorPage("No account " & accountNumber)
@@ -205,8 +205,7 @@ Public Class Trading
 
     ''' <summary>A report of an account (the first when none is named): its balance and its rows.</summary>
     Public Function ReportHtml(reportName As String, personNumber As String) As String
-        Dim account As Account = Nothing
-        If Not Integer.TryParse(personNumber, Nothing) OrElse Not Accounts.TryGetValue(CInt(personNumber), account) Then account = Accounts.Values.First()
+        Dim account As Account = If(FindAccount(personNumber), Accounts.Values.First())
         Dim table As XElement = <table><tr><th>Order</th><th>Symbol</th><th>Side</th><th>Quantity</th><th>Price</th><th>Status</th></tr></table>
         SyncLock SyncRoot
             For Each row As CBTPosition In account.Open.Concat(account.Closed)
@@ -322,8 +321,8 @@ Public Class Trading
     End Function
 
     Private Function Open(order As IOrderOpen, changed As Dictionary(Of Integer, List(Of Long))) As XElement
-        Dim account As Account = Nothing
-        If Not Integer.TryParse(order.PersonNumber, Nothing) OrElse Not Accounts.TryGetValue(CInt(order.PersonNumber), account) Then Return Refused(order, "No account " & order.PersonNumber)
+        Dim account As Account = FindAccount(order.PersonNumber)
+        If account Is Nothing Then Return Refused(order, "No account " & order.PersonNumber)
         Dim item As Market.Instrument = Prices.Find(order.Symbol)
         If item Is Nothing Then Return Refused(order, "No symbol " & order.Symbol)
         Dim most As Integer = CInt(_user.<site>.<maxorderquantity>.Value)
@@ -458,6 +457,14 @@ Public Class Trading
             End If
         Next
         Return Nothing
+    End Function
+
+    ''' <summary>The account of a number; Nothing when the text is no account's number.</summary>
+    Private Function FindAccount(number As String) As Account
+        Dim key As Integer
+        Dim account As Account = Nothing
+        If Integer.TryParse(number, key) Then Accounts.TryGetValue(key, account)
+        Return account
     End Function
 
     Private Function Copy(row As CBTPosition) As CBTPosition
