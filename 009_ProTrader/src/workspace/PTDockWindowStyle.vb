@@ -44,25 +44,17 @@ Namespace workspace
                     If .font Is Nothing Then .font = New PTXmlFont
                     .font.SetFrom(New Font("Arial", 8.25, If(selected, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point))
                 End If
-                SetColor(.font.foreColor, If(selected, Color.White, SystemColors.ControlText), all)
-                SetColor(.backColor, If(selected, Color.FromArgb(255, 84, 130, 190), Color.FromArgb(255, 224, 223, 227)), all)
-                SetColor(.backColor2, If(selected, Color.FromArgb(255, 51, 94, 158), Color.FromArgb(255, 249, 249, 249)), all)
-                SetColor(.backColor3, Color.Transparent, all)
-                SetColor(.backColor4, Color.Transparent, all)
+                PTXmlColor.SetDefault(.font.foreColor, If(selected, Color.White, SystemColors.ControlText), all)
+                PTXmlColor.SetDefault(.backColor, If(selected, Color.FromArgb(255, 84, 130, 190), Color.FromArgb(255, 224, 223, 227)), all)
+                PTXmlColor.SetDefault(.backColor2, If(selected, Color.FromArgb(255, 51, 94, 158), Color.FromArgb(255, 249, 249, 249)), all)
+                PTXmlColor.SetDefault(.backColor3, Color.Transparent, all)
+                PTXmlColor.SetDefault(.backColor4, Color.Transparent, all)
                 If all OrElse .gradientStyle Is Nothing Then .gradientStyle = If(selected, GradientStyles.Linear, GradientStyles.Solid)
                 If all OrElse .gradientAngle Is Nothing Then .gradientAngle = 90
                 If all OrElse .numberOfColors Is Nothing Then .numberOfColors = 2
                 If all OrElse .gradientPercentage Is Nothing Then .gradientPercentage = 0.5
                 If all OrElse .gradientPercentage2 Is Nothing Then .gradientPercentage2 = 0.666
             End With
-        End Sub
-
-        Private Shared Sub SetColor(ByRef target As PTXmlColor, ByVal value As Color, ByVal all As Boolean)
-            If target Is Nothing Then
-                target = New PTXmlColor(value)
-            ElseIf all Then
-                target.SetFrom(value)
-            End If
         End Sub
     End Class
 End Namespace

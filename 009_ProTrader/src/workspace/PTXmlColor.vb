@@ -46,6 +46,15 @@ Namespace workspace
             Me.isNamedColor = False
         End Sub
 
+        ''' <summary>A style's default colour: made where the style has none, set again when all are reset.</summary>
+        Friend Shared Sub SetDefault(ByRef target As PTXmlColor, ByVal value As Color, ByVal all As Boolean)
+            If target Is Nothing Then
+                target = New PTXmlColor(value)
+            ElseIf all Then
+                target.SetFrom(value)
+            End If
+        End Sub
+
         Public Function ToColor() As Color Implements IXmlColor.ToColor
             If isNamedColor Then Return Color.FromName(name)
             Return Color.FromArgb(A, R, G, B)
