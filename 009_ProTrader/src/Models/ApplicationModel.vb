@@ -24,12 +24,7 @@ Namespace Global.Models.Application
 
         ''' <summary>The decimals of a symbol's prices; the symbol is its short or its long name.</summary>
         Public Shared Function GetSymbolDecimalPlaces(ByVal symbol As String) As Integer
-            Dim found As ISymbol = SymbolsCompany(symbol)
-            For i As Integer = 1 To SymbolsCompany.Count
-                If found IsNot Nothing Then Exit For
-                If SymbolsCompany(i).SymbolLongName = symbol Then found = SymbolsCompany(i)
-            Next
-            Return found.DecimalPlaces
+            Return If(SymbolsCompany(symbol), FindSymbol(symbol)).DecimalPlaces
         End Function
 
         ''' <summary>Strikes are quoted with the decimals of their symbol's prices, whatever the expiry.</summary>
