@@ -453,11 +453,12 @@ Namespace Base
         Public Function GetSymbolExpiries(ByVal companyPrice As ICompanyPrices) As List(Of Models.PTListItem(Of Models.Application.ExpiryDisplay))
             If companyPrice Is Nothing OrElse companyPrice.Settings Is Nothing OrElse companyPrice.Settings.Count = 0 Then Return Nothing
             Dim symbol As ISymbol = companyPrice.Symbol
-            Dim today As Date = GetServerTime().Date
+            Dim serverTime As Date = GetServerTime()
+            Dim today As Date = serverTime.Date
             Dim result As New List(Of Models.PTListItem(Of Models.Application.ExpiryDisplay))
             For Each days As Integer In companyPrice.Settings.Cast(Of IPricesSettings)().Select(Function(s) CInt((s.ExpirationDate.Date - today).TotalDays)).Where(Function(d) d > 0).Distinct().OrderBy(Function(d) d)
                 Dim tenor As String = days & "D"
-                Dim expiry As Date = companyPrice.Calendar.ExpiryDate(GetServerTime(), tenor, symbol.CCY1, symbol.CCY2)
+                Dim expiry As Date = companyPrice.Calendar.ExpiryDate(serverTime, tenor, symbol.CCY1, symbol.CCY2)
                 Dim title As String = expiry.ToString("dd-MMM-yy", CultureInfo.InvariantCulture)
                 Dim display As New Models.Application.ExpiryDisplay With {
                     .tenor = tenor, .expiryDate = expiry, .shortTitle = title, .unselectedDisplay = title,
