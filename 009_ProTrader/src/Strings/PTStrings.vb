@@ -47,9 +47,7 @@ Namespace Strings
 
         ''' <summary>The key itself stands for a text that is missing, or nothing when markMissing is False.</summary>
         Public Function GetValue(ByVal key As String, Optional ByVal markMissing As Boolean = True) As String
-            Dim text As String = Nothing
-            If key IsNot Nothing AndAlso mTexts.TryGetValue(key, text) Then Return text
-            Return If(markMissing, key, String.Empty)
+            Return GetValueWithDefault(key, If(markMissing, key, String.Empty))
         End Function
 
         Public Function GetValueWithDefault(ByVal key As String, ByVal defaultValue As String) As String
