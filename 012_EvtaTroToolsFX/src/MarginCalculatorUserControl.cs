@@ -1,5 +1,4 @@
 using System;
-using System.Linq;
 using System.Windows.Forms;
 using DevExpress.XtraEditors;
 using DevExpress.XtraGrid.Columns;
@@ -60,9 +59,9 @@ namespace EvtaTro.Tools.MarginCalculator.UI.DevEx
             UpdateOnCultureChange();
             if (m_ViewModel.Accounts.Length > 0)
                 m_Account.SetupLookUpEdit(m_ViewModel.Accounts, m_ViewModel.Accounts[0], null);
-            var types = new[] { Types.Call, Types.Put, Types.Cash, Types.Forward }.Select(t => (LookUpEditItem<Types>)new TypeData(LanguageService, t)).ToArray();
+            var types = TypeData.Items(LanguageService, Types.Call, Types.Put, Types.Cash, Types.Forward);
             m_Type.SetupLookUpEdit(types, types[0], null);
-            var sides = new[] { new LookUpEditItem<BuySell>(LanguageService.GetString("lbl.order.buy"), BuySell.Buy), new LookUpEditItem<BuySell>(LanguageService.GetString("lbl.order.sell"), BuySell.Sell) };
+            var sides = TypeData.BuySellItems(LanguageService);
             m_BuySell.SetupLookUpEdit(sides, sides[0], null);
             m_Quantity.Value = 1;
             if (m_ViewModel.Symbols.Length > 0)

@@ -57,8 +57,8 @@ namespace EvtaTro.Tools.OptionCalculator.UI.DevEx
             m_ViewModel = new OptionCalculatorViewModel(EvtaTroTraderService);
             OnViewModelCreated(m_ViewModel);
             UpdateOnCultureChange();
-            m_Type.SetupLookUpEdit(new[] { Types.Call, Types.Put }.Select(t => (LookUpEditItem<Types>)new TypeData(LanguageService, t)).ToArray(), new TypeData(LanguageService, Types.Call), (sender, args) => Change(m_ViewModel.Defaults));
-            var sides = new[] { new LookUpEditItem<BuySell>(LanguageService.GetString("lbl.order.buy"), BuySell.Buy), new LookUpEditItem<BuySell>(LanguageService.GetString("lbl.order.sell"), BuySell.Sell) };
+            m_Type.SetupLookUpEdit(TypeData.Items(LanguageService, Types.Call, Types.Put), new TypeData(LanguageService, Types.Call), (sender, args) => Change(m_ViewModel.Defaults));
+            var sides = TypeData.BuySellItems(LanguageService);
             m_BuySell.SetupLookUpEdit(sides, sides[0], (sender, args) => Change(null));
             m_Strike.EditValueChanged += (sender, args) => Change(m_ViewModel.Defaults);
             foreach (var input in new[] { m_Quantity, m_Spot, m_Volatility, m_Domestic, m_Foreign })

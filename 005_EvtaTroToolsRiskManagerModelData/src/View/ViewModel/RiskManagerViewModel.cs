@@ -33,8 +33,8 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
             m_Symbols = service.GetSymbols().ToList();
             m_Accounts = service.GetAccounts().ToList();
             GridSymbols = m_Symbols.Select((s, i) => new SymbolData(s, i)).ToArray();
-            BuySellItems = new[] { new LookUpEditItem<BuySell>(languageService.GetString("lbl.order.buy"), BuySell.Buy), new LookUpEditItem<BuySell>(languageService.GetString("lbl.order.sell"), BuySell.Sell) };
-            TypesItems = new[] { Types.Call, Types.Put, Types.Cash, Types.Forward }.Select(t => (LookUpEditItem<Types>)new TypeData(languageService, t)).ToArray();
+            BuySellItems = TypeData.BuySellItems(languageService);
+            TypesItems = TypeData.Items(languageService, Types.Call, Types.Put, Types.Cash, Types.Forward);
         }
 
         public string PersonNumber { get; private set; }
