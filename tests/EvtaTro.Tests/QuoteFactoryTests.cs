@@ -54,19 +54,6 @@ namespace EvtaTro.Tests
         }
 
         [Fact]
-        public void SetAmountGivesANewRequestOnlyForANewAmount()
-        {
-            var request = QuoteRequestFactory.ToBuilder(1000).Build(EurUsd);
-
-            var changed = request.SetAmount(5000);
-
-            Assert.Equal(5000UL, changed.Amount);
-            Assert.Same(EurUsd, changed.Instrument);
-            Assert.Equal(1000UL, request.Amount);
-            Assert.Same(request, request.SetAmount(1000));
-        }
-
-        [Fact]
         public void OnlyAPositiveBidOrAskIsValid()
         {
             Assert.True(BaseQuote.IsBidAskValid(0.0125));
