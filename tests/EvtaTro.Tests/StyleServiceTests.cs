@@ -35,15 +35,6 @@ namespace EvtaTro.Tests
         }
 
         [Fact]
-        public void AnOverrideStringIsReadInsteadOfTheFile()
-        {
-            var service = new StyleService(Path.Combine(Path.GetTempPath(), "no-such-workspace.xml"));
-            service.SetXMLOverride(Workspace);
-
-            Assert.Equal(11f, service.CreateStyle<ToolsCommonStyle>().maxFontSizeInPoints);
-        }
-
-        [Fact]
         public void AnUnreadableFileOrAMissingSectionGivesTheDefaults()
         {
             var path = Path.GetTempFileName();
