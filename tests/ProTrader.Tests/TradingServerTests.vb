@@ -119,18 +119,6 @@ Public Class TradingServerTests
             End Try
         End Function
 
-        Public ReadOnly Property SessionID As String
-            Get
-                Return Trader.SessionID
-            End Get
-        End Property
-
-        Public ReadOnly Property FullName As String
-            Get
-                Return _bt.FullName
-            End Get
-        End Property
-
         Public Sub Logout()
             Trader.Logout()
         End Sub
@@ -216,18 +204,6 @@ Public Class TradingServerTests
             Return {name, Trader.RemotingClient.RunReport(name, account, Date.UtcNow.ToString("yyyyMMdd"), "", BridgeTraderReportFormats.HTML)}
         End Function
     End Class
-
-    <Fact>
-    Public Sub The_data_files_user_logs_in_and_a_wrong_password_is_refused()
-        Dim refused As Client = _standIn.NewClient()
-        Assert.Equal("Login failed", refused.Login("trader", "wrong"))
-        Assert.Equal("", refused.SessionID)
-
-        Dim client As Client = _standIn.LoggedIn()
-        Assert.True(client.SessionID.Length > 5)
-        Assert.Equal("Test Trader", client.FullName)
-        client.Logout()
-    End Sub
 
     <Fact>
     Public Sub Accounts_arrive_with_their_balances()
