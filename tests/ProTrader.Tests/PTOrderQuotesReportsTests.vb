@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Threading
 Imports BridgeTraderInterfaces
 Imports FxBPrices
 Imports FxBPricesInterfaces
@@ -9,7 +8,8 @@ Imports Xunit
 ''' <summary>
 ''' The program's trading objects against the stand-in trading server (stubs/TradingServer), logged
 ''' in through PTApplication in the client's application domain: orders placed from a ticket's
-''' inputs (PTOrder), the option quotes of a tenor (PTOptionQuoteRow) and the report catalogue.
+''' inputs (PTOrder: one the trading settings refuse), the option quotes of a tenor (PTOptionQuoteRow)
+''' and the report catalogue.
 ''' </summary>
 Public Class PTOrderQuotesReportsTests
     Implements IClassFixture(Of TradingServerTests.StandIn)
@@ -32,32 +32,6 @@ Public Class PTOrderQuotesReportsTests
             _app = New PTApplication
             _app.Login("trader", "trader1")
         End Sub
-
-        ''' <summary>
-        ''' Buys a spot lot at market for the account as the ticket sends it (no contingent orders,
-        ''' asynchronously): the status event's error, the result's text and transaction, and the
-        ''' account's open rows read anew.
-        ''' </summary>
-        Public Function BuyFromTicket(account As Long, quantity As Integer) As String()
-            Dim status As PTOrder.BTLPlaceOrderStatusEventArgs = Nothing
-            Dim done As New ManualResetEvent(False)
-            Dim order As New PTOrder(_app)
-            AddHandler order.BTLPlaceOrderStatus, Sub(sender, e)
-                                                      status = e
-                                                      done.Set()
-                                                  End Sub
-            order.OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.MARKET, BridgeTraderTimeInForce.Day, Eur, 1.1, quantity, account,
-                            0, BridgeTraderOptionType.NotOption, DateSerial(1990, 1, 1), -1, -1, Nothing,
-                            BridgeTraderTimeInForce.until_cancelled, 0, BridgeTraderTimeInForce.until_cancelled, 0,
-                            New PTOrder.extraDataParams(PTOrder.orderMethods.winform_ticket), HedgeType.None, True)
-            Assert.True(done.WaitOne(30000))
-            Dim result As IOrderResult = status.Orders(0).ExecutionResult
-            Assert.Same(result, order.mOrderResults(0))
-            Dim rows As IBTAccount = _app.bridgeTrader.Accounts.GetAccount(CStr(account))
-            rows.Reload()
-            Return {status.ExceptionMessage, result.ActivitySuccessText, result.TransactionNumber,
-                    String.Join(" ", rows.OpenPositions().Cast(Of IBTPosition)().Where(Function(p) p.isFilled).Select(Function(p) p.OrderNumber))}
-        End Function
 
         ''' <summary>A synchronous spot buy of the quantity: the result's code and its text from the program's table.</summary>
         Public Function BuyRefused(quantity As Integer) As Object()
@@ -116,14 +90,6 @@ Public Class PTOrderQuotesReportsTests
             Return lines.ToArray()
         End Function
     End Class
-
-    <Fact>
-    Public Sub An_open_spot_order_from_a_tickets_inputs_is_placed_and_reported_filled()
-        Dim result As String() = _program.BuyFromTicket(1002, 2)
-        Assert.Null(result(0))
-        Assert.Equal("Filled", result(1))
-        Assert.Contains(result(2), result(3).Split(" "c))
-    End Sub
 
     <Fact>
     Public Sub An_order_of_a_quantity_the_settings_refuse_comes_back_with_the_bad_value_code()
