@@ -13,6 +13,9 @@ namespace PTPresentation.ViewModels
     public abstract class ColorStyle<TColor> : INotifyPropertyChanged
         where TColor : struct, Enum
     {
+        /// <summary>The font family of a style's text until the workspace sets one.</summary>
+        protected static readonly FontFamily DefaultFontFamily = new FontFamily("Microsoft Sans Serif");
+
         private readonly Dictionary<TColor, Color> colors = new Dictionary<TColor, Color>();
 
         public event PropertyChangedEventHandler PropertyChanged;
@@ -47,8 +50,6 @@ namespace PTPresentation.ViewModels
         where TColor : struct, Enum
         where TFont : struct, Enum
     {
-        private static readonly FontFamily defaultFontFamily = new FontFamily("Microsoft Sans Serif");
-
         private readonly Dictionary<TFont, FontFamily> fontFamilies = new Dictionary<TFont, FontFamily>();
 
         private readonly Dictionary<TFont, Color> fontColors = new Dictionary<TFont, Color>();
@@ -56,7 +57,7 @@ namespace PTPresentation.ViewModels
         public FontFamily GetFontFamily(TFont property)
         {
             FontFamily fontFamily;
-            return this.fontFamilies.TryGetValue(property, out fontFamily) ? fontFamily : defaultFontFamily;
+            return this.fontFamilies.TryGetValue(property, out fontFamily) ? fontFamily : DefaultFontFamily;
         }
 
         public Color GetFontColor(TFont property)

@@ -10,7 +10,7 @@ namespace PTPresentation.ViewModels
     {
         private static readonly OptionMapViewStyle instance = new OptionMapViewStyle();
 
-        private FontFamily textBlockFontFamily = new FontFamily("Microsoft Sans Serif");
+        private FontFamily textBlockFontFamily = DefaultFontFamily;
 
         private FontWeight textBlockFontWeight = FontWeights.Normal;
 

@@ -10,7 +10,7 @@ namespace PTPresentation.ViewModels
     {
         private static readonly TicketViewStyle instance = new TicketViewStyle();
 
-        private FontFamily labelFontFamily = new FontFamily("Microsoft Sans Serif");
+        private FontFamily labelFontFamily = DefaultFontFamily;
 
         private double labelFontSize = 11;
 
