@@ -94,11 +94,12 @@ Namespace Forms
             AddCommand(dealer, DealerToolStrip, Main.Main.Strings.GetValue("title.configurations"),
                        Sub() OpenPTFormInWorkspace(New PTFormConfiguration(False, True), GetType(PTWorkspaceWinConfiguration)))
             Dim settings As ToolStripMenuItem = AddMenu("menu.settings", SettingsToolStrip)
-            AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("title.customize.display"), AddressOf ShowPreferences)
+            AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("title.customize.display"),
+                       Sub() ShowModal(New PTFormPreferences(False, False) With {.workspaceWindow = Main.Main.workspace.preferencesForm}))
             AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("title.trading.defaults"), Sub() ShowModal(New PTFormTradingDefaults(False, False)))
             AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("label.edit.lot.size.titlecase"), Sub() ShowModal(New PTLotSizeEditDialog(False, False)))
             AddToolbarsMenu(settings)
-            AddCommand(AddMenu("menu.help", Nothing), Nothing, Main.Main.Strings.AboutTitle(Application.ProductName), AddressOf ShowAbout)
+            AddCommand(AddMenu("menu.help", Nothing), Nothing, Main.Main.Strings.AboutTitle(Application.ProductName), Sub() ShowModal(New PTFormAbout(False, False)))
             For Each row As ToolStrip() In {New ToolStrip() {FileToolStrip, QuotesToolStrip, HistoryToolStrip},
                                             New ToolStrip() {AccountsToolStrip, OrdersToolStrip, ReportsToolStrip, ContractSpecToolStrip, ChartsToolStrip},
                                             New ToolStrip() {SettingsToolStrip, DealerToolStrip, DealFlowToolStrip, AdjustmentsToolStrip},
@@ -170,20 +171,6 @@ Namespace Forms
             Dim ticket As Base.IOrderForm = GetOrderForm()
             ticket.InitializeForm(Models.PTOrderOperationType.CashBuySellJump)
             ticket.DisplayForm()
-        End Sub
-
-        ''' <summary>The product, its copyright and the modules the program has loaded.</summary>
-        Private Sub ShowAbout(ByVal sender As Object, ByVal e As EventArgs)
-            Using about As New PTFormAbout(False, False)
-                about.ShowDialog(Me)
-            End Using
-        End Sub
-
-        ''' <summary>Customise display, where it stood when it was last closed.</summary>
-        Private Sub ShowPreferences(ByVal sender As Object, ByVal e As EventArgs)
-            Using preferences As New PTFormPreferences(False, False) With {.workspaceWindow = Main.Main.workspace.preferencesForm}
-                preferences.ShowDialog(Me)
-            End Using
         End Sub
 
         ''' <summary>Show chart in the menu and on the tool strip: the company's products, each opening its daily chart.</summary>
