@@ -45,7 +45,7 @@ Namespace Forms
             AdjustmentsToolStrip.Name = "menu.adjustments"
             ContractSpecToolStrip.Name = "ttip.tool.bar.button.report.contract.spec"
             FileMenuItem = AddMenu("menu.file", FileToolStrip)
-            AddCommands(FileMenuItem, FileToolStrip, "title.new.workspace")
+            AddCommand(FileMenuItem, FileToolStrip, Main.Main.Strings.GetValue("title.new.workspace"), Nothing)
             FileMenuItem.DropDownItems.Add(New ToolStripSeparator)
             AddCommand(FileMenuItem, Nothing, Main.Main.Strings.GetValue("menu.exit"), Sub() Close())
             Dim quotes As ToolStripMenuItem = AddMenu("menu.quotes", QuotesToolStrip)
@@ -143,12 +143,6 @@ Namespace Forms
             If toolStrip IsNot Nothing Then toolStrip.Name = key
             Return menu
         End Function
-
-        Private Sub AddCommands(ByVal menu As ToolStripMenuItem, ByVal toolStrip As ToolStrip, ByVal ParamArray keys As String())
-            For Each key As String In keys
-                AddCommand(menu, toolStrip, Main.Main.Strings.GetValue(key), Nothing)
-            Next
-        End Sub
 
         ''' <summary>An item of the menu and a button of the tool strip; with no click they stay disabled.</summary>
         Private Sub AddCommand(ByVal menu As ToolStripMenuItem, ByVal toolStrip As ToolStrip, ByVal text As String, ByVal click As EventHandler)
