@@ -175,8 +175,9 @@ Namespace Forms
             If trading IsNot Nothing Then
                 For Each symbol As Models.PTListItem(Of String) In trading.companySymbols
                     Dim product As String = symbol.value
-                    item.DropDownItems.Add(symbol.display, Nothing, Sub() Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily))
-                    button.DropDownItems.Add(symbol.display, Nothing, Sub() Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily))
+                    Dim open As EventHandler = Sub() Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily)
+                    item.DropDownItems.Add(symbol.display, Nothing, open)
+                    button.DropDownItems.Add(symbol.display, Nothing, open)
                 Next
             End If
             menu.DropDownItems.Add(item)
