@@ -45,7 +45,7 @@ Namespace Forms
             AdjustmentsToolStrip.Name = "menu.adjustments"
             ContractSpecToolStrip.Name = "ttip.tool.bar.button.report.contract.spec"
             FileMenuItem = AddMenu("menu.file", FileToolStrip)
-            AddCommands(FileMenuItem, FileToolStrip, "title.new.workspace")
+            AddCommand(FileMenuItem, FileToolStrip, Main.Main.Strings.GetValue("title.new.workspace"), Nothing)
             FileMenuItem.DropDownItems.Add(New ToolStripSeparator)
             AddCommand(FileMenuItem, Nothing, Main.Main.Strings.GetValue("menu.exit"), Sub() Close())
             Dim quotes As ToolStripMenuItem = AddMenu("menu.quotes", QuotesToolStrip)
@@ -94,11 +94,12 @@ Namespace Forms
             AddCommand(dealer, DealerToolStrip, Main.Main.Strings.GetValue("title.configurations"),
                        Sub() OpenPTFormInWorkspace(New PTFormConfiguration(False, True), GetType(PTWorkspaceWinConfiguration)))
             Dim settings As ToolStripMenuItem = AddMenu("menu.settings", SettingsToolStrip)
-            AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("title.customize.display"), AddressOf ShowPreferences)
+            AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("title.customize.display"),
+                       Sub() ShowModal(New PTFormPreferences(False, False) With {.workspaceWindow = Main.Main.workspace.preferencesForm}))
             AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("title.trading.defaults"), Sub() ShowModal(New PTFormTradingDefaults(False, False)))
             AddCommand(settings, SettingsToolStrip, Main.Main.Strings.GetValue("label.edit.lot.size.titlecase"), Sub() ShowModal(New PTLotSizeEditDialog(False, False)))
             AddToolbarsMenu(settings)
-            AddCommand(AddMenu("menu.help", Nothing), Nothing, Main.Main.Strings.AboutTitle(Application.ProductName), AddressOf ShowAbout)
+            AddCommand(AddMenu("menu.help", Nothing), Nothing, Main.Main.Strings.AboutTitle(Application.ProductName), Sub() ShowModal(New PTFormAbout(False, False)))
             For Each row As ToolStrip() In {New ToolStrip() {FileToolStrip, QuotesToolStrip, HistoryToolStrip},
                                             New ToolStrip() {AccountsToolStrip, OrdersToolStrip, ReportsToolStrip, ContractSpecToolStrip, ChartsToolStrip},
                                             New ToolStrip() {SettingsToolStrip, DealerToolStrip, DealFlowToolStrip, AdjustmentsToolStrip},
@@ -143,12 +144,6 @@ Namespace Forms
             Return menu
         End Function
 
-        Private Sub AddCommands(ByVal menu As ToolStripMenuItem, ByVal toolStrip As ToolStrip, ByVal ParamArray keys As String())
-            For Each key As String In keys
-                AddCommand(menu, toolStrip, Main.Main.Strings.GetValue(key), Nothing)
-            Next
-        End Sub
-
         ''' <summary>An item of the menu and a button of the tool strip; with no click they stay disabled.</summary>
         Private Sub AddCommand(ByVal menu As ToolStripMenuItem, ByVal toolStrip As ToolStrip, ByVal text As String, ByVal click As EventHandler)
             Dim item As New ToolStripMenuItem(text) With {.Enabled = click IsNot Nothing}
@@ -172,20 +167,6 @@ Namespace Forms
             ticket.DisplayForm()
         End Sub
 
-        ''' <summary>The product, its copyright and the modules the program has loaded.</summary>
-        Private Sub ShowAbout(ByVal sender As Object, ByVal e As EventArgs)
-            Using about As New PTFormAbout(False, False)
-                about.ShowDialog(Me)
-            End Using
-        End Sub
-
-        ''' <summary>Customise display, where it stood when it was last closed.</summary>
-        Private Sub ShowPreferences(ByVal sender As Object, ByVal e As EventArgs)
-            Using preferences As New PTFormPreferences(False, False) With {.workspaceWindow = Main.Main.workspace.preferencesForm}
-                preferences.ShowDialog(Me)
-            End Using
-        End Sub
-
         ''' <summary>Show chart in the menu and on the tool strip: the company's products, each opening its daily chart.</summary>
         Private Sub AddChartCommand(ByVal menu As ToolStripMenuItem)
             Dim item As New ToolStripMenuItem(Main.Main.Strings.GetValue("menu.show.chart.titlecase"))
@@ -194,8 +175,9 @@ Namespace Forms
             If trading IsNot Nothing Then
                 For Each symbol As Models.PTListItem(Of String) In trading.companySymbols
                     Dim product As String = symbol.value
-                    item.DropDownItems.Add(symbol.display, Nothing, Sub() Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily))
-                    button.DropDownItems.Add(symbol.display, Nothing, Sub() Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily))
+                    Dim open As EventHandler = Sub() Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily)
+                    item.DropDownItems.Add(symbol.display, Nothing, open)
+                    button.DropDownItems.Add(symbol.display, Nothing, open)
                 Next
             End If
             menu.DropDownItems.Add(item)
