@@ -14,6 +14,10 @@ using EvtaTro.Tools.Common.UI.DevEx.Controls;
 using EvtaTro.Tools.Common.UI.DevEx.Helpers;
 using Xunit;
 
+// Under Mono, test classes started at once have failed to resolve xunit's Assert, and WinForms controls are driven
+// here: the tests run one after the other.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace EvtaTro.Tests
 {
     public class CommonUIDevExTests
