@@ -445,6 +445,9 @@ namespace Telerik.WinControls.UI.Docking
             var old = window.state;
             Detach(window);
             var form = new FloatingWindow(this) { Bounds = bounds, Text = window.Text };
+            // The window's controls keep their handles: the form gets one before they move in, so a call another thread
+            // marshals to it (Invoke on their top-level control) reaches the thread that made them.
+            _ = form.Handle;
             form.Strip.Add(window);
             window.state = DockState.Floating;
             form.Show(FindForm());
