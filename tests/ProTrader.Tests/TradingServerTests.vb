@@ -90,8 +90,9 @@ Public Class TradingServerTests
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
+            ' The client's domain is left to the process's end: under Mono, unloading it while its pool threads still ran
+            ' aborted the test host now and then.
             If Not _server.HasExited Then _server.Kill()
-            AppDomain.Unload(_domain)
             File.Delete(_settingsFile)
         End Sub
     End Class
