@@ -319,12 +319,12 @@ Namespace Base
             End Get
         End Property
 
-        Private mTraderService As TraderService
-
-        ''' <summary>The trading server as the FX tools see it.</summary>
+        ''' <summary>
+        ''' The trading server as an FX tools window sees it: a service of its own, so that the
+        ''' window's Execute reaches that window alone.
+        ''' </summary>
         Public Function GetFxBTraderService() As IEvtaTroTraderService
-            If mTraderService Is Nothing Then mTraderService = New TraderService(Me)
-            Return mTraderService
+            Return New TraderService(Me)
         End Function
 
         ''' <summary>The FX tools' view of the application: clock, accounts, symbols and prices.</summary>
@@ -394,7 +394,7 @@ Namespace Base
                 RaiseEvent Execute(programOrders, EventArgs.Empty)
             End Sub
 
-            ''' <summary>A tool's order as the program's market order: an option for a call or put, else spot.</summary>
+            ''' <summary>A tool's order as the program's market order (an option for a call or put, else spot), with a client order id of its own.</summary>
             Private Function ProgramOrder(ByVal item As Order) As IOrderOpen
                 Dim order As IOrderOpen
                 If item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call OrElse item.Type = EvtaTro.Tools.Common.UI.Data.Types.Put Then
@@ -406,6 +406,7 @@ Namespace Base
                 Else
                     order = New COrderOpenSpot
                 End If
+                order.ClientOrderID = Guid.NewGuid().ToString()
                 order.BuyIndicator = If(item.BuySell = EvtaTro.Tools.Common.UI.Data.BuySell.Buy, BridgeTraderBuyIndicator.Buy, BridgeTraderBuyIndicator.Sell)
                 order.OrderType = BridgeTraderOrderType.MARKET
                 order.Symbol = item.Symbol

@@ -58,8 +58,9 @@ Public Class PTFormOrderResult
          'set up the combo box with popular lot sizes
          PTListItem(Of Long).SetControl(cboLots, Main.ptApplication.GetLotSizeList(False), PTListItemPresent.isDisplayedItem)
 
-         'set up the default lot size
-         Dim lotSize As Integer = Main.ptApplication.GetDefaultLotSize()
+         'set up the default lot size: the orders' own (a tool's typed quantity), else the user's default
+         Dim lotSize As Integer = m_orders.OfType(Of BridgeTraderInterfaces.IOrderOpen)().Select(Function(o) o.Quantity).FirstOrDefault()
+         If lotSize <= 0 Then lotSize = Main.ptApplication.GetDefaultLotSize()
          ' A default of zero or less falls back to one lot.
          If lotSize <= 0 Then lotSize = 1
 
@@ -431,7 +432,7 @@ Public Class PTFormOrderResult
       If m_orders Is Nothing Then Return False
       For Each order As BridgeTraderInterfaces.IOrder In m_orders
          If (TypeOf order Is BridgeTraderInterfaces.IOrderOpen) Then
-            If Not Symbol.SymbolLongName = DirectCast(order, BridgeTraderInterfaces.IOrderOpen).Symbol Then Continue For
+            If Not Symbol.SymbolLongName = ApplicationModel.SymbolLongName(DirectCast(order, BridgeTraderInterfaces.IOrderOpen).Symbol) Then Continue For
             Return True
          ElseIf (TypeOf order Is BridgeTraderInterfaces.IOrderClose) Then
             Try
