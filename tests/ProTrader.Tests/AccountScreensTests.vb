@@ -119,7 +119,7 @@ Public Class AccountScreensTests
         program.Start()
         Try
             Dim shownAndGiven As String()() = program.AccountsRows()
-            Assert.Equal({"1001", "1002"}, shownAndGiven(0).Select(Function(r) r.Split(" "c)(0)))
+            Assert.Equal({"100", "1001", "1002"}, shownAndGiven(0).Select(Function(r) r.Split(" "c)(0)))
             Assert.Equal(shownAndGiven(1), shownAndGiven(0))
         Finally
             program.Stop()
@@ -161,7 +161,7 @@ Public Class AccountScreensTests
         Try
             program.OpenAccountScreens()
             program.Restart()
-            Assert.Equal({"PTFormAccounts", "PTFormAccountSummary", "PTFormClosedCancelledPositions", "PTFormOpenPositions", "2"}, program.RestoredScreens())
+            Assert.Equal({"PTFormAccounts", "PTFormAccountSummary", "PTFormClosedCancelledPositions", "PTFormOpenPositions", "3"}, program.RestoredScreens())
         Finally
             program.Stop()
         End Try

@@ -63,7 +63,7 @@ Public Class AccountSelectorTests
     <Fact>
     Public Sub ListsThePersonsOfAnOfficeAndKeepsTheChoice()
         Dim program As Program = _standIn.InClientDomain(Of Program)()
-        Assert.Equal({"*,1001,1002", "1001,1002", "1002", "0/1002", "1002"}, program.ChooseAndKeep())
+        Assert.Equal({"*,100,1001,1002", "100,1001,1002", "1002", "0/1002", "1002"}, program.ChooseAndKeep())
     End Sub
 
 End Class

@@ -78,7 +78,7 @@ Public Class FXToolsHostTests
     <Fact>
     Public Sub TheMarginCalculatorOpensFromTheToolsMenuWithTheUsersAccountsAndSymbols()
         Dim result As String() = _standIn.InClientDomain(Of Program)().MarginCalculatorFromTheMenu()
-        Assert.Equal({"Margin Calculator", "1001", result(3)}, result.Take(3))
+        Assert.Equal({"Margin Calculator", "100", result(3)}, result.Take(3))
     End Sub
 
     ''' <summary>

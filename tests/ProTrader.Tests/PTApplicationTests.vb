@@ -99,7 +99,7 @@ Public Class PTApplicationTests
     <Fact>
     Public Sub LogsInAsTheUserWithTheServersPermissionsAndListsTheAccounts()
         Dim program As Program = LoggedIn()
-        Assert.Equal({"100 cash True options True dealer False", "1001,1002"}, program.UserAndAccounts())
+        Assert.Equal({"100 cash True options True dealer False", "100,1001,1002"}, program.UserAndAccounts())
         program.Logoff()
     End Sub
 

@@ -210,9 +210,9 @@ Public Class TradingServerTests
     Public Sub Accounts_arrive_with_their_balances()
         Dim client As Client = _standIn.LoggedIn()
         Dim accounts As String() = client.Accounts()
-        Assert.Equal(2, accounts.Length)
-        Assert.Equal("1001 100000 50000", accounts(0))
-        Assert.StartsWith("1002 ", accounts(1))
+        Assert.Equal(3, accounts.Length)
+        Assert.Equal("1001 100000 50000", accounts(1))
+        Assert.StartsWith("1002 ", accounts(2))
         client.Logout()
     End Sub
 
