@@ -56,18 +56,56 @@ Public Class FXToolsHostTests
         Public Function MarginCalculatorFromTheMenu() As String()
             Start()
             Try
-                Dim tools As ToolStripMenuItem = _main.MainFormMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(m) m.Text = ProTrader.Main.Main.Strings.GetValue("menu.tools"))
-                tools.DropDownItems(ProTrader.Forms.PTFormFXTools.FXToolTypes.MarginCalculator).PerformClick()
-                Dim choices As EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit() = {}
-                WaitFor(Function()
-                            Dim tool As Control = Find(Of EvtaTro.Tools.MarginCalculator.UI.DevEx.MarginCalculatorUserControl)()
-                            If tool IsNot Nothing Then choices = All(tool).OfType(Of EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit)().ToArray()
-                            Return choices.Length > 1 AndAlso choices(1).Text <> ""
-                        End Function)
+                Dim choices As EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit() = OpenMarginCalculator()
                 Return {Find(Of ProTrader.Forms.PTFormFXTools)().Text, choices(0).Text, choices(1).Text, Eur}
             Finally
                 [Stop]()
             End Try
+        End Function
+
+        ''' <summary>
+        ''' Starts the program, opens the option calculator and then the margin calculator from the
+        ''' Tools menu and executes the margin calculator's call of 3 lots for account 1002; once the
+        ''' summary has its premium, executes it: the summaries opened, the order's quantity, its result
+        ''' and then account 1002's open positions' quantities.
+        ''' </summary>
+        Public Function ExecuteFromOneOfTwoTools() As String()
+            Start()
+            Try
+                Tools().DropDownItems(ProTrader.Forms.PTFormFXTools.FXToolTypes.OptionCalculator).PerformClick()
+                OpenMarginCalculator()(0).EditValue = "1002"
+                Dim tool As Control = Find(Of EvtaTro.Tools.MarginCalculator.UI.DevEx.MarginCalculatorUserControl)()
+                All(tool).OfType(Of DevExpress.XtraEditors.SpinEdit)().Last().Value = 3
+                All(tool).OfType(Of DevExpress.XtraEditors.SimpleButton)().Last().PerformClick()
+                Dim summary As ProTrader.Forms.PTFormOrderResult = Find(Of ProTrader.Forms.PTFormOrderResult)()
+                Dim order As IOrderOpen = summary.ProcessingOrders.Cast(Of IOrderOpen)().Single()
+                WaitFor(Function() order.RequestedPrice.HasValue)
+                summary.btnPlaceOrder.PerformClick()
+                Dim result As Func(Of String) = Function() Cells(Rows(summary.PTOrderResultGridView).First(), "col.result")
+                WaitFor(Function() result() = ProTrader.Main.Main.Strings.GetValue("status.order.sucess.processed"))
+                Dim account As IBTAccount = ProTrader.Main.Main.ptApplication.bridgeTrader.Accounts.GetAccount("1002")
+                account.Reload()
+                Return {CStr(Application.OpenForms.OfType(Of ProTrader.Forms.PTFormOrderResult)().Count()), CStr(order.Quantity), result(),
+                        String.Join(",", account.OpenPositions().Cast(Of IBTPosition)().Select(Function(p) p.Quantity))}
+            Finally
+                [Stop]()
+            End Try
+        End Function
+
+        Private Function Tools() As ToolStripMenuItem
+            Return _main.MainFormMenuStrip.Items.OfType(Of ToolStripMenuItem).Single(Function(m) m.Text = ProTrader.Main.Main.Strings.GetValue("menu.tools"))
+        End Function
+
+        ''' <summary>Opens the margin calculator from the Tools menu; its account and symbol choices once it has loaded.</summary>
+        Private Function OpenMarginCalculator() As EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit()
+            Tools().DropDownItems(ProTrader.Forms.PTFormFXTools.FXToolTypes.MarginCalculator).PerformClick()
+            Dim choices As EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit() = {}
+            WaitFor(Function()
+                        Dim tool As Control = Find(Of EvtaTro.Tools.MarginCalculator.UI.DevEx.MarginCalculatorUserControl)()
+                        If tool IsNot Nothing Then choices = All(tool).OfType(Of EvtaTro.Tools.Common.UI.DevEx.Controls.PTDevxLookUpEdit)().ToArray()
+                        Return choices.Length > 1 AndAlso choices(1).Text <> ""
+                    End Function)
+            Return choices
         End Function
 
         Private Shared Function Lot(side As BuySell) As Order
@@ -79,6 +117,15 @@ Public Class FXToolsHostTests
     Public Sub TheMarginCalculatorOpensFromTheToolsMenuWithTheUsersAccountsAndSymbols()
         Dim result As String() = _standIn.InClientDomain(Of Program)().MarginCalculatorFromTheMenu()
         Assert.Equal({"Margin Calculator", "100", result(3)}, result.Take(3))
+    End Sub
+
+    ''' <summary>
+    ''' An Execute of one of two open tools opens one summary, with the quantity typed, and its call,
+    ''' priced there, fills once at the server.
+    ''' </summary>
+    <Fact>
+    Public Sub AToolsExecuteOpensItsOwnSummaryAndTheOrderFillsOnceWithItsQuantity()
+        Assert.Equal({"1", "3", "Processed", "3"}, _standIn.InClientDomain(Of Program)().ExecuteFromOneOfTwoTools())
     End Sub
 
     ''' <summary>
