@@ -9,7 +9,7 @@ Imports FxBPricesInterfaces
 ''' with a live session gets the account list, the configuration, the liquidity providers and the
 ''' spreads; orders it sends (COrders as DataContract XML) are carried out and come back with their
 ''' results in an ExecutionStatus, followed by the open_positions_updated and
-''' margin_update_complete commands; reports run on the accounts' positions. Requests for quote
+''' margin_update_complete commands; reports run on the accounts' orders and the symbols. Requests for quote
 ''' are not served.
 ''' </summary>
 Public Class BTRemotingServer
@@ -84,14 +84,20 @@ Public Class BTRemotingServer
 
     Public Function RunReport(SessionID As String, reportName As String, personNumber As String, referenceDate As String, dateCoverage As String, reportFormat As BridgeTraderReportFormats) As String Implements IBTRemotingServer.RunReport
         CheckSession(SessionID)
-        Return _trading.ReportHtml(reportName, personNumber)
+        Return _trading.ReportHtml(reportName, personNumber, ReportDay(referenceDate), If(dateCoverage, ""))
+    End Function
+
+    ''' <summary>The report's day, as the client writes it (yyyyMMdd); today when it names none.</summary>
+    Private Shared Function ReportDay(referenceDate As String) As Date
+        Dim day As Date
+        Return If(Date.TryParseExact(referenceDate, "yyyyMMdd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, day), day, Date.UtcNow.Date)
     End Function
 
     ''' <summary>Returns the report's id at once; the report follows as ReportResult "id;html".</summary>
     Public Function RunReportAsync(SessionID As String, reportName As String, personNumber As String, referenceDate As String, dateCoverage As String, reportFormat As BridgeTraderReportFormats) As String Implements IBTRemotingServer.RunReportAsync
         CheckSession(SessionID)
         Dim id As String = Guid.NewGuid().ToString("N")
-        ThreadPool.QueueUserWorkItem(Sub() Push(SessionID, fxbEventType.ReportResult, id & ";" & _trading.ReportHtml(reportName, personNumber)))
+        ThreadPool.QueueUserWorkItem(Sub() Push(SessionID, fxbEventType.ReportResult, id & ";" & _trading.ReportHtml(reportName, personNumber, ReportDay(referenceDate), If(dateCoverage, ""))))
         Return id
     End Function
 

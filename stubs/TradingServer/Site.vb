@@ -14,6 +14,8 @@ Public Class Site
 
     Private ReadOnly _trading As Trading
     Private ReadOnly _listener As New HttpListener
+    ''' <summary>Reports made and not yet asked for again, by their request.</summary>
+    Private ReadOnly _prepared As New Dictionary(Of String, String)
 
     Public Sub New(trading As Trading, port As Integer)
         _trading = trading
@@ -50,7 +52,7 @@ Public Class Site
             reply = Trading.ErrorPage(ex.Message)
         End Try
         Dim bytes As Byte() = Encoding.UTF8.GetBytes(reply)
-        context.Response.ContentType = "text/xml; charset=utf-8"
+        context.Response.ContentType = If(reply.StartsWith("<html"), "text/html", "text/xml") & "; charset=utf-8"
         context.Response.ContentLength64 = bytes.Length
         context.Response.OutputStream.Write(bytes, 0, bytes.Length)
         context.Response.Close()
@@ -107,9 +109,28 @@ Public Class Site
             Case "updateroute"
                 Return _trading.UpdateRoute(values("lpid"), values("enabled"))
             Case modBridgeTraderHelper.RespondReportInfoCommand
-                Return _trading.ReportHtml(values("requestName"), If(values.ContainsKey("PersonNbr"), values("PersonNbr"), ""))
+                Return Report(query, Form(query.Split("?"c)(0)))
         End Select
         Return Trading.ErrorPage("No page " & page)
+    End Function
+
+    ''' <summary>
+    ''' A report comes in two pages, as the reports screen takes it (ready again once a page of
+    ''' another title follows the first): the request makes the report and answers a page saying it
+    ''' is being prepared, which asks for itself again; that request, the same with the browser's
+    ''' unique id after "?", gets the report. The report's day is today when the query names none.
+    ''' </summary>
+    Private Function Report(query As String, values As Dictionary(Of String, String)) As String
+        Dim name As String = values("requestName")
+        SyncLock _prepared
+            Dim html As String = Nothing
+            If _prepared.TryGetValue(query, html) AndAlso _prepared.Remove(query) Then Return html
+            Dim day As Date = Date.UtcNow.Date
+            If values.ContainsKey("ReportYear") Then day = New Date(CInt(values("ReportYear")), CInt(values("ReportMonth")), CInt(values("ReportDay")))
+            _prepared(query) = _trading.ReportHtml(name, If(values.ContainsKey("PersonNbr"), values("PersonNbr"), ""), day, If(values.ContainsKey("coverage"), values("coverage"), ""))
+        End SyncLock
+        Return <html><head><title>Preparing <%= name %></title><meta http-equiv="refresh" content="0"/></head>
+                   <body><h1><%= name %></h1><p>The report is being prepared.</p></body></html>.ToString()
     End Function
 
 End Class

@@ -203,22 +203,44 @@ Public Class Trading
             Market.Num(account.Data, "marginpercent") / 100
     End Function
 
-    ''' <summary>A report of an account (the first when none is named): its balance and its rows.</summary>
-    Public Function ReportHtml(reportName As String, personNumber As String) As String
-        Dim account As Account = If(FindAccount(personNumber), Accounts.Values.First())
-        Dim table As XElement = <table><tr><th>Order</th><th>Symbol</th><th>Side</th><th>Quantity</th><th>Price</th><th>Status</th></tr></table>
-        SyncLock SyncRoot
-            For Each row As CBTPosition In account.Open.Concat(account.Closed)
-                table.Add(<tr><td><%= row.order_number %></td><td><%= row.product %></td><td><%= row.buy_sell & row.open_close %></td>
-                              <td><%= row.qty %></td><td><%= row.fill_price %></td><td><%= row.status %></td></tr>)
+    ''' <summary>
+    ''' A report of the list, by its name, as a page. Contract specifications (shows="symbols"): each
+    ''' symbol with its contract size, decimals and tenors. A statement: the orders of the person's
+    ''' account placed up to the close of the day, from the coverage's start (1m, 3m, 1y, 2y or 5y
+    ''' before; other coverages, which the client sends as no code, from the first order); a person
+    ''' that is no account is refused.
+    ''' </summary>
+    Public Function ReportHtml(reportName As String, personNumber As String, day As Date, coverage As String) As String
+        Dim body As New XElement("body", <h1><%= reportName %></h1>)
+        Dim report As XElement = _data.<report>.FirstOrDefault(Function(r) r.@name = reportName)
+        Dim account As Account = FindAccount(personNumber)
+        If report Is Nothing Then
+            body.Add(<p>No report <%= reportName %></p>)
+        ElseIf report.@shows = "symbols" Then
+            Dim table As XElement = <table><tr><th>Symbol</th><th>Contract size</th><th>Decimals</th><th>Tenors</th></tr></table>
+            For Each symbol As XElement In _data.<symbol>
+                table.Add(<tr><td><%= symbol.@ccy1 & "/" & symbol.@ccy2 %></td><td><%= symbol.@contractsize %></td><td><%= symbol.@decimals %></td>
+                              <td><%= String.Join(" ", symbol.<settings>.Select(Function(s) s.@days & "D")) %></td></tr>)
             Next
-            Return <html><head><title><%= reportName %></title></head>
-                       <body><h1><%= reportName %></h1>
-                           <p>Account <%= account.Number %>, balance <%= account.Balance.ToString("N2", CultureInfo.InvariantCulture) %>&#160;<%= account.Currency %></p>
-                           <%= table %>
-                       </body>
-                   </html>.ToString()
-        End SyncLock
+            body.Add(table)
+        ElseIf account Is Nothing Then
+            body.Add(<p>No account <%= personNumber %></p>)
+        Else
+            Dim until As Date = day.Date.AddDays(1)
+            Dim months As Integer = If(coverage.EndsWith("m"), 1, If(coverage.EndsWith("y"), 12, 0)) * CInt(Val(coverage))
+            Dim from As Date = If(months > 0, until.AddMonths(-months), Date.MinValue)
+            Dim period As String = If(months > 0, "from " & from.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & " ", "") & "to the close of " & day.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
+            body.Add(<p>Account <%= account.Number %>, <%= account.Data.@firstname %>&#160;<%= account.Data.@lastname %>: orders <%= period %></p>)
+            Dim table As XElement = <table><tr><th>Order</th><th>Date</th><th>Symbol</th><th>Side</th><th>Quantity</th><th>Price</th><th>Status</th></tr></table>
+            SyncLock SyncRoot
+                For Each row As CBTPosition In account.Open.Concat(account.Closed).Where(Function(p) p.order_date >= from AndAlso p.order_date < until).OrderBy(Function(p) p.order_number)
+                    table.Add(<tr><td><%= row.order_number %></td><td><%= row.order_date.ToString("yyyy-MM-dd HH:mm", CultureInfo.InvariantCulture) %></td><td><%= If(Prices.Find(row.product)?.Record.SymbolLongName, row.product) %></td>
+                                  <td><%= row.buy_sell & row.open_close %></td><td><%= row.qty %></td><td><%= row.fill_price %></td><td><%= row.status %></td></tr>)
+                Next
+            End SyncLock
+            body.Add(table)
+        End If
+        Return <html><head><title><%= reportName %></title></head><%= body %></html>.ToString()
     End Function
 
 #End Region

@@ -1,7 +1,8 @@
 // Stand-in for the WebView2 browser (Microsoft.Web.WebView2.WinForms.WebView2) where WebView2 cannot
 // create its browser, as under Mono, which has no WebView2 runtime. It asks for the page at its
 // source over HTTP and shows the page's text in a read-only text box: headings and paragraphs one a
-// line, table cells separated by tabs. It runs no script and follows no links.
+// line, table cells separated by tabs. It runs no script and follows no links; a page that refreshes
+// itself (meta http-equiv="refresh") is asked for again at once.
 using System;
 using System.IO;
 using System.Net;
@@ -83,12 +84,14 @@ namespace WebView2Text
             {
                 if (m_Request != request) return;
                 m_Request = null;
-                if (page != null) Show(page);
+                var refresh = page != null && Show(page);
                 NavigationCompleted?.Invoke(this, new TextNavigationCompletedEventArgs(page != null, status, httpCode));
+                if (refresh && m_Request == null) Source = m_Source;
             });
         }
 
-        private void Show(string html)
+        /// <summary>Shows the page; whether it refreshes itself.</summary>
+        private bool Show(string html)
         {
             var document = new HtmlAgilityPack.HtmlDocument();
             document.LoadHtml(html);
@@ -97,6 +100,7 @@ namespace WebView2Text
             var text = new StringBuilder();
             AppendText(document.DocumentNode.SelectSingleNode("//body") ?? document.DocumentNode, text);
             Text = text.ToString().Trim();
+            return document.DocumentNode.SelectSingleNode("//meta[@http-equiv='refresh']") != null;
         }
 
         private static void AppendText(HtmlNode node, StringBuilder text)
