@@ -19,31 +19,35 @@ Public Class ReportsScreenTests
 
         ''' <summary>
         ''' Starts the program as Sub Main does, logged in, then clicks the main window's contract
-        ''' specifications button: the title of the window it opens and the text shown once the
-        ''' report came.
+        ''' specifications button: the title of the window it opens, the text shown once the report
+        ''' came, and whether Update is enabled then.
         ''' </summary>
         Public Function ContractSpecifications() As String()
             Start()
             Try
                 _main.ContractSpecToolStrip.Items(0).PerformClick()
                 Dim browser As WebView2Text.TextWebView2 = Nothing
+                Dim screen As ProTrader.Forms.PTFormReports = Find(Of ProTrader.Forms.PTFormReports)()
                 WaitFor(Function()
                             browser = Find(Of WebView2Text.TextWebView2)()
-                            Return browser IsNot Nothing AndAlso browser.Text <> ""
+                            Return browser IsNot Nothing AndAlso browser.DocumentTitle = screen.Text
                         End Function)
-                Return {Find(Of ProTrader.Forms.PTFormReports)().Text, browser?.Text}
+                Return {screen.Text, browser?.Text, CStr(screen.ButtonUpdate.Enabled)}
             Finally
                 [Stop]()
             End Try
         End Function
     End Class
 
+    ''' <summary>The symbols' specifications show as text, and the screen is ready for the next report.</summary>
     <Fact>
-    Public Sub TheContractSpecificationsReportIsShownAsText()
+    Public Sub TheContractSpecificationsReportIsShownAsTextAndUpdateIsEnabledAgain()
         Dim result As String() = _standIn.InClientDomain(Of Program)().ContractSpecifications()
         Assert.Equal("Contract specifications", result(0))
-        Assert.Equal({"Contract specifications", "Account 1001, balance 100,000.00" & ChrW(160) & "USD", "Order" & vbTab & "Symbol" & vbTab & "Side" & vbTab & "Quantity" & vbTab & "Price" & vbTab & "Status"},
+        Assert.Equal({"Contract specifications", "Symbol" & vbTab & "Contract size" & vbTab & "Decimals" & vbTab & "Tenors", "EUR/USD" & vbTab & "100000" & vbTab & "5" & vbTab & "30D 91D 182D 365D",
+                      "USD/JPY" & vbTab & "100000" & vbTab & "3" & vbTab & "30D 365D", "GBP/USD" & vbTab & "100000" & vbTab & "5" & vbTab & "30D 365D"},
                      result(1).Split({vbCrLf}, StringSplitOptions.None))
+        Assert.Equal("True", result(2))
     End Sub
 
 End Class

@@ -530,6 +530,11 @@ Public Class PTFormReports
         End Select
         mMsgBox.ErrorMsg("error.technical.difficulties", ex, vbNewLine & vbNewLine & errMessage.ToString)
     End Sub
+
+    ''' <summary>No report came within the reports' timeout: the request ends and the screen says so.</summary>
+    Private Sub RequestTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles RequestTimer.Tick
+        AlertBrowserError(CoreWebView2WebErrorStatus.Timeout, 0, mReportURL)
+    End Sub
     Private Sub ButtonPrint_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonPrint.Click
         Try
             Cursor = Cursors.WaitCursor
