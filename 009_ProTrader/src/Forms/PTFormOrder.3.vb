@@ -135,6 +135,8 @@ Partial Public Class PTFormOrder
 
                 NumericUpDownContLimit.Maximum = mMAX_VALUE
                 NumericUpDownContLimit.Minimum = 0
+                ' The time-in-force combo starts with the kind of list FillExtCombos gives it, empty.
+                PTListItem(Of BridgeTraderTimeInForce).SetControl(cboOrderTypeExt, New List(Of PTListItem(Of BridgeTraderTimeInForce)))
                 cboOrderTypeExt.Enabled = False
                 NumericUpDownLimit.Enabled = False
 

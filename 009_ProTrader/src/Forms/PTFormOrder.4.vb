@@ -122,7 +122,7 @@ Partial Public Class PTFormOrder
                 If cboOrderType.SelectedIndex < 0 Or cboProduct.SelectedIndex < 0 Then
                     Exit Sub
                 End If
-                Dim items As List(Of Models.PTListItem(Of BridgeTraderInterfaces.BridgeTraderOrderType))
+                Dim items As List(Of Models.PTListItem(Of BridgeTraderInterfaces.BridgeTraderTimeInForce))
 
                 orderType = CType(cboOrderType.SelectedItem, Models.PTListItem(Of BridgeTraderInterfaces.BridgeTraderOrderType)).valueObject
                 items = cboOrderTypeExt.Items
