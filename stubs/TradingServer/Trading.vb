@@ -330,7 +330,7 @@ Public Class Trading
         Dim row As New CBTPosition With {.account_number = CStr(account.Number), .product = item.Record.Symbol, .base_currency = account.Currency,
             .order_number = NextOrder(), .client_order_id = order.ClientOrderID, .buy_sell = If(order.BuyIndicator = BridgeTraderBuyIndicator.Sell, "S", "B"),
             .open_close = "O", .status = "P", .qty = order.Quantity, .contract_size = If(order.ContractSizeOverride, item.ContractSize),
-            .requested_price = order.RequestedPrice, .order_date = Date.UtcNow, .orderTypeStr = modBridgeTraderHelper.gpt(order.OrderType, order.TimeInForce).ToString()}
+            .requested_price = order.RequestedPrice, .order_date = Date.UtcNow, .orderTypeStr = PositionType(order.OrderType, order.TimeInForce)}
         Dim price As Double = MarketPrice(item, row.isBuy)
         If TypeOf order Is IOrderOpenOption Then
             Dim opt As IOrderOpenOption = DirectCast(order, IOrderOpenOption)
@@ -381,6 +381,14 @@ Public Class Trading
         account.Closed.Add(closing)
         Note(changed, account, position.order_number)
         Return Result(order, closing, "Closed", closing.order_number, position.order_number)
+    End Function
+
+    ''' <summary>
+    ''' The position type of an order type and time in force as 002 names it; a stop, which 002's own
+    ''' link refuses to send, is the stop position a market-if-touched order gives.
+    ''' </summary>
+    Private Shared Function PositionType(type As BridgeTraderOrderType, timeInForce As BridgeTraderTimeInForce) As String
+        Return If(type = BridgeTraderOrderType.Stop, BridgeTraderPositionType.StopGTC, modBridgeTraderHelper.gpt(type, timeInForce)).ToString()
     End Function
 
     Private Function Cancel(order As IOrderCancel, changed As Dictionary(Of Integer, List(Of Long))) As XElement

@@ -1,19 +1,19 @@
 Namespace BridgeTraderInterfaces
 
     ''' <summary>
-    ''' Members that stand on one line are spellings of one value.
+    ''' Members that stand on one line are spellings of one value. The ticket reads a stop as 2 and
+    ''' a limit as 4, the position types that allow them; its stop is also the stop-limit it checks
+    ''' and the market-if-touched a stop position's type gives back.
     ''' </summary>
     Public Enum BridgeTraderOrderType
         NotSet = 0
         Unknown
+        [STOP]
+        StopOrder = [STOP] : BT_ORDER_TYPE_STOP = [STOP] : StopLimit = [STOP] : MarketIfTouched = [STOP]
         MARKET
         MarketOrder = MARKET : BT_ORDER_TYPE_MARKET = MARKET
         LIMIT
         LimitOrder = LIMIT : BT_ORDER_TYPE_LIMIT = LIMIT
-        [STOP]
-        StopOrder = [STOP] : BT_ORDER_TYPE_STOP = [STOP]
-        StopLimit
-        MarketIfTouched
         OCO
         EXERCISE
         GTC
