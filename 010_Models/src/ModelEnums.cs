@@ -1,7 +1,8 @@
 namespace Models
 {
     /// <summary>
-    /// What an order ticket or order action is opened for.
+    /// What an order ticket or order action is opened for. The names at the end are spellings the
+    /// ticket reads as the operation they are set to.
     /// </summary>
     public enum PTOrderOperationType
     {
@@ -9,7 +10,6 @@ namespace Models
         Buy,
         Sell,
         offer,
-        Open,
         open_buy,
         open_offer,
         buySpot,
@@ -18,9 +18,7 @@ namespace Models
         sellCall,
         buyIfDone,
         change,
-        ChangeOrder,
         BeginChangeOrder,
-        AMMEND_LIMIT_PRICE_ORDER,
         Close,
         BeginClosePosition,
         CLOSE_SINGLE_POSITION,
@@ -33,7 +31,9 @@ namespace Models
         optionBuySellJump,
         NewCrossModifyOrderFromBlotter,
         NewCrossModifyOrderFromOrderDepth,
-        ptOp_Trade
+        Open = CashBuySellJump, ptOp_Trade = CashBuySellJump,
+        ChangeOrder = change,
+        AMMEND_LIMIT_PRICE_ORDER = Close
     }
 
     /// <summary>
