@@ -12,9 +12,11 @@ Imports BridgeTraderInterfaces
 ''' a market order, or a limit order the market has reached, fills at the market; other
 ''' limit and stop orders wait, and fill when the market reaches them (OCO orders only wait); an
 ''' option fills at its requested premium; a close fills against an open position, a cancel ends a
-''' waiting order. The replies and messages are written in the
-''' shapes the client reads: 002's own row class (CBTPosition) for positions, root/orderresult for
-''' order results, the placeholder names of [Module] (000) where the client reads hidden names.
+''' waiting order. An order's contingent stop and limit wait from its fill on, on the other side:
+''' the first the market reaches closes the position and cancels the other. The replies and
+''' messages are written in the shapes the client reads: 002's own row class (CBTPosition) for
+''' positions, root/orderresult for order results, the placeholder names of [Module] (000) where
+''' the client reads hidden names.
 ''' </summary>
 Public Class Trading
 
@@ -45,6 +47,8 @@ Public Class Trading
     Private ReadOnly _rowSerializer As New XmlSerializer(GetType(CBTPosition))
     Private ReadOnly _pageSerializer As New XmlSerializer(GetType(CBTAccount.XmlPositions))
     Private _lastOrder As Long
+    ''' <summary>The contingent stop and limit of orders still waiting, by order number.</summary>
+    Private ReadOnly _ifDone As New Dictionary(Of Long, IOrderOpen)
 
     ''' <summary>Pending orders the market filled: their account and order numbers.</summary>
     Public Event OrdersFilled(changed As Dictionary(Of Integer, List(Of Long)))
@@ -346,6 +350,8 @@ Public Class Trading
         End If
         account.Open.Add(row)
         Note(changed, account, row.order_number)
+        _ifDone(row.order_number) = order
+        If row.isFilled Then PlaceContingent(account, row, changed)
         Return Result(order, row, If(row.isFilled, "Filled", "Waiting"), row.order_number, 0)
     End Function
 
@@ -365,23 +371,38 @@ Public Class Trading
         Dim closing As CBTPosition = Copy(position)
         closing.order_number = NextOrder()
         closing.client_order_id = order.ClientOrderID
-        closing.open_close = "C"
         closing.qty = quantity
         closing.order_date = Date.UtcNow
         closing.orderTypeStr = BridgeTraderPositionType.Market.ToString()
+        Settle(account, item, position, closing, price, changed)
+        Return Result(order, closing, "Closed", closing.order_number, position.order_number)
+    End Function
+
+    ''' <summary>
+    ''' Closes a filled position, or the closing row's quantity of it, at price: the row's profit goes
+    ''' to the balance; a position closed whole leaves Open with its contingent orders cancelled.
+    ''' </summary>
+    Private Sub Settle(account As Account, item As Market.Instrument, position As CBTPosition, closing As CBTPosition, price As Double, changed As Dictionary(Of Integer, List(Of Long)))
+        closing.open_close = "C"
+        closing.buy_sell = position.buy_sell
         Fill(account, item, closing, price)
-        closing.pnl_amount = position.PriceChange(position.fill_price, price) * quantity * position.contract_size * closing.open_exchange_rate
+        closing.pnl_amount = position.PriceChange(position.fill_price, price) * closing.qty * position.contract_size * closing.open_exchange_rate
         account.Balance += closing.pnl_amount
-        If quantity = position.qty Then
+        If closing.qty = position.qty Then
             account.Open.Remove(position)
             account.Closed.Add(position)
+            For Each other As CBTPosition In account.Open.Where(Function(p) p.isPending AndAlso p.position_number = position.order_number).ToList()
+                other.status = "C"
+                account.Open.Remove(other)
+                account.Closed.Add(other)
+                Note(changed, account, other.order_number)
+            Next
         Else
-            position.qty -= quantity
+            position.qty -= closing.qty
         End If
         account.Closed.Add(closing)
         Note(changed, account, position.order_number)
-        Return Result(order, closing, "Closed", closing.order_number, position.order_number)
-    End Function
+    End Sub
 
     ''' <summary>
     ''' The position type of an order type and time in force as 002 names it; a stop, which 002's own
@@ -391,6 +412,35 @@ Public Class Trading
         Return If(type = BridgeTraderOrderType.Stop, BridgeTraderPositionType.StopGTC, modBridgeTraderHelper.gpt(type, timeInForce)).ToString()
     End Function
 
+    ''' <summary>The filled order's contingent stop and limit, as waiting orders.</summary>
+    Private Sub PlaceContingent(account As Account, row As CBTPosition, changed As Dictionary(Of Integer, List(Of Long)))
+        Dim order As IOrderOpen = Nothing
+        If Not _ifDone.TryGetValue(row.order_number, order) Then Return
+        _ifDone.Remove(row.order_number)
+        Wait(account, row, order.ContingentStop, BridgeTraderOrderType.Stop, changed)
+        Wait(account, row, order.ContingentLimit, BridgeTraderOrderType.Limit, changed)
+    End Sub
+
+    ''' <summary>
+    ''' A contingent order of a filled row, when it has a price: a waiting order of the other side
+    ''' that closes the row (its position number is the row's order number).
+    ''' </summary>
+    Private Sub Wait(account As Account, row As CBTPosition, contingent As IOrderContingent, type As BridgeTraderOrderType, changed As Dictionary(Of Integer, List(Of Long)))
+        If contingent Is Nothing OrElse contingent.RequestedPrice.GetValueOrDefault() <= 0 Then Return
+        Dim waiting As CBTPosition = Copy(row)
+        waiting.order_number = NextOrder()
+        waiting.position_number = row.order_number
+        waiting.buy_sell = If(row.isBuy, "S", "B")
+        waiting.status = "P"
+        waiting.fill_price = 0
+        waiting.open_filled = 0
+        waiting.requested_price = contingent.RequestedPrice
+        waiting.order_date = Date.UtcNow
+        waiting.orderTypeStr = PositionType(type, contingent.TimeInForce)
+        account.Open.Add(waiting)
+        Note(changed, account, waiting.order_number)
+    End Sub
+
     Private Function Cancel(order As IOrderCancel, changed As Dictionary(Of Integer, List(Of Long))) As XElement
         Dim account As Account = Nothing
         Dim waiting As CBTPosition = Find(order.OpenTransactionNumber, "P", account)
@@ -398,6 +448,7 @@ Public Class Trading
         waiting.status = "C"
         account.Open.Remove(waiting)
         account.Closed.Add(waiting)
+        _ifDone.Remove(waiting.order_number)
         Note(changed, account, waiting.order_number)
         Return Result(order, waiting, "Cancelled", waiting.order_number, 0)
     End Function
@@ -407,12 +458,20 @@ Public Class Trading
         Dim changed As New Dictionary(Of Integer, List(Of Long))
         SyncLock SyncRoot
             For Each account As Account In Accounts.Values
-                For Each row As CBTPosition In account.Open.Where(Function(p) p.isPending AndAlso p.product = record.Symbol AndAlso (p.orderTypeStr.StartsWith("Limit") OrElse p.orderTypeStr.StartsWith("Stop")))
+                For Each row As CBTPosition In account.Open.Where(Function(p) p.isPending AndAlso p.product = record.Symbol AndAlso (p.orderTypeStr.StartsWith("Limit") OrElse p.orderTypeStr.StartsWith("Stop"))).ToList()
                     Dim item As Market.Instrument = Prices.Find(row.product)
                     Dim price As Double = MarketPrice(item, row.isBuy)
-                    If Reached(row, price) Then
-                        Fill(account, item, row, price)
-                        Note(changed, account, row.order_number)
+                    If row.isPending AndAlso Reached(row, price) Then
+                        Dim position As CBTPosition = account.Open.FirstOrDefault(Function(p) p.isFilled AndAlso p.order_number = row.position_number)
+                        If position IsNot Nothing Then
+                            account.Open.Remove(row)
+                            row.qty = Math.Min(row.qty, position.qty)
+                            Settle(account, item, position, row, price, changed)
+                        Else
+                            Fill(account, item, row, price)
+                            Note(changed, account, row.order_number)
+                            PlaceContingent(account, row, changed)
+                        End If
                     End If
                 Next
             Next

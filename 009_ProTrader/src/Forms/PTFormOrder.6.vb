@@ -193,9 +193,9 @@ Namespace Forms
             End If
 
             ' Contingent stop and limit orders are on the opposite side and are checked against
-            ' reqPrice. Passing change reads mOpenPosition.isOpen, so mOpenPosition must be set.
-            ' It picks the new-order rules when that position is open and the trigger band
-            ' otherwise.
+            ' reqPrice. Passing change reads mOpenPosition.isOpen on a ticket that holds a position:
+            ' it picks the new-order rules when that position is open and the trigger band
+            ' otherwise. A new ticket's contingent orders take the new-order rules.
             If CheckBoxContingent.Checked Then
                 If CheckBoxContingentStop.Checked Then
                     If Not ValidStopLimit(BridgeTraderInterfaces.BridgeTraderOrderType.stoplimit, Not isAbuy, reqPrice, NumericUpDownContStop, PTOrderOperationType.change) Then Return False
@@ -235,12 +235,12 @@ Namespace Forms
                     Exit Function
                 End If
 
-                ' For a change, the test below reads mOpenPosition.isOpen, so mOpenPosition must
-                ' be set. The close and change branch also needs cp.SettingsModels(0).
+                ' For a change, the test below reads mOpenPosition.isOpen where the ticket holds a
+                ' position. The close and change branch also needs cp.SettingsModels(0).
                 cp = mApplication.GetCurrentPrice(product)
 
                 ' new order, or a change of an order that is not on an open position
-                If Not operationType = PTOrderOperationType.close AndAlso Not (operationType = PTOrderOperationType.change AndAlso Not mOpenPosition.isOpen) Then
+                If Not operationType = PTOrderOperationType.close AndAlso Not (operationType = PTOrderOperationType.change AndAlso mOpenPosition IsNot Nothing AndAlso Not mOpenPosition.isOpen) Then
 
                     ' New orders only need to be on the right side of the fill, and a price equal
                     ' to it passes. Sell stops and buy limits go at or below the fill; sell limits
