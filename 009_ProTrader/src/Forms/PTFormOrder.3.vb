@@ -47,7 +47,9 @@ Partial Public Class PTFormOrder
                 Case PTOrderOperationType.close : Return mOpenPosition IsNot Nothing AndAlso mOpenPosition.isSell
                 Case PTOrderOperationType.buySpot : Return True
                 Case PTOrderOperationType.buyCall : Return True
-                Case PTOrderOperationType.change : Return mOpenPosition IsNot Nothing AndAlso mOpenPosition.isSell
+                ' A change keeps an opening order's side; a closing order's row carries the side of
+                ' the position it closes, so its change takes the other side.
+                Case PTOrderOperationType.change : Return mOpenPosition IsNot Nothing AndAlso (mOpenPosition.isSell Xor mOpenPosition.isOpen)
                 ' Jump operations fall here and count as buy, since IsSell returns False for them;
                 ' an unlisted operation also counts as buy.
                 Case Else : Return Not Me.IsSell
@@ -61,7 +63,7 @@ Partial Public Class PTFormOrder
                 Case PTOrderOperationType.close : Return mOpenPosition IsNot Nothing AndAlso mOpenPosition.isBuy
                 Case PTOrderOperationType.sellSpot : Return True
                 Case PTOrderOperationType.sellCall : Return True
-                Case PTOrderOperationType.change : Return mOpenPosition IsNot Nothing AndAlso mOpenPosition.isBuy
+                Case PTOrderOperationType.change : Return mOpenPosition IsNot Nothing AndAlso (mOpenPosition.isBuy Xor mOpenPosition.isOpen)
                 Case Else : Return False
             End Select
         End Get
