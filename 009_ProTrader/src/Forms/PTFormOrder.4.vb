@@ -18,16 +18,20 @@ Partial Public Class PTFormOrder
         RadioButtonCallOrPut()
     End Sub
 
+    ' A size button sets the size, as its label reads, and the step of the size box's arrows.
     Private Sub RadioButtonOne_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadioButtonOne.Click
         NumericUpDownSize.Increment = 1
+        NumericUpDownSize.Value = Math.Min(NumericUpDownSize.Increment, NumericUpDownSize.Maximum)
     End Sub
 
     Private Sub RadioButtonTen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadioButtonTen.Click
         NumericUpDownSize.Increment = 10
+        NumericUpDownSize.Value = Math.Min(NumericUpDownSize.Increment, NumericUpDownSize.Maximum)
     End Sub
 
     Private Sub RadioButtonHundred_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadioButtonHundred.Click
         NumericUpDownSize.Increment = 100
+        NumericUpDownSize.Value = Math.Min(NumericUpDownSize.Increment, NumericUpDownSize.Maximum)
     End Sub
 
 
