@@ -42,27 +42,41 @@ Public Class AccountScreensTests
         End Function
         ''' <summary>
         ''' A ticket opened from a quote as the quote grids open it: buys lots of the symbol for the
-        ''' account, then gives the ticket's status.
+        ''' account (with the size button of that label, if any), of the order type chosen (the ticket
+        ''' puts in the requested price), with its contingent stop and limit if asked; then gives the
+        ''' ticket's status and whether it offers Sell.
         ''' </summary>
-        Public Function BuyFromTicket(ByVal symbol As String, ByVal account As String, ByVal lots As Integer) As String
+        Public Function BuyFromTicket(ByVal symbol As String, ByVal account As String, ByVal lots As Integer, Optional ByVal type As BridgeTraderOrderType = BridgeTraderOrderType.MARKET, Optional ByVal ifDone As Boolean = False) As String
             Dim ticket As IOrderForm = _main.GetOrderForm()
             ticket.InitializeForm(Models.PTOrderOperationType.ptOp_Trade, Models.Application.ApplicationModel.SymbolShortName(symbol), 0, Nothing, FxBPricesInterfaces.fxbOptionType.fxbNone, 0, "")
             ticket.DisplayForm()
             Dim form As PTFormOrder = CType(ticket, PTFormOrder)
             WaitFor(Function() form.ButtonBuy.Enabled)
             form.AccountSelector.AccountManager.SelectedPerson = account
-            form.NumericUpDownSize.Value = lots
+            Dim sizeButton As RadioButton = {form.RadioButtonOne, form.RadioButtonTen, form.RadioButtonHundred}.FirstOrDefault(Function(b) b.Text = CStr(lots))
+            If sizeButton IsNot Nothing Then sizeButton.PerformClick() Else form.NumericUpDownSize.Value = lots
+            For Each box As CheckBox In {form.CheckBoxContingent, form.CheckBoxContingentStop, form.CheckBoxContingentLimit}
+                box.Checked = ifDone
+            Next
+            ' Choosing a type works out the contingent prices: a market order's after another type was chosen.
+            Dim types As List(Of BridgeTraderOrderType) = form.cboOrderType.Items.Cast(Of Models.PTListItem(Of BridgeTraderOrderType))().Select(Function(i) i.valueObject).ToList()
+            If ifDone Then form.cboOrderType.SelectedIndex = types.IndexOf(BridgeTraderOrderType.Stop)
+            form.cboOrderType.SelectedIndex = types.IndexOf(type)
             form.ButtonBuy.PerformClick()
             WaitFor(Function() form.LabelStatus.Text.Contains("("))
-            Return form.LabelStatus.Text
+            Return form.LabelStatus.Text & " Sell " & WaitFor(Function() form.ButtonSell.Enabled)
         End Function
 
-        ''' <summary>Open positions opened from the menu: each row's order number, account, product, side, quantity and status.</summary>
-        Public Function OpenPositionsRows() As String()
+        ''' <summary>
+        ''' Open positions opened from the menu, once a row holds the text shown: each row's order
+        ''' number, account, product, side, quantity and status.
+        ''' </summary>
+        Public Function OpenPositionsRows(Optional ByVal shown As String = "") As String()
             ClickMenu("title.open.positions")
             Dim positions As PTFormOpenPositions = Find(Of PTFormOpenPositions)()
-            WaitFor(Function() Rows(positions.PTOpenPositionsGridView).Count > 0)
-            Return Rows(positions.PTOpenPositionsGridView).Select(Function(r) Cells(r, "col.order.number", "col.account", "col.product", "col.buy.or.sell", "col.quantity", "col.status")).ToArray()
+            Dim cellsOf As Func(Of String()) = Function() Rows(positions.PTOpenPositionsGridView).Select(Function(r) Cells(r, "col.order.number", "col.account", "col.product", "col.buy.or.sell", "col.quantity", "col.status")).ToArray()
+            WaitFor(Function() cellsOf().Any(Function(r) r.Contains(shown)))
+            Return cellsOf()
         End Function
 
         ''' <summary>
@@ -133,6 +147,25 @@ Public Class AccountScreensTests
         Try
             Assert.Contains("Processed", program.BuyFromTicket("EUR/USD", "1001", 2))
             Assert.Contains(program.OpenPositionsRows(), Function(r) r.EndsWith(" 1001 EUR/USD lbl.order.buy 2 lbl.order.status.open"))
+        Finally
+            program.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ATicketsLimitAndStopOrdersWaitAndAnIfDoneOrderPlacesItsContingentOrders()
+        Dim program As Program = _standIn.InClientDomain(Of Program)()
+        program.Start()
+        Try
+            For Each type As BridgeTraderOrderType In {BridgeTraderOrderType.Limit, BridgeTraderOrderType.Stop}
+                Dim placed As String = program.BuyFromTicket("GBP/USD", "1002", 1, type)
+                Dim number As String = placed.Split("("c, ")"c)(1) & " 1002 "
+                Assert.EndsWith("Sell True", placed)
+                Assert.Contains(program.OpenPositionsRows(number), Function(r) r.StartsWith(number) AndAlso r.EndsWith(" lbl.order.buy 1 lbl.order.status.pending"))
+            Next
+            Assert.Contains("Processed", program.BuyFromTicket("GBP/USD", "1002", 10, BridgeTraderOrderType.Market, True))
+            Dim contingent As String = " lbl.order.sell 10 lbl.order.status.pending"
+            Assert.Equal(2, program.OpenPositionsRows(contingent).Count(Function(r) r.EndsWith(contingent)))
         Finally
             program.Stop()
         End Try
