@@ -45,6 +45,9 @@ namespace DevExpress.XtraTab
     internal int IndexOf(XtraTabPage page) => List.IndexOf(page);
     protected override void OnInsertComplete(int index, object value) => owner.PageAdded((XtraTabPage)value);
     protected override void OnRemoveComplete(int index, object value) => owner.PageRemoved((XtraTabPage)value);
+    // Clear removes the pages without OnRemoveComplete: the control drops them and selects nothing, as when the last page goes.
+    protected override void OnClear() { foreach (XtraTabPage page in List) owner.Controls.Remove(page); }
+    protected override void OnClearComplete() => owner.PagesCleared();
   }
 
   public class TabPageChangedEventArgs : EventArgs
@@ -107,6 +110,7 @@ namespace DevExpress.XtraTab
       Controls.Remove(page);
       if (selected >= TabPages.Count) { selected = -1; SelectedTabPageIndex = TabPages.Count - 1; } else UpdatePages();
     }
+    internal void PagesCleared() { first = 0; SelectedTabPageIndex = -1; }
     void UpdatePages()
     {
       var r = DisplayRectangle;

@@ -74,6 +74,28 @@ Public Class QuoteScreensTests
         End Function
 
         ''' <summary>
+        ''' Opens Option quotes on EUR/USD's fourth expiry, then picks USD/JPY: the title, the
+        ''' tabs, the one selected, USD/JPY's expiries and whether its strikes (near 150) showed.
+        ''' </summary>
+        Public Function OptionQuotesOfAnotherProduct() As Object()
+            Start()
+            Try
+                Dim quotes As PTFormOptionQuotes = Open(Of PTFormOptionQuotes)(_main.QuotesToolStrip, "Option quotes")
+                Dim view As ProTrader.Controls.PTGridDEView = quotes.PtGridOptionView
+                quotes.PTQuoteGridView.SetRowCellValue(0, quotes.PTQuoteGridView.Columns("col.cross.rate"), "EUR/USD")
+                WaitFor(Function() quotes.TabControlExpiries.TabPages.Count > 3)
+                quotes.TabControlExpiries.SelectedTabPageIndex = 3
+                WaitFor(Function() view.DataRowCount > 0)
+                quotes.PTQuoteGridView.SetRowCellValue(0, quotes.PTQuoteGridView.Columns("col.cross.rate"), "USD/JPY")
+                Dim shown As Boolean = WaitFor(Function() view.DataRowCount > 0 AndAlso CDbl(view.GetRowCellValue(0, "col.strike")) > 50 AndAlso quotes.Text.Contains("USD/JPY"))
+                Return {quotes.Text, quotes.TabControlExpiries.TabPages.Count, quotes.TabControlExpiries.SelectedTabPageIndex,
+                        ProTrader.Main.Main.ptApplication.ExpiryList("USD/JPY")(0).valueObject.selectedDisplay, shown}
+            Finally
+                [Stop]()
+            End Try
+        End Function
+
+        ''' <summary>
         ''' Opens Cash quotes and Alerts, adds an alert from the EUR/USD row's menu (its bid cell) a
         ''' little below the bid and saves it as a sell alert: the Alerts row's product, side and price.
         ''' </summary>
@@ -119,6 +141,14 @@ Public Class QuoteScreensTests
         ' Calls are worth less the higher their strike, puts more.
         Assert.True(callBids.Zip(callBids.Skip(1), Function(a, b) a >= b).All(Function(x) x) AndAlso callBids.First() > callBids.Last())
         Assert.True(putBids.Zip(putBids.Skip(1), Function(a, b) a <= b).All(Function(x) x) AndAlso putBids.First() < putBids.Last())
+    End Sub
+
+    <Fact>
+    Public Sub AnotherProductShowsItsQuotesOnItsOwnExpiries()
+        Dim result As Object() = _standIn.InClientDomain(Of Program)().OptionQuotesOfAnotherProduct()
+        Assert.Equal("Option quotes - USD/JPY  " & CStr(result(3)), CStr(result(0)))
+        Assert.Equal({2, 0}, {CInt(result(1)), CInt(result(2))})
+        Assert.True(CBool(result(4)))
     End Sub
 
     <Fact>

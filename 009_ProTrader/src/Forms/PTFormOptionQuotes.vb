@@ -135,6 +135,8 @@ Public Class PTFormOptionQuotes
             ' Holds the selected index, not a name. It is restored only when it was 0 or more.
             Dim selName As Integer = TabControlExpiries.SelectedTabPageIndex
             TabControlExpiries.TabPages.Clear()
+            ' The new tabs all show their unselected text; the old index may lie past them.
+            mPrevTabIndex = 0
             Dim intIndex As Integer = 1
             For Each item As Models.PTListItem(Of ExpiryDisplay) In tabs
                 Dim xtp As New DevExpress.XtraTab.XtraTabPage()
