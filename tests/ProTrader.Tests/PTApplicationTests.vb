@@ -58,7 +58,8 @@ Public Class PTApplicationTests
         ''' <summary>
         ''' The bid of the first symbol's company prices before, the bid of the same prices once an
         ''' update of them was announced, whether the announced prices were those prices, and the
-        ''' bid of historic prices taken at the start, then and at the end.
+        ''' bid of historic prices taken at the start, then and at the end, and whether there are
+        ''' none a day before the server started.
         ''' </summary>
         Public Function PriceMove() As Object()
             Dim symbol As String = _application.companySymbols(0).value
@@ -67,7 +68,8 @@ Public Class PTApplicationTests
             Dim historic As ICompanyPrices = _application.GetHistoricPrice(symbol, _application.GetServerTime())
             Dim historicBefore As Double = historic.Prices.PriceData(PriceValueTypes.Bid)
             WaitFor(Function() Announced(prices) AndAlso prices.Prices.PriceData(PriceValueTypes.Bid) <> before)
-            Return {before, prices.Prices.PriceData(PriceValueTypes.Bid), Announced(prices), historicBefore, historic.Prices.PriceData(PriceValueTypes.Bid)}
+            Return {before, prices.Prices.PriceData(PriceValueTypes.Bid), Announced(prices), historicBefore, historic.Prices.PriceData(PriceValueTypes.Bid),
+                    _application.GetHistoricPrice(symbol, _application.GetServerTime().AddDays(-1)) Is Nothing}
         End Function
 
         Private Function Announced(prices As ICompanyPrices) As Boolean
@@ -112,12 +114,13 @@ Public Class PTApplicationTests
     End Sub
 
     <Fact>
-    Public Sub TheCompanyPricesOfTheAccountUpdateWhenTheServersPricesMoveAndHistoricOnesStay()
+    Public Sub TheCompanyPricesOfTheAccountUpdateWhenTheServersPricesMoveAndHistoricOnesStayOrAreNone()
         Dim program As Program = LoggedIn()
         Dim move As Object() = program.PriceMove()
         Assert.NotEqual(move(0), move(1))
         Assert.True(CBool(move(2)))
         Assert.Equal(move(3), move(4))
+        Assert.True(CBool(move(5)))
         program.Logoff()
     End Sub
 

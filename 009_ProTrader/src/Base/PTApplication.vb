@@ -471,14 +471,17 @@ Namespace Base
 
         ''' <summary>
         ''' The company prices of the user's account for the symbol as they stood at the date: the
-        ''' pricing server's last price at or before it, with today's pricing settings.
+        ''' pricing server's last price at or before it, with today's pricing settings; Nothing when
+        ''' the server has no price of the symbol then.
         ''' </summary>
         Public Function GetHistoricPrice(ByVal symbol As String, ByVal priceDate As Date) As ICompanyPrices
+            Dim prices As IPrices = mPrices.GetHistoricPrice(symbol, priceDate)
+            If prices Is Nothing Then Return Nothing
             Dim collection As ICompanyPricesCollection = New CCompanyPricesCol(New HistoricRemote(mPrices), False)
             collection.ImportXml(New XElement("CompanyPricesCol", New XElement("CompanyPrices", New XAttribute("Account", bridgeTrader.UserID), New XAttribute("Symbol", symbol))).ToString())
             Dim historic As ICompanyPrices = collection.Item(1)
             historic.SettingsModels.ImportXML(GetCurrentPrice(symbol).SettingsModels.ExportXML())
-            historic.Prices = mPrices.GetHistoricPrice(symbol, priceDate)
+            historic.Prices = prices
             Return historic
         End Function
 

@@ -98,9 +98,9 @@ Namespace Forms
             If Duration.HasValue Then
                 Dim length As TimeSpan = Duration.Value
                 Dim start As Date = now - TimeSpan.FromTicks(length.Ticks * (Bars - 1))
-                Dim opening As IPrices = Main.Main.ptApplication.GetHistoricPrice(Symbol, start - length).Prices
+                Dim opening As IPrices = Main.Main.ptApplication.GetHistoricPrice(Symbol, start - length)?.Prices
                 For i As Integer = 0 To Bars - 1
-                    Dim closing As IPrices = Main.Main.ptApplication.GetHistoricPrice(Symbol, start + TimeSpan.FromTicks(length.Ticks * i)).Prices
+                    Dim closing As IPrices = Main.Main.ptApplication.GetHistoricPrice(Symbol, start + TimeSpan.FromTicks(length.Ticks * i))?.Prices
                     If closing IsNot Nothing AndAlso closing.TradeDate <> Date.MinValue Then
                         Dim first As Double = If(opening Is Nothing OrElse opening.TradeDate = Date.MinValue, closing.PriceData(PriceValueTypes.Bid), opening.PriceData(PriceValueTypes.Bid))
                         Chart.AddData(Bar(start + TimeSpan.FromTicks(length.Ticks * (i - 1)), first, closing.PriceData(PriceValueTypes.Bid)))
