@@ -95,6 +95,20 @@ Public Class QuoteScreensTests
             End Try
         End Function
 
+        ''' <summary>Picks EUR/USD under the Quotes tool strip's Option map: the map's title and whether its strikes showed.</summary>
+        Public Function OptionMapFromQuotes() As Object()
+            Start()
+            Try
+                Dim button As ToolStripDropDownButton = _main.QuotesToolStrip.Items.OfType(Of ToolStripDropDownButton)().Single(Function(b) b.Text = "Option map")
+                button.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "EUR/USD").PerformClick()
+                Application.DoEvents()
+                Dim map As PTFormOptionMap = Find(Of PTFormOptionMap)()
+                Return {map.Text, WaitFor(Function() map.View.DataRowCount > 0)}
+            Finally
+                [Stop]()
+            End Try
+        End Function
+
         ''' <summary>
         ''' Opens Cash quotes and Alerts, adds an alert from the EUR/USD row's menu (its bid cell) a
         ''' little below the bid and saves it as a sell alert: the Alerts row's product, side and price.
@@ -149,6 +163,11 @@ Public Class QuoteScreensTests
         Assert.Equal("Option quotes - USD/JPY  " & CStr(result(3)), CStr(result(0)))
         Assert.Equal({2, 0}, {CInt(result(1)), CInt(result(2))})
         Assert.True(CBool(result(4)))
+    End Sub
+
+    <Fact>
+    Public Sub QuotesOpensTheOptionMapOfAProduct()
+        Assert.Equal(New Object() {"Option map - EUR/USD", True}, _standIn.InClientDomain(Of Program)().OptionMapFromQuotes())
     End Sub
 
     <Fact>

@@ -55,6 +55,9 @@ Namespace Forms
                        Sub() OpenPTFormInWorkspace(New PTFormOptionQuotes(False, True), GetType(PTWorkspaceWinOptionQuotes)))
             AddCommand(quotes, QuotesToolStrip, Main.Main.Strings.GetValue("title.option.quotes.sheet"),
                        Sub() OpenPTFormInWorkspace(New PTFormOptionQuotesSheet(False, True), GetType(PTWorkspaceWinOptionQuotesSheet)))
+            ' Shown where the server's switch lets the user see the map, as its workspace window is.
+            Dim showMap As Boolean = Main.Main.ptApplication IsNot Nothing AndAlso Main.Main.ptApplication.running AndAlso New PTWorkspaceWinOptionMap().IsWindowEnabled
+            AddProductCommand(quotes, QuotesToolStrip, Main.Main.Strings.GetValue("title.option.map"), If(showMap, New Action(Of String)(AddressOf ShowOptionMap), Nothing))
             Dim history As ToolStripMenuItem = AddMenu("menu.history", HistoryToolStrip)
             AddCommand(history, HistoryToolStrip, Main.Main.Strings.GetValue("title.close.cancelled.positions"),
                        Sub() OpenPTFormInWorkspace(New PTFormClosedCancelledPositions(False, True), GetType(PTWorkspaceWinAccountsGrid)))
@@ -75,7 +78,8 @@ Namespace Forms
                        Sub() OpenPTFormInWorkspace(New PTFormReports(False, True), GetType(PTWorkspaceWinReports)))
             AddCommand(reports, ContractSpecToolStrip, Main.Main.Strings.GetValue("ttip.tool.bar.button.report.contract.spec"),
                        Sub() OpenPTFormInWorkspace(New PTFormReports(False, True) With {.contractSpecification = True}, GetType(PTWorkspaceWinReports)))
-            AddChartCommand(AddMenu("menu.charts", ChartsToolStrip))
+            AddProductCommand(AddMenu("menu.charts", ChartsToolStrip), ChartsToolStrip, Main.Main.Strings.GetValue("menu.show.chart.titlecase"),
+                              Sub(product) Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily))
             Dim tools As ToolStripMenuItem = AddMenu("menu.tools", ToolsToolStrip)
             Dim toolKeys As String() = {"label.option.calculator.titlecase", "label.margin.calculator.titlecase",
                                         "label.volatility.pricing.model.titlecase", "label.risk.manager.titlecase", "label.strategy.optimizer.titlecase"}
@@ -167,21 +171,31 @@ Namespace Forms
             ticket.DisplayForm()
         End Sub
 
-        ''' <summary>Show chart in the menu and on the tool strip: the company's products, each opening its daily chart.</summary>
-        Private Sub AddChartCommand(ByVal menu As ToolStripMenuItem)
-            Dim item As New ToolStripMenuItem(Main.Main.Strings.GetValue("menu.show.chart.titlecase"))
-            Dim button As New ToolStripDropDownButton(item.Text) With {.DisplayStyle = ToolStripItemDisplayStyle.Text}
+        ''' <summary>
+        ''' An item of the menu and a drop-down of the tool strip listing the company's products, each
+        ''' opening its screen (Show chart: its daily chart); with no open they stay disabled.
+        ''' </summary>
+        Private Sub AddProductCommand(ByVal menu As ToolStripMenuItem, ByVal toolStrip As ToolStrip, ByVal text As String, ByVal open As Action(Of String))
+            Dim item As New ToolStripMenuItem(text) With {.Enabled = open IsNot Nothing}
+            Dim button As New ToolStripDropDownButton(text) With {.DisplayStyle = ToolStripItemDisplayStyle.Text, .Enabled = item.Enabled}
             Dim trading As Base.PTApplication = Main.Main.ptApplication
-            If trading IsNot Nothing Then
+            If trading IsNot Nothing AndAlso open IsNot Nothing Then
                 For Each symbol As Models.PTListItem(Of String) In trading.companySymbols
                     Dim product As String = symbol.value
-                    Dim open As EventHandler = Sub() Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily)
-                    item.DropDownItems.Add(symbol.display, Nothing, open)
-                    button.DropDownItems.Add(symbol.display, Nothing, open)
+                    Dim click As EventHandler = Sub() open(product)
+                    item.DropDownItems.Add(symbol.display, Nothing, click)
+                    button.DropDownItems.Add(symbol.display, Nothing, click)
                 Next
             End If
             menu.DropDownItems.Add(item)
-            ChartsToolStrip.Items.Add(button)
+            toolStrip.Items.Add(button)
+        End Sub
+
+        ''' <summary>The option map of the product, for the user's tickets, in the workspace.</summary>
+        Private Sub ShowOptionMap(ByVal product As String)
+            Dim map As New PTFormOptionMap(False, True)
+            map.InitializeForm(Main.Main.GetUserOperationType(), product)
+            map.DisplayForm()
         End Sub
 
         ''' <summary>Shows the dialog over the main window, then disposes of it.</summary>

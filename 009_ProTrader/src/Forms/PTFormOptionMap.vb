@@ -6,8 +6,9 @@ Namespace Forms
     ''' <summary>
     ''' The option map of a product: a row a strike, a column an expiry, each cell the middle of the
     ''' bid and offer of the call there (of the put, when a ticket for puts set it up), following
-    ''' the prices. A click on a price opens the ticket for that option. The workspace restores it
-    ''' (PTWorkspaceWinOptionMap) where the trading server shows the map to the user.
+    ''' the prices. A click on a price opens the ticket for that option. Quotes > Option map opens
+    ''' it and the workspace restores it (PTWorkspaceWinOptionMap) where the trading server shows the
+    ''' map to the user.
     ''' </summary>
     Public Class PTFormOptionMap
         Inherits PTFormPrices
@@ -28,7 +29,7 @@ Namespace Forms
 
         Protected Overrides ReadOnly Property DefaultTitle As String
             Get
-                Return mStrings.GetValue("title.option.quotes")
+                Return mStrings.GetValue("title.option.map")
             End Get
         End Property
 
