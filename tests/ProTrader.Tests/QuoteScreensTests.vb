@@ -110,6 +110,50 @@ Public Class QuoteScreensTests
         End Function
 
         ''' <summary>
+        ''' Opens EUR/USD's chart from the Charts tool strip, agrees to the disclaimer, then picks from
+        ''' its menu Display > Line, Studies > Relative strength index twice, Drawings > Fibonacci arcs
+        ''' and Clear drawings: the display type, the main pane's height before, with the study and
+        ''' after, and the pixels of the arcs' colour before, with them and once cleared.
+        ''' </summary>
+        Public Function ChartMenu() As Object()
+            Start()
+            Dim agree As New Timer With {.Interval = 200, .Enabled = True}
+            AddHandler agree.Tick, Sub()
+                                       For Each disclaimer As PTFormChartQuoteDisclaimer In Application.OpenForms.OfType(Of PTFormChartQuoteDisclaimer)().ToArray()
+                                           disclaimer.chkAgree.Checked = True
+                                           disclaimer.ButtonStandard.PerformClick()
+                                       Next
+                                   End Sub
+            Try
+                _main.ChartsToolStrip.Items.OfType(Of ToolStripDropDownButton)().Single().DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "EUR/USD").PerformClick()
+                Dim chart As ProTrader.Controls.PTChartFX = Find(Of PTFormChartFX)().Chart
+                WaitFor(Function() chart.Data.Points > 0)
+                Dim pick As Action(Of String, String) = Sub(menu, item) chart.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().Single(Function(m) m.Text = menu).DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = item).PerformClick()
+                Dim height As Func(Of Integer) = Function() chart.MainPane.BoundingRectangle.Height
+                Dim arcs As Func(Of Integer) = Function()
+                                                   Using shot As New Drawing.Bitmap(chart.Width, chart.Height)
+                                                       chart.DrawToBitmap(shot, chart.ClientRectangle)
+                                                       Return Enumerable.Range(0, shot.Width * shot.Height).Count(Function(i) shot.GetPixel(i Mod shot.Width, i \ shot.Width).ToArgb() = Drawing.Color.Green.ToArgb())
+                                                   End Using
+                                               End Function
+                pick("Display", "Line")
+                Dim result As New List(Of Object) From {chart.ChartFXFinancial.Gallery.Analytical.PriceDisplay.ToString(), height()}
+                pick("Studies", "Relative strength index")
+                result.Add(height())
+                pick("Studies", "Relative strength index")
+                result.AddRange({height(), arcs()})
+                pick("Drawings", "Fibonacci arcs")
+                result.Add(arcs())
+                pick("Drawings", "Clear drawings")
+                result.Add(arcs())
+                Return result.ToArray()
+            Finally
+                agree.Dispose()
+                [Stop]()
+            End Try
+        End Function
+
+        ''' <summary>
         ''' Opens Cash quotes and Alerts, adds an alert from the EUR/USD row's menu (its bid cell) a
         ''' little below the bid and saves it as a sell alert: the Alerts row's product, side and price.
         ''' </summary>
@@ -168,6 +212,16 @@ Public Class QuoteScreensTests
     <Fact>
     Public Sub QuotesOpensTheOptionMapOfAProduct()
         Assert.Equal(New Object() {"Option map - EUR/USD", True}, _standIn.InClientDomain(Of Program)().OptionMapFromQuotes())
+    End Sub
+
+    <Fact>
+    Public Sub TheChartsMenuSetsTheDisplayAddsAndRemovesAStudyAndAddsAndClearsADrawing()
+        Dim result As Object() = _standIn.InClientDomain(Of Program)().ChartMenu()
+        Assert.Equal("Line", result(0))
+        Assert.True(CInt(result(2)) < CInt(result(1)), "the study's pane")
+        Assert.Equal(result(1), result(3))
+        Assert.True(CInt(result(5)) > CInt(result(4)), "the arcs")
+        Assert.Equal(result(4), result(6))
     End Sub
 
     <Fact>

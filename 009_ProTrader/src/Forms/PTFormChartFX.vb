@@ -9,7 +9,8 @@ Namespace Forms
     ''' last bars from the pricing server's historic prices (each bar the prices at its start and
     ''' end), the current bar following the prices; ticks start from the price now, one point a
     ''' price. The chart quote disclaimer must be agreed to first, once a session; its menu's
-    ''' "Select bars" sets how many bars it shows.
+    ''' "Select bars" sets how many bars it shows, and the menu sets the display type, adds and
+    ''' removes studies, adds drawings and clears them.
     ''' </summary>
     Public Class PTFormChartFX
         Inherits PTFormPrices
@@ -30,7 +31,39 @@ Namespace Forms
             Controls.Add(Chart)
             If DesignMode Then Return
             mMenu.Items.Add(mStrings.GetValue("title.select.bars"), Nothing, AddressOf SelectBars_Click)
+            AddSubmenu(Of ChartFX.WinForms.Financial.PriceDisplay)("menu.chart.display", AddressOf Chart.SetChartDisplayType, Function(type) type = Chart.ChartFXFinancial.Gallery.Analytical.PriceDisplay)
+            AddSubmenu(Of ChartFX.WinForms.Financial.AnalyticalStudy)("menu.chart.study", AddressOf ToggleStudy, Function(type) Chart.FindStudy(type) IsNot Nothing)
+            Dim drawings As ToolStripMenuItem = AddSubmenu(Of ChartFX.WinForms.Financial.AnalyticalDrawing)("menu.chart.drawing", Sub(type) Chart.AddDrawing(type), Function(type) False)
+            drawings.DropDownItems.Add(New ToolStripSeparator)
+            drawings.DropDownItems.Add(mStrings.GetValue("menu.chart.clear.drawings"), Nothing, Sub() Chart.ClearDrawings())
             Chart.ContextMenuStrip = mMenu
+        End Sub
+
+        ''' <summary>
+        ''' A submenu of the chart's menu: an item each value of the enum that the strings table names
+        ''' (the key, a dot and the value's name in lower case; the volume studies have none, since the
+        ''' bars have no volume), clicked with its value, checked where isChecked holds.
+        ''' </summary>
+        Private Function AddSubmenu(Of T)(ByVal key As String, ByVal click As Action(Of T), ByVal isChecked As Func(Of T, Boolean)) As ToolStripMenuItem
+            Dim menu As New ToolStripMenuItem(mStrings.GetValue(key))
+            For Each value As T In [Enum].GetValues(GetType(T))
+                Dim text As String = mStrings.GetValue(key & "." & value.ToString().ToLowerInvariant(), False)
+                Dim picked As T = value
+                If text <> "" Then menu.DropDownItems.Add(New ToolStripMenuItem(text, Nothing, Sub() click(picked)) With {.Tag = value})
+            Next
+            AddHandler menu.DropDownOpening, Sub()
+                                                 For Each item As ToolStripMenuItem In menu.DropDownItems.OfType(Of ToolStripMenuItem)().Where(Function(i) i.Tag IsNot Nothing)
+                                                     item.Checked = isChecked(CType(item.Tag, T))
+                                                 Next
+                                             End Sub
+            mMenu.Items.Add(menu)
+            Return menu
+        End Function
+
+        ''' <summary>Adds the study, or removes it where the chart shows it.</summary>
+        Private Sub ToggleStudy(ByVal type As ChartFX.WinForms.Financial.AnalyticalStudy)
+            Dim study As ChartFX.WinForms.Financial.Study = Chart.FindStudy(type)
+            If study Is Nothing Then Chart.AddStudy(type) Else Chart.RemoveStudy(study)
         End Sub
 
         Protected Overrides ReadOnly Property DefaultTitle As String
