@@ -13,9 +13,40 @@ Imports Xunit
 ''' <summary>
 ''' The main window as the program starts it: the tabs, the windows in them and the tool strips
 ''' the user left come back after a restart, and sound files are kept by name only when they lie
-''' in the sounds folder itself.
+''' in the sounds folder itself; a workspace template's windows replace the workspace's.
 ''' </summary>
 Public Class MainWindowTests
+    Implements IClassFixture(Of TradingServerTests.StandIn)
+
+    Private ReadOnly _standIn As TradingServerTests.StandIn
+
+    Public Sub New(standIn As TradingServerTests.StandIn)
+        _standIn = standIn
+    End Sub
+
+    ''' <summary>The program logged in, in the client's application domain.</summary>
+    Public Class Program
+        Inherits ScreenProgram
+
+        ''' <summary>
+        ''' Opens Alerts, then loads the configuration's default template as New workspace does on
+        ''' OK: whether Alerts closed, the workspace's windows, the screens open and whether each
+        ''' counts as made by a template load.
+        ''' </summary>
+        Public Function DefaultTemplateLoaded() As Object()
+            Start()
+            Try
+                Dim alerts As PTFormAlerts = Open(Of PTFormAlerts)(_main.OrdersToolStrip, "Alerts")
+                _main.LoadTemplate(ProTrader.Main.Main.config.workspaceTemplates.general.Single(Function(t) t.name = "default"))
+                Application.DoEvents()
+                Dim screens As PTForm() = All().OfType(Of PTForm)().Distinct().ToArray()
+                Return {alerts.IsDisposed, String.Join(",", ProTrader.Main.Main.workspace.mainGroup.windows.Select(Function(w) w.GetType().Name)),
+                        String.Join(",", screens.Select(Function(f) f.GetType().Name).OrderBy(Function(n) n)), screens.All(Function(f) f.createdByTemplateLoad)}
+            Finally
+                [Stop]()
+            End Try
+        End Function
+    End Class
 
     ''' <summary>A form as the workspace opens it.</summary>
     Public Class TabForm
@@ -59,6 +90,12 @@ Public Class MainWindowTests
         Assert.False(second.ChartsToolStrip.Visible)
         Assert.True(second.QuotesToolStrip.Visible)
         second.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ATemplatesWindowsReplaceTheWorkspacesWindows()
+        Assert.Equal(New Object() {True, "PTWorkspaceWinCashQuotes,PTWorkspaceWinOpenPositions,PTWorkspaceWinAccountsGrid", "PTFormAccounts,PTFormCashQuotes,PTFormOpenPositions", True},
+                     _standIn.InClientDomain(Of Program)().DefaultTemplateLoaded())
     End Sub
 
     <Fact>

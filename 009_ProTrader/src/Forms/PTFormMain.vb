@@ -45,7 +45,7 @@ Namespace Forms
             AdjustmentsToolStrip.Name = "menu.adjustments"
             ContractSpecToolStrip.Name = "ttip.tool.bar.button.report.contract.spec"
             FileMenuItem = AddMenu("menu.file", FileToolStrip)
-            AddCommand(FileMenuItem, FileToolStrip, Main.Main.Strings.GetValue("title.new.workspace"), Nothing)
+            AddCommand(FileMenuItem, FileToolStrip, Main.Main.Strings.GetValue("title.new.workspace"), AddressOf NewWorkspace)
             FileMenuItem.DropDownItems.Add(New ToolStripSeparator)
             AddCommand(FileMenuItem, Nothing, Main.Main.Strings.GetValue("menu.exit"), Sub() Close())
             Dim quotes As ToolStripMenuItem = AddMenu("menu.quotes", QuotesToolStrip)
@@ -198,11 +198,43 @@ Namespace Forms
             map.DisplayForm()
         End Sub
 
-        ''' <summary>Shows the dialog over the main window, then disposes of it.</summary>
-        Private Sub ShowModal(ByVal dialog As Form)
+        ''' <summary>Shows the dialog over the main window, then disposes of it; how it was closed.</summary>
+        Private Function ShowModal(ByVal dialog As Form) As DialogResult
             Using dialog
-                dialog.ShowDialog(Me)
+                Return dialog.ShowDialog(Me)
             End Using
+        End Function
+
+        ''' <summary>
+        ''' The template the user picks in the new workspace dialog replaces the workspace's windows.
+        ''' A dialog that cannot be made (its wizards are WPF, which Mono lacks) is shown as an error.
+        ''' </summary>
+        Private Sub NewWorkspace(ByVal sender As Object, ByVal e As EventArgs)
+            Try
+                Dim dialog As PTFormNew = NewWorkspaceDialog()
+                If ShowModal(dialog) = DialogResult.OK Then LoadTemplate(dialog.selectedTemplate)
+            Catch ex As Exception
+                Models.Application.ApplicationModel.AppMsgBox.ErrorMsg(ex)
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' Apart from NewWorkspace: where the dialog's type cannot load (Mono, no WPF hosts), the
+        ''' method that makes it fails as it is compiled, so this one fails inside NewWorkspace's Try.
+        ''' </summary>
+        Private Shared Function NewWorkspaceDialog() As PTFormNew
+            Return New PTFormNew(False, False)
+        End Function
+
+        ''' <summary>
+        ''' Closes the workspace's windows and opens the template's instead (a blank one has none), as
+        ''' a workspace load opens its group, the group marked as from the template.
+        ''' </summary>
+        Public Sub LoadTemplate(ByVal template As PTWorkspaceTemplate)
+            Main.Main.workspace.mainGroup.CloseForms()
+            Main.Main.workspace.mainGroup = template.NewGroup()
+            Main.Main.workspace.mainGroup.OpenForms(AddressOf DisplayForm)
+            Main.Main.workspace.changed = True
         End Sub
 
         ''' <summary>One checked item a tool strip: unchecking it hides the strip.</summary>

@@ -79,7 +79,7 @@ Namespace config
                 Try
                     If IO.File.Exists(file) Then
                         Using reader As New StreamReader(file)
-                            Return CType(New XmlSerializer(GetType(PTConfiguration)).Deserialize(reader), PTConfiguration)
+                            Return CType(New XmlSerializer(GetType(PTConfiguration), workspace.PTWorkspaceWindow.WindowTypes()).Deserialize(reader), PTConfiguration)
                         End Using
                     End If
                 Catch ex As InvalidOperationException
@@ -92,7 +92,7 @@ Namespace config
         ''' <summary>Writes the user's copy into the data folder.</summary>
         Public Sub Save()
             Directory.CreateDirectory(DataFolder)
-            Dim serializer As New XmlSerializer(GetType(PTConfiguration))
+            Dim serializer As New XmlSerializer(GetType(PTConfiguration), workspace.PTWorkspaceWindow.WindowTypes())
             Using writer As New StreamWriter(Path.Combine(DataFolder, FileName))
                 serializer.Serialize(writer, Me)
             End Using

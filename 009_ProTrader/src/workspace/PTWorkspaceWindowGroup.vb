@@ -56,6 +56,14 @@ Namespace workspace
             End Try
         End Sub
 
+        ''' <summary>Closes the open forms (through their dock windows where they have them), which drops their windows.</summary>
+        Public Sub CloseForms()
+            For Each form As Form In mForms.Values.ToArray()
+                Dim settings As FormSettings = TryCast(form.Tag, FormSettings)
+                If settings IsNot Nothing AndAlso settings.AssociatedDockWindow IsNot Nothing Then settings.AssociatedDockWindow.Close() Else form.Close()
+            Next
+        End Sub
+
         ''' <summary>Records the state of every open form in its window.</summary>
         Public Sub UpdateFromForms()
             For Each pair As KeyValuePair(Of PTWorkspaceWindow, Form) In mForms
