@@ -74,6 +74,86 @@ Public Class QuoteScreensTests
         End Function
 
         ''' <summary>
+        ''' Opens Option quotes on EUR/USD's fourth expiry, then picks USD/JPY: the title, the
+        ''' tabs, the one selected, USD/JPY's expiries and whether its strikes (near 150) showed.
+        ''' </summary>
+        Public Function OptionQuotesOfAnotherProduct() As Object()
+            Start()
+            Try
+                Dim quotes As PTFormOptionQuotes = Open(Of PTFormOptionQuotes)(_main.QuotesToolStrip, "Option quotes")
+                Dim view As ProTrader.Controls.PTGridDEView = quotes.PtGridOptionView
+                quotes.PTQuoteGridView.SetRowCellValue(0, quotes.PTQuoteGridView.Columns("col.cross.rate"), "EUR/USD")
+                WaitFor(Function() quotes.TabControlExpiries.TabPages.Count > 3)
+                quotes.TabControlExpiries.SelectedTabPageIndex = 3
+                WaitFor(Function() view.DataRowCount > 0)
+                quotes.PTQuoteGridView.SetRowCellValue(0, quotes.PTQuoteGridView.Columns("col.cross.rate"), "USD/JPY")
+                Dim shown As Boolean = WaitFor(Function() view.DataRowCount > 0 AndAlso CDbl(view.GetRowCellValue(0, "col.strike")) > 50 AndAlso quotes.Text.Contains("USD/JPY"))
+                Return {quotes.Text, quotes.TabControlExpiries.TabPages.Count, quotes.TabControlExpiries.SelectedTabPageIndex,
+                        ProTrader.Main.Main.ptApplication.ExpiryList("USD/JPY")(0).valueObject.selectedDisplay, shown}
+            Finally
+                [Stop]()
+            End Try
+        End Function
+
+        ''' <summary>Picks EUR/USD under the Quotes tool strip's Option map: the map's title and whether its strikes showed.</summary>
+        Public Function OptionMapFromQuotes() As Object()
+            Start()
+            Try
+                Dim button As ToolStripDropDownButton = _main.QuotesToolStrip.Items.OfType(Of ToolStripDropDownButton)().Single(Function(b) b.Text = "Option map")
+                button.DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "EUR/USD").PerformClick()
+                Application.DoEvents()
+                Dim map As PTFormOptionMap = Find(Of PTFormOptionMap)()
+                Return {map.Text, WaitFor(Function() map.View.DataRowCount > 0)}
+            Finally
+                [Stop]()
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Opens EUR/USD's chart from the Charts tool strip, agrees to the disclaimer, then picks from
+        ''' its menu Display > Line, Studies > Relative strength index twice, Drawings > Fibonacci arcs
+        ''' and Clear drawings: the display type, the main pane's height before, with the study and
+        ''' after, and the pixels of the arcs' colour before, with them and once cleared.
+        ''' </summary>
+        Public Function ChartMenu() As Object()
+            Start()
+            Dim agree As New Timer With {.Interval = 200, .Enabled = True}
+            AddHandler agree.Tick, Sub()
+                                       For Each disclaimer As PTFormChartQuoteDisclaimer In Application.OpenForms.OfType(Of PTFormChartQuoteDisclaimer)().ToArray()
+                                           disclaimer.chkAgree.Checked = True
+                                           disclaimer.ButtonStandard.PerformClick()
+                                       Next
+                                   End Sub
+            Try
+                _main.ChartsToolStrip.Items.OfType(Of ToolStripDropDownButton)().Single().DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "EUR/USD").PerformClick()
+                Dim chart As ProTrader.Controls.PTChartFX = Find(Of PTFormChartFX)().Chart
+                WaitFor(Function() chart.Data.Points > 0)
+                Dim pick As Action(Of String, String) = Sub(menu, item) chart.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().Single(Function(m) m.Text = menu).DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = item).PerformClick()
+                Dim height As Func(Of Integer) = Function() chart.MainPane.BoundingRectangle.Height
+                Dim arcs As Func(Of Integer) = Function()
+                                                   Using shot As New Drawing.Bitmap(chart.Width, chart.Height)
+                                                       chart.DrawToBitmap(shot, chart.ClientRectangle)
+                                                       Return Enumerable.Range(0, shot.Width * shot.Height).Count(Function(i) shot.GetPixel(i Mod shot.Width, i \ shot.Width).ToArgb() = Drawing.Color.Green.ToArgb())
+                                                   End Using
+                                               End Function
+                pick("Display", "Line")
+                Dim result As New List(Of Object) From {chart.ChartFXFinancial.Gallery.Analytical.PriceDisplay.ToString(), height()}
+                pick("Studies", "Relative strength index")
+                result.Add(height())
+                pick("Studies", "Relative strength index")
+                result.AddRange({height(), arcs()})
+                pick("Drawings", "Fibonacci arcs")
+                result.Add(arcs())
+                pick("Drawings", "Clear drawings")
+                result.Add(arcs())
+                Return result.ToArray()
+            Finally
+                agree.Dispose()
+                [Stop]()
+            End Try
+        End Function
+
+        ''' <summary>
         ''' Opens Cash quotes and Alerts, adds an alert from the EUR/USD row's menu (its bid cell) a
         ''' little below the bid and saves it as a sell alert: the Alerts row's product, side and price.
         ''' </summary>
@@ -119,6 +199,29 @@ Public Class QuoteScreensTests
         ' Calls are worth less the higher their strike, puts more.
         Assert.True(callBids.Zip(callBids.Skip(1), Function(a, b) a >= b).All(Function(x) x) AndAlso callBids.First() > callBids.Last())
         Assert.True(putBids.Zip(putBids.Skip(1), Function(a, b) a <= b).All(Function(x) x) AndAlso putBids.First() < putBids.Last())
+    End Sub
+
+    <Fact>
+    Public Sub AnotherProductShowsItsQuotesOnItsOwnExpiries()
+        Dim result As Object() = _standIn.InClientDomain(Of Program)().OptionQuotesOfAnotherProduct()
+        Assert.Equal("Option quotes - USD/JPY  " & CStr(result(3)), CStr(result(0)))
+        Assert.Equal({2, 0}, {CInt(result(1)), CInt(result(2))})
+        Assert.True(CBool(result(4)))
+    End Sub
+
+    <Fact>
+    Public Sub QuotesOpensTheOptionMapOfAProduct()
+        Assert.Equal(New Object() {"Option map - EUR/USD", True}, _standIn.InClientDomain(Of Program)().OptionMapFromQuotes())
+    End Sub
+
+    <Fact>
+    Public Sub TheChartsMenuSetsTheDisplayAddsAndRemovesAStudyAndAddsAndClearsADrawing()
+        Dim result As Object() = _standIn.InClientDomain(Of Program)().ChartMenu()
+        Assert.Equal("Line", result(0))
+        Assert.True(CInt(result(2)) < CInt(result(1)), "the study's pane")
+        Assert.Equal(result(1), result(3))
+        Assert.True(CInt(result(5)) > CInt(result(4)), "the arcs")
+        Assert.Equal(result(4), result(6))
     End Sub
 
     <Fact>

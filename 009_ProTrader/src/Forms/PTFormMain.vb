@@ -45,7 +45,7 @@ Namespace Forms
             AdjustmentsToolStrip.Name = "menu.adjustments"
             ContractSpecToolStrip.Name = "ttip.tool.bar.button.report.contract.spec"
             FileMenuItem = AddMenu("menu.file", FileToolStrip)
-            AddCommand(FileMenuItem, FileToolStrip, Main.Main.Strings.GetValue("title.new.workspace"), Nothing)
+            AddCommand(FileMenuItem, FileToolStrip, Main.Main.Strings.GetValue("title.new.workspace"), AddressOf NewWorkspace)
             FileMenuItem.DropDownItems.Add(New ToolStripSeparator)
             AddCommand(FileMenuItem, Nothing, Main.Main.Strings.GetValue("menu.exit"), Sub() Close())
             Dim quotes As ToolStripMenuItem = AddMenu("menu.quotes", QuotesToolStrip)
@@ -55,6 +55,9 @@ Namespace Forms
                        Sub() OpenPTFormInWorkspace(New PTFormOptionQuotes(False, True), GetType(PTWorkspaceWinOptionQuotes)))
             AddCommand(quotes, QuotesToolStrip, Main.Main.Strings.GetValue("title.option.quotes.sheet"),
                        Sub() OpenPTFormInWorkspace(New PTFormOptionQuotesSheet(False, True), GetType(PTWorkspaceWinOptionQuotesSheet)))
+            ' Shown where the server's switch lets the user see the map, as its workspace window is.
+            Dim showMap As Boolean = Main.Main.ptApplication IsNot Nothing AndAlso Main.Main.ptApplication.running AndAlso New PTWorkspaceWinOptionMap().IsWindowEnabled
+            AddProductCommand(quotes, QuotesToolStrip, Main.Main.Strings.GetValue("title.option.map"), If(showMap, New Action(Of String)(AddressOf ShowOptionMap), Nothing))
             Dim history As ToolStripMenuItem = AddMenu("menu.history", HistoryToolStrip)
             AddCommand(history, HistoryToolStrip, Main.Main.Strings.GetValue("title.close.cancelled.positions"),
                        Sub() OpenPTFormInWorkspace(New PTFormClosedCancelledPositions(False, True), GetType(PTWorkspaceWinAccountsGrid)))
@@ -75,7 +78,8 @@ Namespace Forms
                        Sub() OpenPTFormInWorkspace(New PTFormReports(False, True), GetType(PTWorkspaceWinReports)))
             AddCommand(reports, ContractSpecToolStrip, Main.Main.Strings.GetValue("ttip.tool.bar.button.report.contract.spec"),
                        Sub() OpenPTFormInWorkspace(New PTFormReports(False, True) With {.contractSpecification = True}, GetType(PTWorkspaceWinReports)))
-            AddChartCommand(AddMenu("menu.charts", ChartsToolStrip))
+            AddProductCommand(AddMenu("menu.charts", ChartsToolStrip), ChartsToolStrip, Main.Main.Strings.GetValue("menu.show.chart.titlecase"),
+                              Sub(product) Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily))
             Dim tools As ToolStripMenuItem = AddMenu("menu.tools", ToolsToolStrip)
             Dim toolKeys As String() = {"label.option.calculator.titlecase", "label.margin.calculator.titlecase",
                                         "label.volatility.pricing.model.titlecase", "label.risk.manager.titlecase", "label.strategy.optimizer.titlecase"}
@@ -167,28 +171,70 @@ Namespace Forms
             ticket.DisplayForm()
         End Sub
 
-        ''' <summary>Show chart in the menu and on the tool strip: the company's products, each opening its daily chart.</summary>
-        Private Sub AddChartCommand(ByVal menu As ToolStripMenuItem)
-            Dim item As New ToolStripMenuItem(Main.Main.Strings.GetValue("menu.show.chart.titlecase"))
-            Dim button As New ToolStripDropDownButton(item.Text) With {.DisplayStyle = ToolStripItemDisplayStyle.Text}
+        ''' <summary>
+        ''' An item of the menu and a drop-down of the tool strip listing the company's products, each
+        ''' opening its screen (Show chart: its daily chart); with no open they stay disabled.
+        ''' </summary>
+        Private Sub AddProductCommand(ByVal menu As ToolStripMenuItem, ByVal toolStrip As ToolStrip, ByVal text As String, ByVal open As Action(Of String))
+            Dim item As New ToolStripMenuItem(text) With {.Enabled = open IsNot Nothing}
+            Dim button As New ToolStripDropDownButton(text) With {.DisplayStyle = ToolStripItemDisplayStyle.Text, .Enabled = item.Enabled}
             Dim trading As Base.PTApplication = Main.Main.ptApplication
-            If trading IsNot Nothing Then
+            If trading IsNot Nothing AndAlso open IsNot Nothing Then
                 For Each symbol As Models.PTListItem(Of String) In trading.companySymbols
                     Dim product As String = symbol.value
-                    Dim open As EventHandler = Sub() Utilities.PTChartManager.LaunchChart(product, Models.PriceBarDurationCommandIDs.Daily)
-                    item.DropDownItems.Add(symbol.display, Nothing, open)
-                    button.DropDownItems.Add(symbol.display, Nothing, open)
+                    Dim click As EventHandler = Sub() open(product)
+                    item.DropDownItems.Add(symbol.display, Nothing, click)
+                    button.DropDownItems.Add(symbol.display, Nothing, click)
                 Next
             End If
             menu.DropDownItems.Add(item)
-            ChartsToolStrip.Items.Add(button)
+            toolStrip.Items.Add(button)
         End Sub
 
-        ''' <summary>Shows the dialog over the main window, then disposes of it.</summary>
-        Private Sub ShowModal(ByVal dialog As Form)
+        ''' <summary>The option map of the product, for the user's tickets, in the workspace.</summary>
+        Private Sub ShowOptionMap(ByVal product As String)
+            Dim map As New PTFormOptionMap(False, True)
+            map.InitializeForm(Main.Main.GetUserOperationType(), product)
+            map.DisplayForm()
+        End Sub
+
+        ''' <summary>Shows the dialog over the main window, then disposes of it; how it was closed.</summary>
+        Private Function ShowModal(ByVal dialog As Form) As DialogResult
             Using dialog
-                dialog.ShowDialog(Me)
+                Return dialog.ShowDialog(Me)
             End Using
+        End Function
+
+        ''' <summary>
+        ''' The template the user picks in the new workspace dialog replaces the workspace's windows.
+        ''' A dialog that cannot be made (its wizards are WPF, which Mono lacks) is shown as an error.
+        ''' </summary>
+        Private Sub NewWorkspace(ByVal sender As Object, ByVal e As EventArgs)
+            Try
+                Dim dialog As PTFormNew = NewWorkspaceDialog()
+                If ShowModal(dialog) = DialogResult.OK Then LoadTemplate(dialog.selectedTemplate)
+            Catch ex As Exception
+                Models.Application.ApplicationModel.AppMsgBox.ErrorMsg(ex)
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' Apart from NewWorkspace: where the dialog's type cannot load (Mono, no WPF hosts), the
+        ''' method that makes it fails as it is compiled, so this one fails inside NewWorkspace's Try.
+        ''' </summary>
+        Private Shared Function NewWorkspaceDialog() As PTFormNew
+            Return New PTFormNew(False, False)
+        End Function
+
+        ''' <summary>
+        ''' Closes the workspace's windows and opens the template's instead (a blank one has none), as
+        ''' a workspace load opens its group, the group marked as from the template.
+        ''' </summary>
+        Public Sub LoadTemplate(ByVal template As PTWorkspaceTemplate)
+            Main.Main.workspace.mainGroup.CloseForms()
+            Main.Main.workspace.mainGroup = template.NewGroup()
+            Main.Main.workspace.mainGroup.OpenForms(AddressOf DisplayForm)
+            Main.Main.workspace.changed = True
         End Sub
 
         ''' <summary>One checked item a tool strip: unchecking it hides the strip.</summary>
