@@ -371,7 +371,7 @@ Public Class Trading
         closing.orderTypeStr = BridgeTraderPositionType.Market.ToString()
         Fill(account, item, closing, price)
         closing.pnl_amount = position.PriceChange(position.fill_price, price) * quantity * position.contract_size * closing.open_exchange_rate
-        account.Balance += closing.pnl_amount
+        If Not position.isOption Then account.Balance += closing.pnl_amount
         If quantity = position.qty Then
             account.Open.Remove(position)
             account.Closed.Add(position)
@@ -428,7 +428,7 @@ Public Class Trading
     ''' <summary>
     ''' Fills a row at price. Its amounts are in the account's currency: the quote currency turned at
     ''' the fill when the account's currency is the pair's first; an option's premium is paid or
-    ''' received at once.
+    ''' received at once, so its premiums alone make its profit when it is closed.
     ''' </summary>
     Private Shared Sub Fill(account As Account, item As Market.Instrument, row As CBTPosition, price As Double)
         row.status = "F"
