@@ -157,7 +157,7 @@ Partial Public Class CBTAccount
     ''' <summary>
     ''' The account's balance as it would stand with the orders filled: its initial margin raised
     ''' by what they add to the margin of their products, each order taken as a new position of the
-    ''' account at the product's mid price now, an option at its premium.
+    ''' account (named as positions are, by the long name) at the product's mid price now, an option at its premium.
     ''' </summary>
     Public Function BalanceWithOrders(ByVal orders As IEnumerable(Of IOrderOpen)) As IBTAccountBalanceInfo
         Dim added As Double = 0
@@ -165,7 +165,7 @@ Partial Public Class CBTAccount
             Dim prices As ICompanyPrices = CType(m_btl, CBridgeTrader).BTConnector.AccountCompanyPrices(mAccountNumber, product.Key)
             Dim underlying As Double = prices.Prices.PriceData(PriceValueTypes.Mid)
             Dim newOrders As List(Of IBTOpenPosition) = product.Select(Function(o) NewOrderPosition(o, prices, underlying)).ToList()
-            added += ProductMargin(product.Key, prices, underlying, newOrders) - ProductMargin(product.Key, prices, underlying)
+            added += ProductMargin(prices.Symbol.SymbolLongName, prices, underlying, newOrders) - ProductMargin(prices.Symbol.SymbolLongName, prices, underlying)
         Next
         Dim balance As CBTAccountBalanceInfo = CType(OpenPositionsContainer.OTVlgbmjgIKtlxAYgcZhmFkcClem(mAccountNumber), CBTAccountBalanceInfo)
         Return balance.CreateWithAdjustments(0, added, 0, Nothing)
@@ -173,7 +173,7 @@ Partial Public Class CBTAccount
 
     Private Function NewOrderPosition(ByVal order As IOrderOpen, ByVal prices As ICompanyPrices, ByVal underlying As Double) As IBTOpenPosition
         Dim position As New CBTOpenPosition With {.NewOrder = True, .ReferenceOrder = order, .BTL = m_btl, .account_number = mAccountNumber,
-            .product = order.Symbol, .base_currency = m_btl.BaseCurrency, .txn_type = BridgeTraderTxnTypes.SpotTrade,
+            .product = prices.Symbol.SymbolLongName, .base_currency = m_btl.BaseCurrency, .txn_type = BridgeTraderTxnTypes.SpotTrade,
             .buy_sell = If(order.BuyIndicator = BridgeTraderBuyIndicator.Buy, "B", "S"), .open_close = "O", .status = "F", .qty = order.Quantity,
             .contract_size = If(order.ContractSizeOverride, prices.Settings.GetSAMData(SAMDataValues.lotSizeShares)),
             .underlying_spot_price = underlying, .requested_price = underlying, .fill_price = underlying, .order_date = m_btl.ServerDateTime()}

@@ -85,9 +85,10 @@ Public Class Market
         Return prices.SettingsModels.ExportXML()
     End Function
 
+    ''' <summary>The instrument of a symbol's short name (as orders name it) or long name (as positions do).</summary>
     Public Function Find(symbol As String) As Instrument
         Dim item As Instrument = Nothing
-        If symbol IsNot Nothing Then Instruments.TryGetValue(symbol, item)
+        If symbol IsNot Nothing AndAlso Not Instruments.TryGetValue(symbol, item) Then item = Instruments.Values.FirstOrDefault(Function(i) i.Record.SymbolLongName = symbol)
         Return item
     End Function
 

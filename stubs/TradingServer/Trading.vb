@@ -327,7 +327,7 @@ Public Class Trading
         If item Is Nothing Then Return Refused(order, "No symbol " & order.Symbol)
         Dim most As Integer = CInt(_user.<site>.<maxorderquantity>.Value)
         If order.Quantity <= 0 OrElse order.Quantity > most Then Return Refused(order, "The quantity is not from 1 to " & most, ConfigBadValue)
-        Dim row As New CBTPosition With {.account_number = CStr(account.Number), .product = item.Record.Symbol, .base_currency = account.Currency,
+        Dim row As New CBTPosition With {.account_number = CStr(account.Number), .product = item.Record.SymbolLongName, .base_currency = account.Currency,
             .order_number = NextOrder(), .client_order_id = order.ClientOrderID, .buy_sell = If(order.BuyIndicator = BridgeTraderBuyIndicator.Sell, "S", "B"),
             .open_close = "O", .status = "P", .qty = order.Quantity, .contract_size = If(order.ContractSizeOverride, item.ContractSize),
             .requested_price = order.RequestedPrice, .order_date = Date.UtcNow, .orderTypeStr = modBridgeTraderHelper.gpt(order.OrderType, order.TimeInForce).ToString()}
@@ -399,7 +399,7 @@ Public Class Trading
         Dim changed As New Dictionary(Of Integer, List(Of Long))
         SyncLock SyncRoot
             For Each account As Account In Accounts.Values
-                For Each row As CBTPosition In account.Open.Where(Function(p) p.isPending AndAlso p.product = record.Symbol AndAlso (p.orderTypeStr.StartsWith("Limit") OrElse p.orderTypeStr.StartsWith("Stop")))
+                For Each row As CBTPosition In account.Open.Where(Function(p) p.isPending AndAlso p.product = record.SymbolLongName AndAlso (p.orderTypeStr.StartsWith("Limit") OrElse p.orderTypeStr.StartsWith("Stop")))
                     Dim item As Market.Instrument = Prices.Find(row.product)
                     Dim price As Double = MarketPrice(item, row.isBuy)
                     If Reached(row, price) Then

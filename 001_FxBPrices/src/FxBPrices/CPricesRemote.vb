@@ -108,7 +108,7 @@ Namespace FxBPrices
             Return Server().GetCompanySettings(accountNumber, symbol)
         End Function
 
-        ''' <summary>The company prices of an account for a symbol (one instance each).</summary>
+        ''' <summary>The company prices of an account for a symbol, given by either name (one instance each).</summary>
         Public Function AccountCompanyPrices(ByVal AccountNumber As String, ByVal Symbol As String) As ICompanyPrices
             Dim account As CCompanyPrices = Nothing
             SyncLock _accounts
@@ -117,7 +117,7 @@ Namespace FxBPrices
                     _accounts(AccountNumber) = account
                 End If
             End SyncLock
-            Return account.SymbolPrices(Symbol)
+            Return account.SymbolPrices(If(GetAllSymbols()(Symbol)?.Symbol, Symbol))
         End Function
 
         ''' <summary>

@@ -85,7 +85,7 @@ Namespace FxBPrices
     End Class
 
     ''' <summary>
-    ''' The symbols of the pricing server, by position (1-based) and by name.
+    ''' The symbols of the pricing server, by position (1-based) and by name (short or long).
     ''' </summary>
     Public Class CSymbolCollection
         Implements ISymbolCollection
@@ -97,6 +97,7 @@ Namespace FxBPrices
             For Each s As ISymbol In symbols
                 _list.Add(s)
                 _byName(s.Symbol) = s
+                If Not String.IsNullOrEmpty(s.SymbolLongName) Then _byName(s.SymbolLongName) = s
             Next
         End Sub
 

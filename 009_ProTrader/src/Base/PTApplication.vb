@@ -394,7 +394,7 @@ Namespace Base
                 RaiseEvent Execute(programOrders, EventArgs.Empty)
             End Sub
 
-            ''' <summary>A tool's order as the program's market order: an option for a call or put, else spot.</summary>
+            ''' <summary>A tool's order as the program's market order (of the symbol's short name, as the ticket's): an option for a call or put, else spot.</summary>
             Private Function ProgramOrder(ByVal item As Order) As IOrderOpen
                 Dim order As IOrderOpen
                 If item.Type = EvtaTro.Tools.Common.UI.Data.Types.Call OrElse item.Type = EvtaTro.Tools.Common.UI.Data.Types.Put Then
@@ -408,7 +408,7 @@ Namespace Base
                 End If
                 order.BuyIndicator = If(item.BuySell = EvtaTro.Tools.Common.UI.Data.BuySell.Buy, BridgeTraderBuyIndicator.Buy, BridgeTraderBuyIndicator.Sell)
                 order.OrderType = BridgeTraderOrderType.MARKET
-                order.Symbol = item.Symbol
+                order.Symbol = If(Models.Application.ApplicationModel.SymbolShortName(item.Symbol), item.Symbol)
                 order.Quantity = item.Quantity
                 order.PersonNumber = If(String.IsNullOrEmpty(item.PersonNumber), mApplication.bridgeTrader.UserID, item.PersonNumber)
                 Return order
