@@ -4,7 +4,8 @@ Namespace FxBPrices
 
     ''' <summary>
     ''' The prices of one symbol at one time, as the pricing server sends them (a PriceRecord) or
-    ''' as a caller fills them in. A Mid that is not set is the middle of the bid and the ask.
+    ''' as a caller fills them in. A Mid that is not set is the middle of the bid and the ask, or
+    ''' the bid where no ask is set (an exchange rate, which CExchangeRate gives as its bid).
     ''' </summary>
     Public Class CPrices
         Implements IPrices, IDisposable
@@ -48,7 +49,7 @@ Namespace FxBPrices
                 Dim value As Double
                 SyncLock _values
                     If _values.TryGetValue(priceType, value) Then Return value
-                    If priceType = PriceValueTypes.Mid Then Return (PriceData(PriceValueTypes.Bid) + PriceData(PriceValueTypes.Ask)) / 2
+                    If priceType = PriceValueTypes.Mid Then Return If(_values.ContainsKey(PriceValueTypes.Ask), (PriceData(PriceValueTypes.Bid) + PriceData(PriceValueTypes.Ask)) / 2, PriceData(PriceValueTypes.Bid))
                 End SyncLock
                 Return 0
             End Get
