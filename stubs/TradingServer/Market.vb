@@ -15,6 +15,8 @@ Public Class Market
 
     Public Class Instrument
         Public Record As SymbolRecord
+        ''' <summary>The symbol's element of the data file.</summary>
+        Public Data As XElement
         Public Spread As Double
         Public Volatility As Double
         Public ContractSize As Double
@@ -47,7 +49,7 @@ Public Class Market
         Dim calendar As New CFXCalendar()
         For Each symbol As XElement In data.<symbol>
             Dim ccy1 As String = symbol.@ccy1, ccy2 As String = symbol.@ccy2
-            Dim item As New Instrument With {
+            Dim item As New Instrument With {.Data = symbol,
                 .Record = New SymbolRecord With {.ID = CInt(symbol.@id), .Symbol = ccy1 & CExchangeRate.CExchangeRate_Base & ccy2,
                     .SymbolLongName = ccy1 & "/" & ccy2, .SymbolDescription = ccy1 & "/" & ccy2, .BaseCurrency = ccy2, .CCY1 = ccy1, .CCY2 = ccy2,
                     .IsG10 = True, .DecimalPlaces = CInt(symbol.@decimals), .AssetType = AssetTypes.fxbapDefault},

@@ -3,8 +3,8 @@ Imports FxBPricesInterfaces
 ''' <summary>
 ''' Stand-in trading server (stubs/TradingServer), not the product's server: the pricing object
 ''' that 001's CPricesRemote calls (IFxBPricesServer). It hands out the market's symbols, current
-''' and historic prices and each symbol's pricing settings, and pushes every new price to the
-''' clients attached with a live session.
+''' and historic prices, each symbol's pricing settings and an account's values for it, and pushes
+''' every new price to the clients attached with a live session.
 ''' </summary>
 Public Class PricesServer
     Inherits MarshalByRefObject
@@ -45,6 +45,29 @@ Public Class PricesServer
     Public Function GetCompanySettings(AccountNumber As String, Symbol As String) As String Implements IFxBPricesServer.GetCompanySettings
         Dim item As Market.Instrument = _trading.Prices.Find(Symbol)
         Return If(item Is Nothing, "", item.SettingsXml)
+    End Function
+
+    ''' <summary>
+    ''' The symbol's contract size (also the spot amount its interest is reckoned on), smallest
+    ''' stop or limit distance, midchange trigger and interest percents; and the margin percent of
+    ''' the account, spot and option alike, when the number is an account's.
+    ''' </summary>
+    Public Function GetAccountValues(AccountNumber As String, Symbol As String) As Dictionary(Of SAMDataValues, Double) Implements IFxBPricesServer.GetAccountValues
+        Dim values As New Dictionary(Of SAMDataValues, Double)
+        Dim item As Market.Instrument = _trading.Prices.Find(Symbol)
+        If item Is Nothing Then Return values
+        values(SAMDataValues.lotSizeShares) = item.ContractSize
+        values(SAMDataValues.SAM_Spot) = item.ContractSize
+        values(SAMDataValues.MinTradingIncrement) = Market.Num(item.Data, "mintradingincrement")
+        values(SAMDataValues.SelectMidchangeTrigger) = Market.Num(item.Data, "midchangetrigger")
+        values(SAMDataValues.SAM_LongInterest) = Market.Num(item.Data, "longinterest")
+        values(SAMDataValues.SAM_ShortInterest) = Market.Num(item.Data, "shortinterest")
+        Dim number As Integer, account As Trading.Account = Nothing
+        If Integer.TryParse(AccountNumber, number) AndAlso _trading.Accounts.TryGetValue(number, account) Then
+            values(SAMDataValues.DefaultMarginPercentSpot) = Market.Num(account.Data, "marginpercent")
+            values(SAMDataValues.DefaultMarginPercentOption) = Market.Num(account.Data, "marginpercent")
+        End If
+        Return values
     End Function
 
     ''' <summary>A client that no longer answers is dropped.</summary>

@@ -27,16 +27,13 @@ Public Class FXToolsHostTests
         Private ReadOnly _application As New PTApplication
 
         ''' <summary>
-        ''' With a 2% spot margin and lots of 100000 in account 1001's pricing settings of EUR/USD:
+        ''' With account 1001's 2% margin and EUR/USD's lots of 100000 as the stand-in's data gives them:
         ''' the account's initial margin and cash excess now, after selling (bid) and after buying
         ''' (ask) a spot lot as the margin calculator asks for them, and the pair's mid.
         ''' </summary>
         Public Function SpotLotMargin() As Double()
             _application.Login("trader", "trader1")
             Try
-                Dim settings As ICompanySettings = CType(_application.bridgeTrader, CBridgeTrader).AccountCompanyPrices("1001", Eur).Settings
-                settings.setSAMData(SAMDataValues.DefaultMarginPercentSpot, 2)
-                settings.setSAMData(SAMDataValues.lotSizeShares, 100000)
                 Dim service = _application.GetFxBTraderService()
                 Dim now As IBTAccountBalanceInfo = CType(_application.bridgeTrader.Accounts.GetAccount("1001").Balances()(0), IBTAccountBalanceInfo)
                 Dim bid As IBTAccountBalanceInfo = Nothing, ask As IBTAccountBalanceInfo = Nothing

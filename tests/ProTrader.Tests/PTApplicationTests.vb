@@ -88,6 +88,17 @@ Public Class PTApplicationTests
             Dim quote As IOptionQuote = _application.bridgeTrader.AccountOptionQuote(_application.bridgeTrader.UserID, symbol, first.expiryDate, spot, False, OptionStrategies.Vanilla, 0)
             Return {String.Join(",", expiries.Select(Function(e) e.valueObject.tenor)), quote.ExpirationDate = first.expiryDate, quote.Status(), quote.PriceData(PriceValueTypes.Ask)}
         End Function
+
+        ''' <summary>
+        ''' Of each account's settings of the first symbol as the program reads them: the contract
+        ''' size, the spot and option margin percents and the smallest stop or limit distance.
+        ''' </summary>
+        Public Function AccountValues() As Double()()
+            Dim symbol As String = _application.companySymbols(0).value
+            Return {"1001", "1002"}.Select(Function(account) New Double() {_application.GetContractSize(account, symbol)}.Concat(
+                {SAMDataValues.DefaultMarginPercentSpot, SAMDataValues.DefaultMarginPercentOption, SAMDataValues.MinTradingIncrement}.Select(
+                    Function(value) CType(_application.bridgeTrader, CBridgeTrader).AccountCompanyPrices(account, symbol).Settings.GetSAMData(value))).ToArray()).ToArray()
+        End Function
     End Class
 
     Private Function LoggedIn() As Program
@@ -130,6 +141,14 @@ Public Class PTApplicationTests
         Assert.True(CBool(result(1)))
         Assert.Equal(PriceDataStatus.Valid, result(2))
         Assert.InRange(CDbl(result(3)), 0.001, 0.05)
+        program.Logoff()
+    End Sub
+
+    ''' <summary>The stand-in's data: EUR/USD's lots of 100000 and stops 0.0005 away, the margin percents of accounts 1001 (2) and 1002 (3).</summary>
+    <Fact>
+    Public Sub TheServersAccountValuesReachTheSettingsTheProgramReads()
+        Dim program As Program = LoggedIn()
+        Assert.Equal({New Double() {100000, 2, 2, 0.0005}, New Double() {100000, 3, 3, 0.0005}}, program.AccountValues())
         program.Logoff()
     End Sub
 

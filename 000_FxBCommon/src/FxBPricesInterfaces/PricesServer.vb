@@ -21,6 +21,11 @@ Namespace FxBPricesInterfaces
         ''' ICompanySettingsCollection.ExportXML; empty when there are none.
         ''' </summary>
         Function GetCompanySettings(AccountNumber As String, Symbol As String) As String
+        ''' <summary>
+        ''' The account's values for a symbol that the settings XML does not carry (contract size,
+        ''' margin percents, trading increments, interest), which the client sets on its settings.
+        ''' </summary>
+        Function GetAccountValues(AccountNumber As String, Symbol As String) As Dictionary(Of SAMDataValues, Double)
     End Interface
 
     <Serializable>

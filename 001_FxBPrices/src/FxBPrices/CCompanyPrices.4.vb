@@ -52,7 +52,7 @@ Namespace FxBPrices
 
         ''' <summary>
         ''' The company prices of this account for a symbol, made on first use with the settings
-        ''' the pricing server holds for them.
+        ''' the pricing server holds for them and the account's values it hands on with them.
         ''' </summary>
         Friend Function SymbolPrices(ByVal symbolName As String) As CCompanyPrices
             SyncLock CType(_companies, ICollection).SyncRoot
@@ -60,7 +60,14 @@ Namespace FxBPrices
                 If Not _companies.TryGetValue(symbolName, result) Then
                     Dim child As New CCompanyPrices(_remote, _settings.OnlyExportSettingsGIDs) With {._accountNumber = _accountNumber, ._symbolName = symbolName}
                     Dim remote As CPricesRemote = TryCast(_remote, CPricesRemote)
-                    If remote IsNot Nothing Then child.SettingsModels.ImportXML(remote.CompanySettings(_accountNumber, symbolName))
+                    If remote IsNot Nothing Then
+                        child.SettingsModels.ImportXML(remote.CompanySettings(_accountNumber, symbolName))
+                        For Each value As KeyValuePair(Of SAMDataValues, Double) In remote.AccountValues(_accountNumber, symbolName)
+                            For Each model As ICompanySettings In child.SettingsModels
+                                model.setSAMData(value.Key, value.Value)
+                            Next
+                        Next
+                    End If
                     result = child
                     _companies(symbolName) = child
                 End If

@@ -108,6 +108,10 @@ Namespace FxBPrices
             Return Server().GetCompanySettings(accountNumber, symbol)
         End Function
 
+        Friend Function AccountValues(ByVal accountNumber As String, ByVal symbol As String) As Dictionary(Of SAMDataValues, Double)
+            Return Server().GetAccountValues(accountNumber, symbol)
+        End Function
+
         ''' <summary>The company prices of an account for a symbol, given by either name (one instance each).</summary>
         Public Function AccountCompanyPrices(ByVal AccountNumber As String, ByVal Symbol As String) As ICompanyPrices
             Dim account As CCompanyPrices = Nothing
