@@ -66,6 +66,21 @@ Public Class AccountScreensTests
         End Function
 
         ''' <summary>
+        ''' Open positions opened from the menu: the order's filled price, offset and unrealised P/L
+        ''' once shown, then the same once the quotes moved its offset.
+        ''' </summary>
+        Public Function PnLAsThePriceMoves(ByVal orderNumber As Integer) As Double()()
+            ClickMenu("title.open.positions")
+            Dim view As PTGridDEView = Find(Of PTFormOpenPositions)().PTOpenPositionsGridView
+            Dim shown As Func(Of Double()) = Function() Rows(view).Where(Function(r) CInt(DirectCast(r("col.order.number"), PTGridCell).Value) = orderNumber).Select(
+                Function(r) {"col.filled", "col.offset", "col.unrealised.pl"}.Select(Function(c) Convert.ToDouble(If(TypeOf DirectCast(r(c), PTGridCell).Value Is DBNull, Double.NaN, DirectCast(r(c), PTGridCell).Value))).ToArray()).FirstOrDefault()
+            WaitFor(Function() shown() IsNot Nothing AndAlso Not Double.IsNaN(shown()(2)))
+            Dim before As Double() = shown()
+            WaitFor(Function() shown()(1) <> before(1))
+            Return {before, shown()}
+        End Function
+
+        ''' <summary>
         ''' Open positions opened from the menu; the order's row double-clicked as the grid hands it
         ''' on, which opens the ticket on its position; the ticket's side sent (a buy is closed by a
         ''' sell). Gives the ticket's status and whether the window still lists the order.
@@ -133,6 +148,23 @@ Public Class AccountScreensTests
         Try
             Assert.Contains("Processed", program.BuyFromTicket("EUR/USD", "1001", 2))
             Assert.Contains(program.OpenPositionsRows(), Function(r) r.EndsWith(" 1001 EUR/USD lbl.order.buy 2 lbl.order.status.open"))
+        Finally
+            program.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>3 lots of USD/JPY bought: the P/L moves with the offset, in the account's dollars, (offset - filled) * 300000 / offset.</summary>
+    <Fact>
+    Public Sub OpenPositionsPnLFollowsThePriceInTheAccountsCurrency()
+        Dim program As Program = _standIn.InClientDomain(Of Program)()
+        program.Start()
+        Try
+            Dim bought As String = program.BuyFromTicket("USD/JPY", "1002", 3)
+            Dim shown As Double()() = program.PnLAsThePriceMoves(CInt(bought.Split("("c, ")"c)(1)))
+            Assert.NotEqual(shown(0)(2), shown(1)(2))
+            For Each row As Double() In shown
+                Assert.InRange(row(2), (row(1) - row(0)) * 300000 / row(1) - 1, (row(1) - row(0)) * 300000 / row(1) + 1)
+            Next
         Finally
             program.Stop()
         End Try
