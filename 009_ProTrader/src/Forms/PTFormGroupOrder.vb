@@ -25,12 +25,22 @@ Namespace Forms
             mGridView.CreateDataColumn("col.account", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Near)
             mGridView.CreateDataColumn("col.quantity", GetType(Integer), Nothing, DevExpress.Utils.HorzAlignment.Far)
             mGridView.CreateDataColumn("col.status", GetType(String), Nothing, DevExpress.Utils.HorzAlignment.Near)
-            mGridView.CreateLayout(DockStyle.Fill)
+            mGridView.CreateLayout(DockStyle.Right)
             Width += PtGridDE.Width
             Controls.Add(PtGridDE)
+            PtGridDE.BringToFront()
         End Sub
 
-        ''' <summary>The ticket for the position, then one row for each account of the group holding it.</summary>
+        ''' <summary>The accounts' grid takes the workspace's grid style, as the other screens' grids do.</summary>
+        Public Overrides Sub UpdateStyle()
+            MyBase.UpdateStyle()
+            mGridView.Style = Main.Main.workspace.styles.grid
+        End Sub
+
+        ''' <summary>
+        ''' The ticket for the position, then one row for each account of the group holding it; the
+        ''' ticket's quantity is each account's, as a group's orders carry the same quantity each.
+        ''' </summary>
         Private Sub InitializeTicket(ByVal operationType As Models.PTOrderOperationType, Optional ByVal product As String = "", Optional ByVal customOrderSize As Integer = 0, Optional ByRef position As IBTOpenPosition = Nothing, Optional ByVal optionType As fxbOptionType = fxbOptionType.fxbOptionCall, Optional ByVal strike As Double = 0, Optional ByVal tenor As String = "") Implements IOrderForm.InitializeForm
             InitializeForm(PTFormOrderTicketView.TicketOperation(operationType), product, customOrderSize, position, optionType, strike, tenor)
             mGridView.DataClear(False)
@@ -40,7 +50,6 @@ Namespace Forms
                 If member IsNot Nothing Then mGridView.AddData(New PTGridRow From {{"col.account", member.AccountNumber}, {"col.quantity", CInt(member.Quantity)}}, False)
             Next
             mGridView.BestFitColumns()
-            NumericUpDownSize.Value = Math.Min(NumericUpDownSize.Maximum, mGridView.DataQueryRows("").Sum(Function(r) CInt(r("col.quantity").Value)))
         End Sub
 
         ''' <summary>One input for each account listed.</summary>
