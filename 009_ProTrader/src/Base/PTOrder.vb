@@ -161,35 +161,52 @@ Namespace Base
             BTLPlaceOrder(orders, extraData, asynchronous)
         End Sub
 
-        ''' <summary>Closes the open position of order closeOrderNumber, or quantity of it, as the group groupNumber when above 0.</summary>
+        ''' <summary>
+        ''' Closes the open position of order closeOrderNumber, or quantity of it; as the group
+        ''' groupNumber when above 0, each account of orderInputs closing quantity of its part of
+        ''' the position's group order (see GroupParts).
+        ''' </summary>
         Public Sub CloseOrder(ByVal closeOrderNumber As Long, ByVal product As String, ByVal orderType As BridgeTraderOrderType, ByVal timeInForce As BridgeTraderTimeInForce,
                               ByVal requestedPrice As Double, ByVal quantity As Integer, ByVal commission As Double, ByVal groupNumber As Integer,
                               ByVal orderInputs As List(Of orderInputs), ByVal extraData As extraDataParams, ByVal asynchronous As Boolean)
             Dim orders As IOrdersClose = If(groupNumber > 0, GroupClose(groupNumber), CType(New COrdersClose, IOrdersClose))
-            Dim order As IOrderClose = New COrderClose
             orders.OrderType = orderType
             orders.TimeInForce = TimeInForceOf(orderType, timeInForce)
-            order.OpenTransactionNumber = CStr(closeOrderNumber)
-            order.OrderType = orderType
-            order.TimeInForce = orders.TimeInForce
-            order.RequestedPrice = requestedPrice
-            order.Quantity = quantity
-            If commission >= 0 Then
-                orders.CommissionOverride = commission
-                order.CommissionOverride = commission
-            End If
-            orders.Add(order)
+            If commission >= 0 Then orders.CommissionOverride = commission
+            For Each part As Long In GroupParts(closeOrderNumber, groupNumber, orderInputs)
+                Dim order As IOrderClose = New COrderClose
+                order.OpenTransactionNumber = CStr(part)
+                order.OrderType = orderType
+                order.TimeInForce = orders.TimeInForce
+                order.RequestedPrice = requestedPrice
+                order.Quantity = quantity
+                If commission >= 0 Then order.CommissionOverride = commission
+                orders.Add(order)
+            Next
             BTLPlaceOrder(orders, extraData, asynchronous)
         End Sub
 
-        ''' <summary>Cancels the waiting order of the position and waits for the server's answer.</summary>
+        ''' <summary>Cancels the waiting order of the position (of each account's part of it for a group, see GroupParts) and waits for the server's answer.</summary>
         Public Sub CancelOrder(ByVal position As IBTOpenPosition, ByVal groupNumber As Integer, ByVal orderInputs As List(Of orderInputs), ByVal extraData As extraDataParams)
             Dim orders As IOrders = If(groupNumber > 0, GroupClose(groupNumber), CType(New COrders, IOrders))
-            Dim order As IOrderCancel = New COrderCancel
-            order.OpenTransactionNumber = CStr(position.OrderNumber)
-            orders.Add(order)
+            For Each part As Long In GroupParts(position.OrderNumber, groupNumber, orderInputs)
+                Dim order As IOrderCancel = New COrderCancel
+                order.OpenTransactionNumber = CStr(part)
+                orders.Add(order)
+            Next
             BTLPlaceOrder(orders, extraData, False)
         End Sub
+
+        ''' <summary>
+        ''' The order numbers to act on: the order itself; or, for a group (groupNumber above 0)
+        ''' order of a group order, each account of orderInputs' part of that group order.
+        ''' </summary>
+        Private Function GroupParts(ByVal orderNumber As Long, ByVal groupNumber As Integer, ByVal orderInputs As List(Of orderInputs)) As IEnumerable(Of Long)
+            Dim position As IBTOpenPosition = If(groupNumber > 0 AndAlso orderInputs IsNot Nothing, CType(mApplication.bridgeTrader.Accounts, CBTAccounts).GetOpenPosition(CStr(orderNumber)), Nothing)
+            If position Is Nothing OrElse position.GroupOrderNumber = 0 Then Return {orderNumber}
+            Return orderInputs.Select(Function(i) mApplication.bridgeTrader.Accounts.GetAccount(CStr(i.person_number)).OpenPositionByGroupOrderNumber(position.GroupOrderNumber, CStr(i.person_number))).
+                Where(Function(p) p IsNot Nothing).Select(Function(p) p.OrderNumber).ToArray()
+        End Function
 
         ''' <summary>The ticket sends its market orders as day orders; 002's orders take a market order without a time in force.</summary>
         Private Shared Function TimeInForceOf(ByVal orderType As BridgeTraderOrderType, ByVal timeInForce As BridgeTraderTimeInForce) As BridgeTraderTimeInForce
