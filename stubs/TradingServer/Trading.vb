@@ -12,7 +12,9 @@ Imports BridgeTraderInterfaces
 ''' a market order, or a limit order the market has reached, fills at the market; other
 ''' limit and stop orders wait, and fill when the market reaches them (OCO orders only wait); an
 ''' option fills at its requested premium; a close fills against an open position, a cancel ends a
-''' waiting order. The replies and messages are written in the
+''' waiting order. A group's open orders (IOrdersGroupOpen of a group of the data file) go on its
+''' member accounts under one new group order number, which their rows carry; a group's first
+''' orders in the data file are placed so when the server starts. The replies and messages are written in the
 ''' shapes the client reads: 002's own row class (CBTPosition) for positions, root/orderresult for
 ''' order results, the placeholder names of [Module] (000) where the client reads hidden names.
 ''' </summary>
@@ -60,6 +62,20 @@ Public Class Trading
         Next
         Prices = New Market(data)
         AddHandler Prices.PriceChanged, AddressOf FillWaitingOrders
+        For Each group As XElement In data.<group>
+            For Each order As XElement In group.<order>
+                Dim orders As IOrdersGroupOpen = New COrdersGroupOpen
+                orders.GroupNumber = group.@number
+                For Each member As String In group.@accounts.Split(" "c)
+                    Dim open As IOrderOpen = New COrderOpenSpot
+                    open.Symbol = order.@symbol : open.PersonNumber = member : open.Quantity = CInt(order.@quantity)
+                    open.OrderType = BridgeTraderOrderType.LIMIT : open.TimeInForce = BridgeTraderTimeInForce.GTC : open.RequestedPrice = Market.Num(order, "limit")
+                    open.BuyIndicator = If(order.@side = "S", BridgeTraderBuyIndicator.Sell, BridgeTraderBuyIndicator.Buy)
+                    orders.Add(open)
+                Next
+                Execute(orders, New Dictionary(Of Integer, List(Of Long)))
+            Next
+        Next
     End Sub
 
     ''' <summary>Where the remoting object is published: the site's name, the login timeout, BTRemoting.</summary>
@@ -225,12 +241,12 @@ Public Class Trading
 
 #Region "Pushed data"
 
-    ''' <summary>The account list: one element per account, its fields as child elements (hidden names).</summary>
+    ''' <summary>The account list: one element per account, its fields (its group's number among them) as child elements (hidden names).</summary>
     Public Function AccountInfoXml() As String
         Dim list As New XElement("accounts")
         For Each account As Account In Accounts.Values
             list.Add(New XElement(t(Of String)(3464172500UI),
-                New XElement(w(Of String)(876101168UI), account.Number), New XElement(w(Of String)(277301700UI), 0),
+                New XElement(w(Of String)(876101168UI), account.Number), New XElement(w(Of String)(277301700UI), If(_data.<group>.FirstOrDefault(Function(g) g.@accounts.Split(" "c).Contains(CStr(account.Number)))?.@number, "0")),
                 New XElement(t(Of String)(1933944500UI), 1), New XElement(v(Of String)(1018246060UI), 1),
                 New XElement(v(Of String)(1016551929UI), _user.<site>.<office>.Value), New XElement(w(Of String)(1309757820UI), account.Data.@demo = "1")))
         Next
@@ -299,11 +315,16 @@ Public Class Trading
     Public Function Execute(orders As IOrders, changed As Dictionary(Of Integer, List(Of Long))) As XElement
         Dim reply As New XElement("root")
         SyncLock SyncRoot
+            Dim group As IOrdersGroupOpen = TryCast(orders, IOrdersGroupOpen)
+            Dim members As String() = If(group Is Nothing, Nothing, _data.<group>.Where(Function(g) g.@number = group.GroupNumber).Select(Function(g) g.@accounts.Split(" "c)).FirstOrDefault())
+            Dim groupOrder As Long = If(group Is Nothing, 0, NextOrder())
             For Each order As IOrder In orders
                 Dim result As XElement
                 Try
-                    If TypeOf order Is IOrderOpen Then
-                        result = Open(DirectCast(order, IOrderOpen), changed)
+                    If group IsNot Nothing AndAlso Not If(members, {}).Contains(DirectCast(order, IOrderOpen).PersonNumber) Then
+                        result = Refused(order, "No account " & DirectCast(order, IOrderOpen).PersonNumber & " in group " & group.GroupNumber)
+                    ElseIf TypeOf order Is IOrderOpen Then
+                        result = Open(DirectCast(order, IOrderOpen), changed, groupOrder)
                     ElseIf TypeOf order Is IOrderClose Then
                         result = Close(DirectCast(order, IOrderClose), changed)
                     ElseIf TypeOf order Is IOrderCancel Then
@@ -320,7 +341,7 @@ Public Class Trading
         Return reply
     End Function
 
-    Private Function Open(order As IOrderOpen, changed As Dictionary(Of Integer, List(Of Long))) As XElement
+    Private Function Open(order As IOrderOpen, changed As Dictionary(Of Integer, List(Of Long)), groupOrder As Long) As XElement
         Dim account As Account = FindAccount(order.PersonNumber)
         If account Is Nothing Then Return Refused(order, "No account " & order.PersonNumber)
         Dim item As Market.Instrument = Prices.Find(order.Symbol)
@@ -330,7 +351,7 @@ Public Class Trading
         Dim row As New CBTPosition With {.account_number = CStr(account.Number), .product = item.Record.SymbolLongName, .base_currency = account.Currency,
             .order_number = NextOrder(), .client_order_id = order.ClientOrderID, .buy_sell = If(order.BuyIndicator = BridgeTraderBuyIndicator.Sell, "S", "B"),
             .open_close = "O", .status = "P", .qty = order.Quantity, .contract_size = If(order.ContractSizeOverride, item.ContractSize),
-            .requested_price = order.RequestedPrice, .order_date = Date.UtcNow, .orderTypeStr = modBridgeTraderHelper.gpt(order.OrderType, order.TimeInForce).ToString()}
+            .requested_price = order.RequestedPrice, .group_order_number = groupOrder, .order_date = Date.UtcNow, .orderTypeStr = modBridgeTraderHelper.gpt(order.OrderType, order.TimeInForce).ToString()}
         Dim price As Double = MarketPrice(item, row.isBuy)
         If TypeOf order Is IOrderOpenOption Then
             Dim opt As IOrderOpenOption = DirectCast(order, IOrderOpenOption)

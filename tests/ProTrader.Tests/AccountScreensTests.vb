@@ -101,6 +101,31 @@ Public Class AccountScreensTests
             Return {ticket.LabelStatus.Text, CStr(Listed(view, orderNumber))}
         End Function
 
+        ''' <summary>
+        ''' A lot of EUR/USD bought for the user's group (accounts 1001 and 1002) as the group ticket
+        ''' sends it; Open positions opened from the menu, a filled row of the group double-clicked,
+        ''' which opens the group ticket on it; its sell sent. The accounts it lists with their
+        ''' status, and how many filled rows of a group Open positions then lists.
+        ''' </summary>
+        Public Function CloseGroupFromOpenPositions() As String()
+            Dim trading As PTApplication = ProTrader.Main.Main.ptApplication
+            Call New PTOrder(trading).OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.MARKET, BridgeTraderTimeInForce.None, Models.Application.ApplicationModel.SymbolShortName("EUR/USD"), 0, 1, 0, 0,
+                BridgeTraderOptionType.NotOption, Date.MinValue, -1, trading.GroupNumber(), {1001L, 1002L}.Select(Function(a) New PTOrder.orderInputs With {.person_number = a}).ToList(),
+                BridgeTraderTimeInForce.None, 0, BridgeTraderTimeInForce.None, 0, Nothing, FxBPricesInterfaces.HedgeType.None, False)
+            ClickMenu("title.open.positions")
+            Dim view As PTGridDEView = Find(Of PTFormOpenPositions)().PTOpenPositionsGridView
+            Dim group As Func(Of DataRow()) = Function() Enumerable.Range(0, view.RowCount).Select(Function(i) view.GetDataRow(view.GetRowHandle(i))).Where(
+                Function(r) CType(r("pos"), IBTOpenPosition).GroupOrderNumber <> 0 AndAlso CType(r("pos"), IBTOpenPosition).isFilled).ToArray()
+            WaitFor(Function() group().Length = 2)
+            view.OnDoubleClickRowCell(New PTGridDEBandedGridViewBase.rowCellClickArgs With {.Row = group()(0)})
+            Application.DoEvents()
+            Dim ticket As PTFormGroupOrder = Find(Of PTFormGroupOrder)()
+            WaitFor(Function() ticket.ButtonSell.Enabled)
+            ticket.ButtonSell.PerformClick()
+            WaitFor(Function() group().Length = 0)
+            Return Rows(CType(ticket.PtGridDE.MainView, PTGridDEView)).Select(Function(r) Cells(r, "col.account", "col.status")).Concat({CStr(group().Length)}).ToArray()
+        End Function
+
         Private Shared Function Listed(ByVal view As PTGridDEView, ByVal orderNumber As Integer) As Boolean
             Return Rows(view).Any(Function(r) CInt(DirectCast(r("col.order.number"), PTGridCell).Value) = orderNumber)
         End Function
@@ -181,6 +206,17 @@ Public Class AccountScreensTests
             Assert.Contains("Processed", statusAndListed(0))
             Assert.Equal("False", statusAndListed(1))
             Assert.Contains(orderNumber & " 1002 lbl.order.buy 1 lbl.order.status.closed", program.ClosedRows())
+        Finally
+            program.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AGroupPositionIsClosedFromOpenPositionsOnEachAccountOfTheGroup()
+        Dim program As Program = _standIn.InClientDomain(Of Program)()
+        program.Start()
+        Try
+            Assert.Equal({"1001 Processed", "1002 Processed", "0"}, program.CloseGroupFromOpenPositions())
         Finally
             program.Stop()
         End Try

@@ -38,11 +38,13 @@ Public Class ReportsScreenTests
         End Function
     End Class
 
+    ''' <summary>Account 1001 holds one row: its group's waiting order, placed as the server starts (the data file's).</summary>
     <Fact>
     Public Sub TheContractSpecificationsReportIsShownAsText()
         Dim result As String() = _standIn.InClientDomain(Of Program)().ContractSpecifications()
         Assert.Equal("Contract specifications", result(0))
-        Assert.Equal({"Contract specifications", "Account 1001, balance 100,000.00" & ChrW(160) & "USD", "Order" & vbTab & "Symbol" & vbTab & "Side" & vbTab & "Quantity" & vbTab & "Price" & vbTab & "Status"},
+        Assert.Equal({"Contract specifications", "Account 1001, balance 100,000.00" & ChrW(160) & "USD", "Order" & vbTab & "Symbol" & vbTab & "Side" & vbTab & "Quantity" & vbTab & "Price" & vbTab & "Status",
+                      "2" & vbTab & "EUR/USD" & vbTab & "BO" & vbTab & "1" & vbTab & "0" & vbTab & "P"},
                      result(1).Split({vbCrLf}, StringSplitOptions.None))
     End Sub
 
