@@ -15,6 +15,8 @@ Public Class Market
 
     Public Class Instrument
         Public Record As SymbolRecord
+        ''' <summary>The symbol's element of the data file.</summary>
+        Public Data As XElement
         Public Spread As Double
         Public Volatility As Double
         Public ContractSize As Double
@@ -47,7 +49,7 @@ Public Class Market
         Dim calendar As New CFXCalendar()
         For Each symbol As XElement In data.<symbol>
             Dim ccy1 As String = symbol.@ccy1, ccy2 As String = symbol.@ccy2
-            Dim item As New Instrument With {
+            Dim item As New Instrument With {.Data = symbol,
                 .Record = New SymbolRecord With {.ID = CInt(symbol.@id), .Symbol = ccy1 & CExchangeRate.CExchangeRate_Base & ccy2,
                     .SymbolLongName = ccy1 & "/" & ccy2, .SymbolDescription = ccy1 & "/" & ccy2, .BaseCurrency = ccy2, .CCY1 = ccy1, .CCY2 = ccy2,
                     .IsG10 = True, .DecimalPlaces = CInt(symbol.@decimals), .AssetType = AssetTypes.fxbapDefault},
@@ -85,9 +87,10 @@ Public Class Market
         Return prices.SettingsModels.ExportXML()
     End Function
 
+    ''' <summary>The instrument of a symbol's short name (as orders name it) or long name (as positions do).</summary>
     Public Function Find(symbol As String) As Instrument
         Dim item As Instrument = Nothing
-        If symbol IsNot Nothing Then Instruments.TryGetValue(symbol, item)
+        If symbol IsNot Nothing AndAlso Not Instruments.TryGetValue(symbol, item) Then item = Instruments.Values.FirstOrDefault(Function(i) i.Record.SymbolLongName = symbol)
         Return item
     End Function
 

@@ -80,6 +80,21 @@ Public Class AccountScreensTests
         End Function
 
         ''' <summary>
+        ''' Open positions opened from the menu: the order's filled price, offset and unrealised P/L
+        ''' once shown, then the same once the quotes moved its offset.
+        ''' </summary>
+        Public Function PnLAsThePriceMoves(ByVal orderNumber As Integer) As Double()()
+            ClickMenu("title.open.positions")
+            Dim view As PTGridDEView = Find(Of PTFormOpenPositions)().PTOpenPositionsGridView
+            Dim shown As Func(Of Double()) = Function() Rows(view).Where(Function(r) CInt(DirectCast(r("col.order.number"), PTGridCell).Value) = orderNumber).Select(
+                Function(r) {"col.filled", "col.offset", "col.unrealised.pl"}.Select(Function(c) Convert.ToDouble(If(TypeOf DirectCast(r(c), PTGridCell).Value Is DBNull, Double.NaN, DirectCast(r(c), PTGridCell).Value))).ToArray()).FirstOrDefault()
+            WaitFor(Function() shown() IsNot Nothing AndAlso Not Double.IsNaN(shown()(2)))
+            Dim before As Double() = shown()
+            WaitFor(Function() shown()(1) <> before(1))
+            Return {before, shown()}
+        End Function
+
+        ''' <summary>
         ''' Open positions opened from the menu; the order's row double-clicked as the grid hands it
         ''' on, which opens the ticket on its position; the ticket's side sent (a buy is closed by a
         ''' sell). Gives the ticket's status and whether the window still lists the order.
@@ -98,6 +113,31 @@ Public Class AccountScreensTests
             WaitFor(Function() ticket.LabelStatus.Text.Contains("("))
             WaitFor(Function() Not Listed(view, orderNumber))
             Return {ticket.LabelStatus.Text, CStr(Listed(view, orderNumber))}
+        End Function
+
+        ''' <summary>
+        ''' A lot of EUR/USD bought for the user's group (accounts 1001 and 1002) as the group ticket
+        ''' sends it; Open positions opened from the menu, a filled row of the group double-clicked,
+        ''' which opens the group ticket on it; its sell sent. The accounts it lists with their
+        ''' status, and how many filled rows of a group Open positions then lists.
+        ''' </summary>
+        Public Function CloseGroupFromOpenPositions() As String()
+            Dim trading As PTApplication = ProTrader.Main.Main.ptApplication
+            Call New PTOrder(trading).OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.MARKET, BridgeTraderTimeInForce.None, Models.Application.ApplicationModel.SymbolShortName("EUR/USD"), 0, 1, 0, 0,
+                BridgeTraderOptionType.NotOption, Date.MinValue, -1, trading.GroupNumber(), {1001L, 1002L}.Select(Function(a) New PTOrder.orderInputs With {.person_number = a}).ToList(),
+                BridgeTraderTimeInForce.None, 0, BridgeTraderTimeInForce.None, 0, Nothing, FxBPricesInterfaces.HedgeType.None, False)
+            ClickMenu("title.open.positions")
+            Dim view As PTGridDEView = Find(Of PTFormOpenPositions)().PTOpenPositionsGridView
+            Dim group As Func(Of DataRow()) = Function() Enumerable.Range(0, view.RowCount).Select(Function(i) view.GetDataRow(view.GetRowHandle(i))).Where(
+                Function(r) CType(r("pos"), IBTOpenPosition).GroupOrderNumber <> 0 AndAlso CType(r("pos"), IBTOpenPosition).isFilled).ToArray()
+            WaitFor(Function() group().Length = 2)
+            view.OnDoubleClickRowCell(New PTGridDEBandedGridViewBase.rowCellClickArgs With {.Row = group()(0)})
+            Application.DoEvents()
+            Dim ticket As PTFormGroupOrder = Find(Of PTFormGroupOrder)()
+            WaitFor(Function() ticket.ButtonSell.Enabled)
+            ticket.ButtonSell.PerformClick()
+            WaitFor(Function() group().Length = 0)
+            Return Rows(CType(ticket.PtGridDE.MainView, PTGridDEView)).Select(Function(r) Cells(r, "col.account", "col.status")).Concat({CStr(group().Length)}).ToArray()
         End Function
 
         Private Shared Function Listed(ByVal view As PTGridDEView, ByVal orderNumber As Integer) As Boolean
@@ -152,6 +192,23 @@ Public Class AccountScreensTests
         End Try
     End Sub
 
+    ''' <summary>3 lots of USD/JPY bought: the P/L moves with the offset, in the account's dollars, (offset - filled) * 300000 / offset.</summary>
+    <Fact>
+    Public Sub OpenPositionsPnLFollowsThePriceInTheAccountsCurrency()
+        Dim program As Program = _standIn.InClientDomain(Of Program)()
+        program.Start()
+        Try
+            Dim bought As String = program.BuyFromTicket("USD/JPY", "1002", 3)
+            Dim shown As Double()() = program.PnLAsThePriceMoves(CInt(bought.Split("("c, ")"c)(1)))
+            Assert.NotEqual(shown(0)(2), shown(1)(2))
+            For Each row As Double() In shown
+                Assert.InRange(row(2), (row(1) - row(0)) * 300000 / row(1) - 1, (row(1) - row(0)) * 300000 / row(1) + 1)
+            Next
+        Finally
+            program.Stop()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ATicketsLimitAndStopOrdersWaitAndAnIfDoneOrderPlacesItsContingentOrders()
         Dim program As Program = _standIn.InClientDomain(Of Program)()
@@ -182,6 +239,17 @@ Public Class AccountScreensTests
             Assert.Contains("Processed", statusAndListed(0))
             Assert.Equal("False", statusAndListed(1))
             Assert.Contains(orderNumber & " 1002 lbl.order.buy 1 lbl.order.status.closed", program.ClosedRows())
+        Finally
+            program.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AGroupPositionIsClosedFromOpenPositionsOnEachAccountOfTheGroup()
+        Dim program As Program = _standIn.InClientDomain(Of Program)()
+        program.Start()
+        Try
+            Assert.Equal({"1001 Processed", "1002 Processed", "0"}, program.CloseGroupFromOpenPositions())
         Finally
             program.Stop()
         End Try

@@ -27,16 +27,13 @@ Public Class FXToolsHostTests
         Private ReadOnly _application As New PTApplication
 
         ''' <summary>
-        ''' With a 2% spot margin and lots of 100000 in account 1001's pricing settings of EUR/USD:
+        ''' With account 1001's 2% margin and EUR/USD's lots of 100000 as the stand-in's data gives them:
         ''' the account's initial margin and cash excess now, after selling (bid) and after buying
         ''' (ask) a spot lot as the margin calculator asks for them, and the pair's mid.
         ''' </summary>
         Public Function SpotLotMargin() As Double()
             _application.Login("trader", "trader1")
             Try
-                Dim settings As ICompanySettings = CType(_application.bridgeTrader, CBridgeTrader).AccountCompanyPrices("1001", Eur).Settings
-                settings.setSAMData(SAMDataValues.DefaultMarginPercentSpot, 2)
-                settings.setSAMData(SAMDataValues.lotSizeShares, 100000)
                 Dim service = _application.GetFxBTraderService()
                 Dim now As IBTAccountBalanceInfo = CType(_application.bridgeTrader.Accounts.GetAccount("1001").Balances()(0), IBTAccountBalanceInfo)
                 Dim bid As IBTAccountBalanceInfo = Nothing, ask As IBTAccountBalanceInfo = Nothing
@@ -67,7 +64,7 @@ Public Class FXToolsHostTests
         ''' Starts the program, opens the option calculator and then the margin calculator from the
         ''' Tools menu and executes the margin calculator's call of 3 lots for account 1002; once the
         ''' summary has its premium, executes it: the summaries opened, the order's quantity, its result
-        ''' and then account 1002's open positions' quantities.
+        ''' and then the quantities of account 1002's filled positions (its group's order waits).
         ''' </summary>
         Public Function ExecuteFromOneOfTwoTools() As String()
             Start()
@@ -86,7 +83,7 @@ Public Class FXToolsHostTests
                 Dim account As IBTAccount = ProTrader.Main.Main.ptApplication.bridgeTrader.Accounts.GetAccount("1002")
                 account.Reload()
                 Return {CStr(Application.OpenForms.OfType(Of ProTrader.Forms.PTFormOrderResult)().Count()), CStr(order.Quantity), result(),
-                        String.Join(",", account.OpenPositions().Cast(Of IBTPosition)().Select(Function(p) p.Quantity))}
+                        String.Join(",", account.OpenPositions().Cast(Of IBTPosition)().Where(Function(p) p.isFilled).Select(Function(p) p.Quantity))}
             Finally
                 [Stop]()
             End Try
