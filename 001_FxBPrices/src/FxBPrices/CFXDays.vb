@@ -209,7 +209,7 @@ Namespace FxBPrices
         Public Property Version() As Version
             Get
                 Dim versionDay As CFXDay = Nothing, result As New Version
-                Dim key As String = MakeKey(New DateTime(1900, 1, 1), "VERSION")
+                Dim key As String = MakeKey(New DateTime(1900, 1, 1), "yyyy.MM.dd")
                 SyncLock (Me.mLock)
                     If (Me.mDays.TryGetValue(key, versionDay)) Then
                         ' Version(String) throws if the stored text is not a valid version.
