@@ -70,7 +70,7 @@ Partial Public Class CBridgeTrader
             If Not userLicense Is Nothing AndAlso FetchUserInfo(userLicense, AppName, AppPrefix, UserID, SessionID) Then
                 Try
                     ReportEvent("About to create CReportCatCol", LogLevel.VeryImportantForUsers, False)
-                    ' Failures from here to DoReportCategoriesPostLogin are logged only and do not
+                    ' Failures from here to WaitForload are logged only and do not
                     ' fail Init.
                     Create_m_CategoriesIfRequired()
                 Catch ex As Exception

@@ -214,7 +214,7 @@ Partial Public Class CBridgeTrader
 
     ''' <summary>
     ''' Succeeds only when the server's major.minor.build is at least MinimumServerVersion. The
-    ''' revision is ignored and an equal build passes. Errors from connector.Version are not caught
+    ''' revision is ignored and an equal build passes. Errors from m_btConnector.Version are not caught
     ''' here.
     ''' </summary>
     Private Function VerifyServerVersion(ByVal s As String) As String

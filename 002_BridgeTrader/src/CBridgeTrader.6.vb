@@ -42,7 +42,7 @@ Partial Public Class CBridgeTrader
                 End Try
             End If
 
-            ' IsCompleted is set last, after the exception and status, so anything polling it sees
+            ' Completed is set last, after the exception and status, so anything polling it sees
             ' them filled in.
             so.Completed = True
         End Try

@@ -56,7 +56,7 @@ Partial Public Class CBridgeTrader
     End Function
 
     ''' <summary>
-    ''' The calendar is stored before RefreshDays runs, because that first call needs it.
+    ''' The calendar is stored before getPricesCalendar runs, because that first call needs it.
     ''' </summary>
     Public Sub New(ByRef fxCalendar As FxBPricesInterfaces.IFXCalendar)
 
