@@ -1,4 +1,3 @@
-Imports System.Collections.Generic
 Imports System.Net
 Imports System.Runtime.Remoting
 Imports System.Runtime.Remoting.Channels
