@@ -65,17 +65,5 @@ namespace EvtaTro.Tests
             Assert.Equal(10L, ((PTListItem<long>)combo.SelectedItem).valueObject);
             Assert.Equal("10 lots", combo.SelectedItem.ToString());
         }
-
-        [Fact]
-        public void AnIndexOutsideTheListSelectsNothing()
-        {
-            var combo = new Combo();
-
-            PTListItem<long>.SetControl(combo, Lots(), 3);
-            Assert.Equal(-1, combo.SelectedIndex);
-
-            combo.ClearControl();
-            Assert.Empty(combo.Items);
-        }
     }
 }

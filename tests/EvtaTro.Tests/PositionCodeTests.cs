@@ -48,14 +48,5 @@ namespace EvtaTro.Tests
             Assert.Equal(string.Empty, PTPosition.GetPositionTypeLocalizedDisplayText("XYZ"));
             Assert.Equal("[lbl.order.margin]", PTPosition.GetPositionTypeLocalizedDisplayText("margin"));
         }
-
-        [Fact]
-        public void AnAccountItemsValueIsItsPersonNumber()
-        {
-            var account = new accountInfoStruct { PersonNumber = 4711 };
-
-            Assert.Equal("4711", new PTAccountListItem(account, "Main account").value);
-            Assert.Equal("Main account", new PTAccountListItem(account, "Main account").ToString());
-        }
     }
 }

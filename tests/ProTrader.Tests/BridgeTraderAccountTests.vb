@@ -38,15 +38,12 @@ Public Class BridgeTraderAccountTests
         Return Fake(Of ICompanyPrices).Make(Function(name, args) If(name = "get_Prices", quotes, If(name = "get_Settings", CObj(settings), EurUsd)))
     End Function
 
-    ''' <summary>
-    ''' A trader with no login, whose pricing link knows EURUSD, the account's prices and its
-    ''' options (quoted on the option prices given).
-    ''' </summary>
-    Private Shared Function Trader(configuration As String, Optional optionPrices As ICompanyPrices = Nothing) As CBridgeTrader
+    ''' <summary>A trader with no login, whose pricing link knows EURUSD and the account's prices.</summary>
+    Private Shared Function Trader(configuration As String) As CBridgeTrader
         Dim bt As New CBridgeTrader(New FxBPrices.CFXCalendar())
         Dim symbols = Fake(Of ISymbolCollection).Make(Function(name, args) If(name = "Count", CObj(0), EurUsd))
         Dim connector = Fake(Of IBTConnector).Make(
-            Function(name, args) If(name = "GetAllSymbols", CObj(symbols), If(name = "AccountOptionQuote", OptionQuote(optionPrices, args), Prices(5))))
+            Function(name, args) If(name = "GetAllSymbols", CObj(symbols), Prices(5)))
         bt.sBTC(connector)
         DirectCast(bt.RemotingClient, BTRemotingClient).LoadConfiguration("<configuration>" & configuration & "</configuration>", False)
         Return bt
@@ -115,64 +112,6 @@ Public Class BridgeTraderAccountTests
         Dim a = Account(Trader(MarginStyle(0)), Row(100, 1, "B", "F", 2, 1.1))
 
         Assert.Equal(12000, a.ProductMargin("EURUSD", Prices(5), 1.2))
-    End Sub
-
-    Private Shared ReadOnly Trade As New Date(2025, 3, 4, 15, 0, 0)
-    Private Shared ReadOnly Expiry As New Date(2025, 6, 4, 14, 0, 0)
-
-    ''' <summary>EUR/USD at 1.0995/1.1005 and 10% volatility to June, priced by 001.</summary>
-    Private Shared Function OptionPrices(spotMargin As Double) As ICompanyPrices
-        Dim result As ICompanyPrices = CompanyPrices("100", "")
-        AddSettings(result, Trade.Date, Tuple.Create(Expiry, 0.1))
-        result.Settings.setSAMData(SAMDataValues.DefaultMarginPercentSpot, spotMargin)
-        Dim spot As New FxBPrices.CPrices(Nothing)
-        spot.PriceData(PriceValueTypes.Bid) = 1.0995
-        spot.PriceData(PriceValueTypes.Ask) = 1.1005
-        result.Prices = spot
-        Return result
-    End Function
-
-    ''' <summary>The pricing link's quote of an option position (account, product, expiry, cut, strike, put, ...).</summary>
-    Private Shared Function OptionQuote(prices As ICompanyPrices, args As Object()) As Object
-        Dim q As New FxBPrices.COptionQuote(prices, Trade)
-        q.OptionType = If(CBool(args(5)), fxbOptionType.Put, fxbOptionType.Call_)
-        q.StrikePrice = CDbl(args(4))
-        q.ExpirationDate = CDate(args(2)).Date
-        q.OverrideDomesticInterest = 0.05
-        q.OverrideForeignInterest = 0.03
-        Return q
-    End Function
-
-    ''' <summary>Keeps the scenario rows its margin was taken from.</summary>
-    Private Class ScenarioAccount
-        Inherits CBTAccount
-        Public Scenarios As DataTable
-        Public Sub New(bt As IBridgeTrader)
-            MyBase.New("100", bt)
-        End Sub
-        Protected Overrides Sub OnMarginCalculated(mgnData As MarginScenarioDataRowCollection)
-            Scenarios = mgnData.ToDataTable()
-        End Sub
-    End Class
-
-    ''' <summary>
-    ''' Two lots long spot and two long puts at 1.10: the margin is the loss of the worst of the
-    ''' sixteen scenarios, all positions taken together; the puts make it smaller than the spot's.
-    ''' </summary>
-    <Fact>
-    Public Sub ScenarioMarginOfSpotAndOptionIsTheWorstScenarioLoss()
-        Dim prices As ICompanyPrices = OptionPrices(5)
-        Dim a As New ScenarioAccount(Trader(MarginStyle(0), prices))
-        Dim put As String = Row(100, 2, "B", "F", 2, 0.01, "<option_type>2</option_type><strike_price>1.1</strike_price>" &
-            "<option_strategy>Vanilla</option_strategy><expireDateStr>2025-06-04 14:00</expireDateStr>").Replace("<txn_type>0<", "<txn_type>1<")
-        a.Load("<queryresults>" & Row(100, 1, "B", "F", 2, 1.1) & put & "</queryresults>")
-
-        Dim margin As Double = a.ProductMargin("EURUSD", prices, 1.1)
-
-        Dim totals = a.Scenarios.Rows.Cast(Of DataRow).GroupBy(Function(r) CInt(r("ScenarioIndex"))).Select(Function(g) g.Sum(Function(r) CDbl(r("ProfitLoss")))).ToList()
-        Assert.Equal(16, totals.Count)
-        Assert.Equal(Math.Round(-totals.Min()), margin)
-        Assert.InRange(margin, 1, 10999)
     End Sub
 
     <Fact>

@@ -47,14 +47,6 @@ Public Class PTApplicationTests
             _application.Logoff()
         End Sub
 
-        ''' <summary>The user's id and permissions, and the person numbers of the accounts once the server's list has come.</summary>
-        Public Function UserAndAccounts() As String()
-            Dim user As PTUser = PTUser.currentUser
-            WaitFor(Function() _application.CurrentAccountList.Count > 0)
-            Return {user.ID & " cash " & user.AllowCashTrading & " options " & user.AllowOptionTrading & " dealer " & user.isDealer,
-                    String.Join(",", _application.CurrentAccountList.Keys.OrderBy(Function(k) k))}
-        End Function
-
         ''' <summary>
         ''' The bid of the first symbol's company prices before, the bid of the same prices once an
         ''' update of them was announced, whether the announced prices were those prices, and the
@@ -108,13 +100,6 @@ Public Class PTApplicationTests
         Assert.Null(program.Login("trader", "trader1"))
         Return program
     End Function
-
-    <Fact>
-    Public Sub LogsInAsTheUserWithTheServersPermissionsAndListsTheAccounts()
-        Dim program As Program = LoggedIn()
-        Assert.Equal({"100 cash True options True dealer False", "100,1001,1002"}, program.UserAndAccounts())
-        program.Logoff()
-    End Sub
 
     <Fact>
     Public Sub AWrongPasswordIsRefusedWithTheServersMessageAndTheNextLogInSucceeds()

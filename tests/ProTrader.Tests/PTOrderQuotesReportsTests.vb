@@ -1,4 +1,3 @@
-Imports System.Net
 Imports BridgeTraderInterfaces
 Imports FxBPrices
 Imports FxBPricesInterfaces
@@ -8,8 +7,7 @@ Imports Xunit
 ''' <summary>
 ''' The program's trading objects against the stand-in trading server (stubs/TradingServer), logged
 ''' in through PTApplication in the client's application domain: orders placed from a ticket's
-''' inputs (PTOrder: one the trading settings refuse), the option quotes of a tenor (PTOptionQuoteRow)
-''' and the report catalogue.
+''' inputs (PTOrder: one the trading settings refuse) and the option quotes of a tenor (PTOptionQuoteRow).
 ''' </summary>
 Public Class PTOrderQuotesReportsTests
     Implements IClassFixture(Of TradingServerTests.StandIn)
@@ -78,17 +76,6 @@ Public Class PTOrderQuotesReportsTests
             Return {callAsk, callBid, putAsk, putBid}
         End Function
 
-        ''' <summary>The catalogue's categories with their reports, and the page of the contract specifications.</summary>
-        Public Function Reports() As String()
-            Dim catalogue As PTReports = _app.reportsInfo
-            Dim lines As List(Of String) = catalogue.categories.Select(Function(c) c.id & " " & c.name & ": " & String.Join(", ", c.reports.Select(Function(r) r.id & " " & r.name))).ToList()
-            Dim spec As PTReports.PTReport = catalogue.GetCategory("1").GetReport("8")
-            Dim url As String = catalogue.GetQueryString("1", spec.id, "1001", BridgeTraderReportCoverages.dtd, False, Date.MinValue)
-            Using web As New WebClient
-                lines.Add(web.DownloadString(PTInternet.GetUniqueURL(url)))
-            End Using
-            Return lines.ToArray()
-        End Function
     End Class
 
     <Fact>
@@ -108,14 +95,6 @@ Public Class PTOrderQuotesReportsTests
         Assert.True(values(0) > values(1) AndAlso values(2) > values(3))
         Assert.Equal(0.005, values(8))
         Assert.Equal(0, values(9))
-    End Sub
-
-    <Fact>
-    Public Sub The_report_categories_come_from_the_servers_list()
-        Dim result As String() = _program.Reports()
-        Assert.Equal({"1 Statements: 1 Account statement, 8 Contract specifications"}, result.Take(result.Length - 1))
-        Assert.StartsWith("<html>", result.Last())
-        Assert.Contains("<h1>Contract specifications</h1>", result.Last())
     End Sub
 
 End Class

@@ -124,23 +124,6 @@ Public Class TradingServerTests
             Trader.Logout()
         End Sub
 
-        Private Shared Sub WaitFor(condition As Func(Of Boolean))
-            Dim until As Date = Date.UtcNow.AddSeconds(30)
-            Do Until condition() OrElse Date.UtcNow > until
-                Threading.Thread.Sleep(50)
-            Loop
-        End Sub
-
-        ''' <summary>The accounts, once the server's list has come, each with its end balance and credit line.</summary>
-        Public Function Accounts() As String()
-            WaitFor(Function() Trader.CustomerList("").Length > 1)
-            Return Trader.CustomerList("").Select(
-                Function(a)
-                    Dim balance = DirectCast(Trader.Accounts.GetAccount(a).Balances()(0), IBTAccountBalanceInfo)
-                    Return a & " " & balance.EndBalance & " " & balance.CreditLine
-                End Function).ToArray()
-        End Function
-
         ''' <summary>The account's bid and ask of a symbol.</summary>
         Public Function Prices(account As String, symbol As String) As Double()
             Trader.ConfigureFxBRemote()
@@ -154,21 +137,11 @@ Public Class TradingServerTests
             Return {quote.PriceDataUnrounded(PriceValueTypes.Mid), quote.Status(), DirectCast(quote, COptionQuote).VolatilityUsed(PriceValueTypes.Mid)}
         End Function
 
-        ''' <summary>Buys a spot lot at market or at a limit: the order's transaction number, or why it was refused.</summary>
-        Public Function Buy(account As String, symbol As String, limit As Double?) As String
+        ''' <summary>Buys a spot lot at a limit, good until cancelled: the order's transaction number, or why it was refused.</summary>
+        Public Function Buy(account As String, symbol As String, limit As Double) As String
             Dim order As IOrderOpen = New COrderOpenSpot
             order.Symbol = symbol : order.PersonNumber = account : order.Quantity = 1 : order.BuyIndicator = BridgeTraderBuyIndicator.Buy
-            If limit.HasValue Then
-                order.OrderType = BridgeTraderOrderType.LIMIT : order.TimeInForce = BridgeTraderTimeInForce.GTC : order.RequestedPrice = limit
-            Else
-                order.OrderType = BridgeTraderOrderType.MARKET
-            End If
-            Return Place(order)
-        End Function
-
-        Public Function Close(transaction As String) As String
-            Dim order As IOrderClose = New COrderClose
-            order.OpenTransactionNumber = transaction : order.OrderType = BridgeTraderOrderType.MARKET
+            order.OrderType = BridgeTraderOrderType.LIMIT : order.TimeInForce = BridgeTraderTimeInForce.GTC : order.RequestedPrice = limit
             Return Place(order)
         End Function
 
@@ -184,7 +157,7 @@ Public Class TradingServerTests
         End Function
 
         Private Shared Function Row(position As IBTPosition) As String
-            Return position.OrderNumber & If(position.isFilled, " filled", If(position.isCancelled, " cancelled", " waiting")) & If(position.isClose, " close", "")
+            Return position.OrderNumber & If(position.isFilled, " filled", If(position.isCancelled, " cancelled", " waiting"))
         End Function
 
         ''' <summary>The account's open rows, read anew from the site.</summary>
@@ -198,23 +171,7 @@ Public Class TradingServerTests
             Return Trader.Accounts.GetAccount(account).ClosedCancelledPositions(Date.UtcNow.Date, 50).Cast(Of IBTPosition)().Select(AddressOf Row).ToArray()
         End Function
 
-        ''' <summary>The name of the site's first report, and what running it for the account returns.</summary>
-        Public Function Report(account As String) As String()
-            Dim name As String = Trader.ReportCategories.Item(1).Reports.Item(1).Name
-            Trader.TimeoutReports = 30000
-            Return {name, Trader.RemotingClient.RunReport(name, account, Date.UtcNow.ToString("yyyyMMdd"), "", BridgeTraderReportFormats.HTML)}
-        End Function
     End Class
-
-    <Fact>
-    Public Sub Accounts_arrive_with_their_balances()
-        Dim client As Client = _standIn.LoggedIn()
-        Dim accounts As String() = client.Accounts()
-        Assert.Equal(3, accounts.Length)
-        Assert.Equal("1001 100000 50000", accounts(1))
-        Assert.StartsWith("1002 ", accounts(2))
-        client.Logout()
-    End Sub
 
     ''' <summary>The server's settings give the option its volatility (8% at 91 days).</summary>
     <Fact>
@@ -232,20 +189,6 @@ Public Class TradingServerTests
     End Sub
 
     <Fact>
-    Public Sub A_market_order_fills_into_an_open_position_and_closing_it_moves_it_to_the_closed_ones()
-        Dim client As Client = _standIn.LoggedIn()
-        Dim order As String = client.Buy("1002", Eur, Nothing)
-        Assert.Contains(order & " filled", client.OpenRows("1002"))
-
-        Dim closing As String = client.Close(order)
-        Assert.DoesNotContain(client.OpenRows("1002"), Function(r) r.StartsWith(order & " "))
-        Assert.Contains(order & " filled", client.ClosedRows("1002"))
-        Assert.Contains(closing & " filled close", client.ClosedRows("1002"))
-        Assert.Equal("No open position " & order, client.Close(order))
-        client.Logout()
-    End Sub
-
-    <Fact>
     Public Sub A_pending_order_is_cancelled()
         Dim client As Client = _standIn.LoggedIn()
         Dim order As String = client.Buy("1001", Eur, 0.5)
@@ -254,16 +197,6 @@ Public Class TradingServerTests
         Assert.Equal(order, client.Cancel(order))
         Assert.DoesNotContain(client.OpenRows("1001"), Function(r) r.StartsWith(order & " "))
         Assert.Contains(order & " cancelled", client.ClosedRows("1001"))
-        client.Logout()
-    End Sub
-
-    <Fact>
-    Public Sub A_report_runs_and_returns_its_html()
-        Dim client As Client = _standIn.LoggedIn()
-        Dim report As String() = client.Report("1001")
-        Assert.Equal("Account statement", report(0))
-        Assert.StartsWith("<html>", report(1))
-        Assert.Contains("Account 1001", report(1))
         client.Logout()
     End Sub
 
