@@ -116,7 +116,7 @@ Public Class FxBRemotingClientTests
                 client.Connect(New List(Of Uri) From {UnusedPortUrl(), serverUrl}, 5000, SecurityOptions.None, CompressionOptions.None, "session-1")
 
                 Assert.True(client.Subscribed)
-                Assert.Equal(TestServer.Clock, client.DateTime())
+                Assert.InRange(client.DateTime(), TestServer.Clock, TestServer.Clock.AddMinutes(1))
                 Assert.True(client.Received.Wait(TimeSpan.FromSeconds(20)))
                 Assert.Equal(fxbEventType.ServerMessage, client.EventItem.eventType)
                 Assert.Equal("hello", client.EventItem.strData)

@@ -46,6 +46,8 @@ Namespace FxBRemotingClient
         Private _sessionID As String
         Private _computeStat As Boolean = True
         Private _keepAlive As Timer
+        ''' <summary>The server's clock less this machine's, as last read.</summary>
+        Private _clockOffset As TimeSpan
 
         ''' <summary>When set, the session log and exceptions are written to it.</summary>
         Public Property ExternalLogger As ThreadLogger
@@ -126,7 +128,7 @@ Namespace FxBRemotingClient
             For Each url As Uri In _urls
                 Try
                     Dim server As Object = Activator.GetObject(ServerInterfaceType(), "tcp://" & url.Host & ":" & url.Port & url.AbsolutePath)
-                    DirectCast(server, IFxBRemotingServer).ServerDateTime()
+                    _clockOffset = DirectCast(server, IFxBRemotingServer).ServerDateTime() - Date.UtcNow
                     _server = server
                     WriteSessionLog("connected to " & url.ToString())
                     Exit For
@@ -158,7 +160,7 @@ Namespace FxBRemotingClient
             Try
                 If Not _subscribed Then Return
                 Try
-                    DirectCast(_server, IFxBRemotingServer).ServerDateTime()
+                    _clockOffset = DirectCast(_server, IFxBRemotingServer).ServerDateTime() - Date.UtcNow
                 Catch ex As Exception
                     WriteExceptionEntry("server link lost, connecting again", ex)
                     ConnectToServer()
@@ -170,9 +172,13 @@ Namespace FxBRemotingClient
             End Try
         End Sub
 
-        ''' <summary>The server's clock.</summary>
+        ''' <summary>
+        ''' The server's clock, as read when the link was made or last kept alive, moved on by this
+        ''' machine's clock since: prices and quotes ask for it many times a second, which would
+        ''' otherwise each be a call to the server.
+        ''' </summary>
         Public Function DateTime() As Date
-            Return DirectCast(_server, IFxBRemotingServer).ServerDateTime()
+            Return Date.UtcNow + _clockOffset
         End Function
 
         ''' <summary>
