@@ -113,11 +113,11 @@ Partial Public Class CBTAccount
     End Function
 
     ''' <summary>
-    ''' The closed and cancelled orders from anchorDate on, at most limit of them, as the site's
-    ''' positions page lists them.
+    ''' The closed and cancelled orders of the coverage (CoverageForwardClosedAll, ...Today or
+    ''' ...NoTrade) about anchorDate, as the site's positions page lists them.
     ''' </summary>
-    Public Function ClosedCancelledPositions(ByVal anchorDate As Date, ByVal limit As Integer) As ArrayList Implements IBTAccount.ClosedCancelledPositions
-        Dim reply As String = m_btl.GetPage(POSITIONS_SU, "sessionid=" & m_btl.SessionID & "&account=" & mAccountNumber & "&closed=1&from=" & anchorDate.ToString("yyyyMMdd") & "&limit=" & limit)
+    Public Function ClosedCancelledPositions(ByVal anchorDate As Date, ByVal coverage As BridgeTraderReportCoverages) As ArrayList Implements IBTAccount.ClosedCancelledPositions
+        Dim reply As String = m_btl.GetPage(POSITIONS_SU, "sessionid=" & m_btl.SessionID & "&account=" & mAccountNumber & "&closed=1&from=" & anchorDate.ToString("yyyyMMdd") & "&coverage=" & coverage.ToString())
         Dim rows As List(Of CBTPosition) = CType(DeserializeXmlSerializer(reply, GetType(XmlPositions)), XmlPositions).Rows
         For Each row As CBTPosition In rows
             row.BTL = m_btl

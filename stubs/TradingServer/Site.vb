@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Net
 Imports System.Text
 Imports System.Threading
+Imports BridgeTraderInterfaces
 
 ''' <summary>
 ''' Stand-in trading server (stubs/TradingServer), not the product's server: the trading site's
@@ -105,7 +106,7 @@ Public Class Site
             Case CBTAccount.POSITIONS_SU
                 Dim from As Date = Date.MinValue
                 If values.ContainsKey("from") Then from = Date.ParseExact(values("from"), "yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
-                Return _trading.Positions(values("account"), values.ContainsKey("closed"), from, If(values.ContainsKey("limit"), CInt(values("limit")), Integer.MaxValue))
+                Return _trading.Positions(values("account"), values.ContainsKey("closed"), from, If(values.ContainsKey("coverage"), CType([Enum].Parse(GetType(BridgeTraderReportCoverages), values("coverage")), BridgeTraderReportCoverages), BridgeTraderReportCoverages.CoverageForwardClosedAll))
             Case "updateroute"
                 Return _trading.UpdateRoute(values("lpid"), values("enabled"))
             Case modBridgeTraderHelper.RespondReportInfoCommand

@@ -177,11 +177,12 @@ Public Class Trading
 
     ''' <summary>
     ''' An account's rows, as CBTPosition writes them: its open positions and waiting orders after
-    ''' a first row (order 0) with its balances; or, closed, its closed and cancelled ones from a
-    ''' date on, newest first, at most limit of them. The user's own person number stands for all
-    ''' the accounts the user holds.
+    ''' a first row (order 0) with its balances; or, closed, its closed and cancelled ones of the
+    ''' coverage, newest first: all of them, those of the day anchor (CoverageForwardClosedToday) or
+    ''' those from anchor on (CoverageForwardClosedNoTrade). The user's own person number stands for
+    ''' all the accounts the user holds.
     ''' </summary>
-    Public Function Positions(accountNumber As String, closed As Boolean, from As Date, limit As Integer) As String
+    Public Function Positions(accountNumber As String, closed As Boolean, anchor As Date, coverage As BridgeTraderReportCoverages) As String
         Dim account As Account = FindAccount(accountNumber)
         Dim held As IEnumerable(Of Account)
         If accountNumber = _user.@person Then
@@ -194,7 +195,8 @@ Public Class Trading
         Dim page As New CBTAccount.XmlPositions With {.Rows = New List(Of CBTPosition)}
         SyncLock SyncRoot
             If closed Then
-                page.Rows.AddRange(held.SelectMany(Function(a) a.Closed).Where(Function(p) p.order_date >= from).OrderByDescending(Function(p) p.order_date).Take(limit))
+                page.Rows.AddRange(held.SelectMany(Function(a) a.Closed).Where(Function(p) coverage = BridgeTraderReportCoverages.CoverageForwardClosedAll OrElse p.order_date >= anchor AndAlso
+                    (coverage = BridgeTraderReportCoverages.CoverageForwardClosedNoTrade OrElse p.order_date < anchor.AddDays(1))).OrderByDescending(Function(p) p.order_date))
             Else
                 For Each account In held
                     page.Rows.Add(New CBTPosition With {.account_number = CStr(account.Number), .base_currency = account.Currency, .EndBalance = account.Balance,
@@ -429,6 +431,7 @@ Public Class Trading
         closing.open_close = "C"
         closing.buy_sell = position.buy_sell
         Fill(account, item, closing, price)
+        closing.open_filled = position.open_filled
         closing.pnl_amount = position.PriceChange(position.fill_price, price) * closing.qty * position.contract_size * closing.open_exchange_rate
         If Not position.isOption Then account.Balance += closing.pnl_amount
         If closing.qty = position.qty Then

@@ -119,7 +119,7 @@ Public Class AccountScreensTests
         ''' A lot of EUR/USD bought for the user's group (accounts 1001 and 1002) as the group ticket
         ''' sends it; Open positions opened from the menu, a filled row of the group double-clicked,
         ''' which opens the group ticket on it; its sell sent. The accounts it lists with their
-        ''' status, and how many filled rows of a group Open positions then lists.
+        ''' status, how many filled rows of a group Open positions then lists, and the ticket's status line.
         ''' </summary>
         Public Function CloseGroupFromOpenPositions() As String()
             Dim trading As PTApplication = ProTrader.Main.Main.ptApplication
@@ -137,7 +137,7 @@ Public Class AccountScreensTests
             WaitFor(Function() ticket.ButtonSell.Enabled)
             ticket.ButtonSell.PerformClick()
             WaitFor(Function() group().Length = 0)
-            Return Rows(CType(ticket.PtGridDE.MainView, PTGridDEView)).Select(Function(r) Cells(r, "col.account", "col.status")).Concat({CStr(group().Length)}).ToArray()
+            Return Rows(CType(ticket.PtGridDE.MainView, PTGridDEView)).Select(Function(r) Cells(r, "col.account", "col.status")).Concat({CStr(group().Length), ticket.LabelStatus.Text}).ToArray()
         End Function
 
         Private Shared Function Listed(ByVal view As PTGridDEView, ByVal orderNumber As Integer) As Boolean
@@ -157,6 +157,21 @@ Public Class AccountScreensTests
             Dim screens As IEnumerable(Of String) = All().OfType(Of PTForm)().Distinct().Select(Function(f) f.GetType().Name).OrderBy(Function(n) n)
             Return screens.Concat({CStr(Rows(Find(Of PTFormAccounts)().PTAccountGridView).Count)}).ToArray()
         End Function
+
+        ''' <summary>Places count buy limit orders of EUR/USD far under the market on the account, then cancels the account's waiting orders.</summary>
+        Public Sub CancelLimitOrders(ByVal account As String, ByVal count As Integer)
+            Dim trading As PTApplication = ProTrader.Main.Main.ptApplication
+            Dim order As New PTOrder(trading)
+            For i As Integer = 1 To count
+                order.OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.LIMIT, BridgeTraderTimeInForce.GTC, Models.Application.ApplicationModel.SymbolShortName("EUR/USD"), 0.5, 1, CLng(account), 0,
+                    BridgeTraderOptionType.NotOption, Date.MinValue, -1, Nothing, FxBPricesInterfaces.HedgeType.None, False)
+            Next
+            Dim rows As IBTAccount = trading.bridgeTrader.Accounts.GetAccount(account)
+            rows.Reload()
+            For Each waiting As IBTOpenPosition In rows.OpenPositions().Cast(Of IBTOpenPosition)().Where(Function(p) p.isPending).ToArray()
+                order.CancelOrder(waiting, 0, Nothing, Nothing)
+            Next
+        End Sub
 
         ''' <summary>Closed and cancelled positions opened from the menu: each row's order number, account, side, quantity and status.</summary>
         Public Function ClosedRows() As String()
@@ -238,7 +253,10 @@ Public Class AccountScreensTests
             Dim statusAndListed As String() = program.CloseFromOpenPositions(orderNumber)
             Assert.Contains("Processed", statusAndListed(0))
             Assert.Equal("False", statusAndListed(1))
-            Assert.Contains(orderNumber & " 1002 lbl.order.buy 1 lbl.order.status.closed", program.ClosedRows())
+            program.CancelLimitOrders("1001", 12)
+            Dim closedRows As String() = program.ClosedRows()
+            Assert.Contains(orderNumber & " 1002 lbl.order.buy 1 lbl.order.status.closed", closedRows)
+            Assert.True(closedRows.Count(Function(r) r.Contains(" 1001 lbl.order.buy 1 lbl.order.status.cancelled")) >= 12)
         Finally
             program.Stop()
         End Try
@@ -249,7 +267,7 @@ Public Class AccountScreensTests
         Dim program As Program = _standIn.InClientDomain(Of Program)()
         program.Start()
         Try
-            Assert.Equal({"1001 Processed", "1002 Processed", "0"}, program.CloseGroupFromOpenPositions())
+            Assert.Equal({"1001 Processed", "1002 Processed", "0", "Processed"}, program.CloseGroupFromOpenPositions())
         Finally
             program.Stop()
         End Try

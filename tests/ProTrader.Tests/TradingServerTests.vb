@@ -168,7 +168,7 @@ Public Class TradingServerTests
         End Function
 
         Public Function ClosedRows(account As String) As String()
-            Return Trader.Accounts.GetAccount(account).ClosedCancelledPositions(Date.UtcNow.Date, 50).Cast(Of IBTPosition)().Select(AddressOf Row).ToArray()
+            Return Trader.Accounts.GetAccount(account).ClosedCancelledPositions(Date.UtcNow.Date, BridgeTraderReportCoverages.CoverageForwardClosedAll).Cast(Of IBTPosition)().Select(AddressOf Row).ToArray()
         End Function
 
     End Class

@@ -120,7 +120,7 @@ Namespace BridgeTraderInterfaces
         Function Balances() As ArrayList
         Function OpenPositions() As ArrayList
         Function GroupPositions() As ArrayList
-        Function ClosedCancelledPositions(anchorDate As Date, limit As Integer) As ArrayList
+        Function ClosedCancelledPositions(anchorDate As Date, coverage As BridgeTraderReportCoverages) As ArrayList
         ReadOnly Property SpotSummaries As List(Of IBTAccountProductSummary)
         Function OpenPosition(orderNumber As Long) As IBTOpenPosition
         Function OpenPositionByPositionNumber(positionNumber As Long) As IBTOpenPosition

@@ -61,18 +61,25 @@ Namespace Forms
             Return NumericUpDownSize.Value > 0 AndAlso mGridView.RowCount > 0
         End Function
 
-        ''' <summary>Each account's row takes the server's answer for it; True when every order went through.</summary>
+        ''' <summary>
+        ''' Each account's row takes the server's answer for it, and the status line says processed,
+        ''' or the first failure; True when every order went through.
+        ''' </summary>
         Protected Overrides Function UpdateGroupOrderGrid(ByRef objOrder As PTOrder, ByVal buyOrSell As BridgeTraderBuyIndicator) As Boolean
             Dim allDone As Boolean = objOrder.mOrderResults.Count > 0
+            Dim failure As String = Nothing
             For Each result As IOrderResult In objOrder.mOrderResults
                 If result Is Nothing Then
                     allDone = False
+                    failure = If(failure, mStrings.GetValue("error.unknown.order.result"))
                     Continue For
                 End If
                 allDone = allDone AndAlso result.SuccessCode = 1
                 Dim status As String = If(result.SuccessCode = 1, mStrings.GetValue("status.order.sucess.processed"), PTOrder.ResultToString(CType(result.SuccessCode, PTOrder.PTActivitySuccessEnum), mStrings))
+                If result.SuccessCode <> 1 Then failure = If(failure, String.Format(mStrings.GetValue("error.order.failed") & " ({0})", status))
                 mGridView.MergeData(New PTGridRow From {{"col.account", result.PersonNumber}}, New PTGridRow From {{"col.status", status}}, Nothing, False)
             Next
+            SetStatus(If(failure, mStrings.GetValue(If(allDone, "status.order.sucess.processed", "error.unknown.order.result"))))
             Return allDone
         End Function
 
