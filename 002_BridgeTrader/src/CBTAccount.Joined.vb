@@ -157,7 +157,8 @@ Partial Public Class CBTAccount
     ''' <summary>
     ''' The account's balance as it would stand with the orders filled: its initial margin raised
     ''' by what they add to the margin of their products, each order taken as a new position of the
-    ''' account (named as positions are, by the long name) at the product's mid price now, an option at its premium.
+    ''' account (named as positions are, by the long name) at the product's mid price now, an option at its premium
+    ''' (vanilla, as the server takes an option order that names no strategy).
     ''' </summary>
     Public Function BalanceWithOrders(ByVal orders As IEnumerable(Of IOrderOpen)) As IBTAccountBalanceInfo
         Dim added As Double = 0
@@ -182,6 +183,7 @@ Partial Public Class CBTAccount
             position.txn_type = BridgeTraderTxnTypes.OptionTrade
             position.option_type = optionOrder.OptionType
             position.strike_price = optionOrder.Strike
+            position.option_strategy = If(optionOrder.Strategy = OptionStrategies.None, OptionStrategies.Vanilla, optionOrder.Strategy)
             position.expireDateStr = optionOrder.ExpireDate.ToString("yyyy-MM-dd HH:mm", Globalization.CultureInfo.InvariantCulture)
             position.fill_price = position.OptionQuote.PriceData(If(position.isBuy, PriceValueTypes.Ask, PriceValueTypes.Bid))
         End If

@@ -387,7 +387,7 @@ Public Class Trading
             row.txn_type = BridgeTraderTxnTypes.OptionTrade
             row.option_type = opt.OptionType
             row.strike_price = opt.Strike
-            row.option_strategy = opt.Strategy
+            row.option_strategy = If(opt.Strategy = OptionStrategies.None, OptionStrategies.Vanilla, opt.Strategy)
             row.expireDateStr = opt.ExpireDate.ToString("yyyy-MM-dd HH:mm", CultureInfo.InvariantCulture)
             Fill(account, item, row, order.RequestedPrice.Value)
         ElseIf order.OrderType = BridgeTraderOrderType.MARKET OrElse (order.OrderType = BridgeTraderOrderType.LIMIT AndAlso Reached(row, price)) Then

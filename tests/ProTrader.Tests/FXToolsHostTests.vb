@@ -105,6 +105,52 @@ Public Class FXToolsHostTests
             Return choices
         End Function
 
+        ''' <summary>What a sold EUR/USD call of 30 days at the money adds to each account's initial margin, as the margin calculator asks for it.</summary>
+        Public Function SoldCallMargin(ParamArray accounts As String()) As Double()
+            _application.Login("trader", "trader1")
+            Try
+                Dim service = _application.GetFxBTraderService()
+                Return accounts.Select(Function(account)
+                                           Dim bid As IBTAccountBalanceInfo = Nothing, ask As IBTAccountBalanceInfo = Nothing
+                                           Dim sold As New Order With {.PersonNumber = account, .Symbol = Eur, .BuySell = BuySell.Sell, .Type = Types.Call, .Quantity = 1,
+                                               .Expiry = _application.GetServerTime().Date.AddDays(30), .Strike = Math.Round(_application.GetCurrentPrice(Eur).Prices.PriceData(PriceValueTypes.Mid), 4)}
+                                           service.CalculateMargin(account, {sold}, {}, bid, ask)
+                                           Return bid.InitialMargin - CType(_application.bridgeTrader.Accounts.GetAccount(account).Balances()(0), IBTAccountBalanceInfo).InitialMargin
+                                       End Function).ToArray()
+            Finally
+                _application.Logoff()
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' The program started, a EUR/USD call of 30 days at the money bought on account 1001 as the
+        ''' ticket sends it, then the risk manager's model on the program's service, for account 1001,
+        ''' with the same call simulated: whether every actual row has one of its symbols, the actual total's
+        ''' symbol (the grid shows a total's delta only with one), and the premium of the actual call and of the simulated one.
+        ''' </summary>
+        Public Function RiskOfABoughtCall() As Object()
+            Start()
+            Try
+                Dim trading As PTApplication = ProTrader.Main.Main.ptApplication
+                Dim expiry As Date = trading.GetServerTime().Date.AddDays(30)
+                Dim strike As Double = Math.Round(trading.GetCurrentPrice(Eur).Prices.PriceData(PriceValueTypes.Mid), 4)
+                Dim premium As Double = trading.bridgeTrader.AccountOptionQuote("1001", Eur, expiry, strike, False, OptionStrategies.Vanilla, 0).PriceData(PriceValueTypes.Ask)
+                Call New PTOrder(trading).OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.MARKET, BridgeTraderTimeInForce.None, Eur, premium, 1, 1001, strike,
+                    BridgeTraderOptionType.call_option, expiry, -1, Nothing, HedgeType.None, False)
+                trading.bridgeTrader.Accounts.GetAccount("1001").Reload()
+                Dim model As New EvtaTro.Tools.RiskManager.View.ViewModel.RiskManagerViewModel(trading.GetFxBTraderService(), ProTrader.Main.Main.GetLanguageService())
+                model.LoadAccount("1001")
+                model.AddSimulated()
+                model.SimulatedRows(0).Expiry = expiry
+                model.SimulatedRows(0).Strike = strike
+                model.Recalculate()
+                Dim bought = model.ActualView.TableData.Rows.First(Function(r) r.Type = Types.Call AndAlso r.Strike = strike)
+                Return {model.ActualView.TableData.Rows.All(Function(r) r.Symbol.GetValueOrDefault(-1) >= 0), model.ActualView.ActualTotal.Symbol, bought.Premium, model.SimulatedRows(0).Premium}
+            Finally
+                [Stop]()
+            End Try
+        End Function
+
         Private Shared Function Lot(side As BuySell) As Order
             Return New Order With {.PersonNumber = "1001", .Symbol = Eur, .BuySell = side, .Type = Types.Cash, .Quantity = 1}
         End Function
@@ -125,6 +171,15 @@ Public Class FXToolsHostTests
         Assert.Equal({"1", "3", "Processed", "3"}, _standIn.InClientDomain(Of Program)().ExecuteFromOneOfTwoTools())
     End Sub
 
+    ''' <summary>The risk manager names an account's positions by the tool's symbols, and values a held call as it values the same call simulated.</summary>
+    <Fact>
+    Public Sub TheRiskManagerValuesAnAccountsPositionsAsItsSimulatedOnes()
+        Dim result As Object() = _standIn.InClientDomain(Of Program)().RiskOfABoughtCall()
+        Assert.True(CBool(result(0)))
+        Assert.NotNull(result(1))
+        Assert.InRange(CDbl(result(2)), CDbl(result(3)) * 0.99, CDbl(result(3)) * 1.01)
+    End Sub
+
     ''' <summary>
     ''' The worst of the margin scenarios of one lot is the full move against it, 2% of its value,
     ''' on either side; the cash excess falls by as much.
@@ -137,6 +192,8 @@ Public Class FXToolsHostTests
             Assert.InRange(result(side) - result(0), lotMargin - 5, lotMargin + 5)
             Assert.Equal(result(1) - (result(side) - result(0)), result(side + 1), 2)
         Next
+        Dim soldCall As Double() = _standIn.InClientDomain(Of Program)().SoldCallMargin("1001", "1002")
+        Assert.True(soldCall(0) > 0 AndAlso soldCall(1) > soldCall(0), String.Join(" ", soldCall))
     End Sub
 
 End Class

@@ -18,7 +18,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
     /// <summary>
     /// The risk of an account: its open positions as the server values them, the simulated
     /// positions the user adds, and the totals of each and of both. Executing sends the simulated
-    /// positions as orders.
+    /// positions as orders, if there are any.
     /// </summary>
     public class RiskManagerViewModel : ViewModelBase, IPositionsTableInfoProvider
     {
@@ -69,7 +69,10 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
             Tenors = m_Symbols.Count == 0 ? new TenorData[0] : m_Service.GetCurrentPrice(m_Symbols[0]).GetExpiries(m_Service.GetServerTime());
         }
 
-        /// <summary>Reads the account's open positions and values them.</summary>
+        /// <summary>
+        /// Reads the account's open positions and values them: symbol as the tool's symbols name it,
+        /// the server's fill, offset, P/L and greeks, the premium as a simulated row's.
+        /// </summary>
         public void LoadAccount(string personNumber)
         {
             PersonNumber = personNumber;
@@ -79,7 +82,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
             {
                 var position = new Position
                 {
-                    Symbol = p.Product,
+                    Symbol = m_Service.GetCurrentPrice(p.Product).Symbol.Symbol,
                     BuySell = p.isBuy ? BuySell.Buy : BuySell.Sell,
                     Type = p.isCall ? Types.Call : p.isPut ? Types.Put : p.isSpot ? Types.Cash : Types.Forward,
                     Quantity = p.Quantity
@@ -97,7 +100,6 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
                 position.Gamma = p.GreekData(GreekValueTypes.Gamma);
                 position.Theta = p.GreekData(GreekValueTypes.Theta);
                 position.Vega = p.GreekData(GreekValueTypes.Vega);
-                position.Premium = p.GreekData(GreekValueTypes.Premium);
             }
             Recalculate();
         }
@@ -146,7 +148,8 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
                 Strike = r.Strike ?? 0,
                 Quantity = (int)(r.Quantity ?? 0)
             }).ToArray();
-            m_Service.ExecuteOrders(orders);
+            if (orders.Length > 0)
+                m_Service.ExecuteOrders(orders);
         }
 
         private double Amount(Position position)
