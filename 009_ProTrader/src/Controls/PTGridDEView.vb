@@ -292,6 +292,10 @@ Namespace Controls
 
         ''' <summary>Empties the cells of the matching rows, all but the cells of match.</summary>
         Public Sub ClearColumnData(ByVal match As PTGridRow)
+            If GridControl IsNot Nothing AndAlso GridControl.InvokeRequired Then
+                GridControl.Invoke(New Action(Of PTGridRow)(AddressOf ClearColumnData), match)
+                Return
+            End If
             SyncLock mTable.Rows.SyncRoot
                 For Each row As DataRow In MatchingRows(match)
                     For Each column As DataColumn In mTable.Columns
