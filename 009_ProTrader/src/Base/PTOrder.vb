@@ -218,17 +218,22 @@ Namespace Base
             GroupClose.GroupNumber = CStr(groupNumber)
         End Function
 
-        ''' <summary>Executes the orders; asynchronous returns at once, else the call waits for the server's answer.</summary>
+        ''' <summary>
+        ''' Executes the orders; asynchronous returns at once and raises BTLPlaceOrderStatus on the
+        ''' calling thread's SynchronizationContext (a form's thread), where it has one; else the call
+        ''' waits for the server's answer.
+        ''' </summary>
         Public Sub BTLPlaceOrder(ByVal orders As IOrders, ByVal extraData As extraDataParams, ByVal asynchronous As Boolean)
             If extraData IsNot Nothing Then extraData.AddTo(orders)
             If asynchronous Then
-                ThreadPool.QueueUserWorkItem(Sub() Execute(orders))
+                Dim context As SynchronizationContext = SynchronizationContext.Current
+                ThreadPool.QueueUserWorkItem(Sub() Execute(orders, context))
             Else
-                Execute(orders)
+                Execute(orders, Nothing)
             End If
         End Sub
 
-        Private Sub Execute(ByVal orders As IOrders)
+        Private Sub Execute(ByVal orders As IOrders, ByVal context As SynchronizationContext)
             Dim e As New BTLPlaceOrderStatusEventArgs With {.Orders = orders}
             Dim results As New ArrayList
             PTInternet.RaiseOnBeforeGetURL()
@@ -244,7 +249,8 @@ Namespace Base
                 PTInternet.RaiseOnAfterGetURL()
             End Try
             mOrderResults = results
-            If Not mDisposed Then RaiseEvent BTLPlaceOrderStatus(Me, e)
+            Dim raise As SendOrPostCallback = Sub(state) If Not mDisposed Then RaiseEvent BTLPlaceOrderStatus(Me, e)
+            If context Is Nothing Then raise(Nothing) Else context.Post(raise, Nothing)
         End Sub
 
         ''' <summary>True when the group's orders are all cancels.</summary>

@@ -251,6 +251,8 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
     ''' Direct table query access
     ''' </summary>
     Public Function DataQueryRows(ByVal selectQuery As String) As PTGridTable
+        ' Off the grid's thread the query runs on it, after the changes MergeData handed there.
+        If GridControl IsNot Nothing AndAlso GridControl.InvokeRequired Then Return CType(GridControl.Invoke(New Func(Of String, PTGridTable)(AddressOf DataQueryRows), selectQuery), PTGridTable)
         ' Values are read under the row lock into new PTGridRow objects keyed by column name.
         ' Later edits to the table do not change which rows the result holds. With no table it is
         ' empty.
@@ -273,6 +275,7 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
     ''' and rows with no handle (Integer.MinValue) are left out. With no table the set is empty.
     ''' </summary>
     Public Function DataQueryRowHandles(ByVal selectQuery As String) As HashSet(Of Integer)
+        If GridControl IsNot Nothing AndAlso GridControl.InvokeRequired Then Return CType(GridControl.Invoke(New Func(Of String, HashSet(Of Integer))(AddressOf DataQueryRowHandles), selectQuery), HashSet(Of Integer))
         Dim [handles] As New HashSet(Of Integer)
         If DataSourceDataTable IsNot Nothing Then
             SyncLock DataSourceDataTable.Rows.SyncRoot

@@ -256,10 +256,13 @@ Namespace Controls
             MergeData(New List(Of bulkMatchUpdateData) From {New bulkMatchUpdateData(match, update, insert)}, forceBestFit)
         End Sub
 
-        ''' <summary>Applies the changes in order on the grid's thread, then raises MergedData.</summary>
+        ''' <summary>
+        ''' Applies the changes in order on the grid's thread, then raises MergedData. Off that thread
+        ''' they are handed to it and the call returns at once, so no caller's lock waits for it.
+        ''' </summary>
         Public Sub MergeData(ByVal changes As List(Of bulkMatchUpdateData), ByVal forceBestFit As Boolean)
             If GridControl IsNot Nothing AndAlso GridControl.InvokeRequired Then
-                GridControl.Invoke(New Action(Of List(Of bulkMatchUpdateData), Boolean)(AddressOf MergeData), changes, forceBestFit)
+                GridControl.BeginInvoke(New Action(Of List(Of bulkMatchUpdateData), Boolean)(AddressOf MergeData), changes, forceBestFit)
                 Return
             End If
             BeginDataUpdate()
@@ -290,10 +293,10 @@ Namespace Controls
             RaiseEvent MergedData(Me, New mergedDataEventArgs)
         End Sub
 
-        ''' <summary>Empties the cells of the matching rows, all but the cells of match.</summary>
+        ''' <summary>Empties the cells of the matching rows, all but the cells of match; off the grid's thread it hands the work on, as MergeData does.</summary>
         Public Sub ClearColumnData(ByVal match As PTGridRow)
             If GridControl IsNot Nothing AndAlso GridControl.InvokeRequired Then
-                GridControl.Invoke(New Action(Of PTGridRow)(AddressOf ClearColumnData), match)
+                GridControl.BeginInvoke(New Action(Of PTGridRow)(AddressOf ClearColumnData), match)
                 Return
             End If
             SyncLock mTable.Rows.SyncRoot
