@@ -917,7 +917,8 @@ namespace DevExpress.XtraGrid.Scrolling
         if (bar.Parent != grid) grid.Controls.Add(bar);
         bar.SetRange(0, Math.Max(0, max), Math.Max(1, page), value);
         if (bar.Bounds != bounds) bar.Bounds = bounds;
-        if (bar.Visible != show) bar.Visible = show;
+        // Mono paints the grid at once when a child hides; under an update lock that paint waits for the message loop, as the grid's other changes do.
+        if (bar.Visible != show) { grid.BeginUpdate(); bar.Visible = show; grid.EndUpdate(); }
       }
     }
     internal void Detach() { h?.Parent?.Controls.Remove(h); v?.Parent?.Controls.Remove(v); }

@@ -95,6 +95,28 @@ Public Class QuoteScreensTests
             End Try
         End Function
 
+        ''' <summary>
+        ''' Opens the Option quotes sheet and picks EUR/USD, then GBP/USD, which has fewer expiries:
+        ''' the expiry bands and whether strikes showed, for each.
+        ''' </summary>
+        Public Function OptionQuotesSheetOfFewerExpiries() As Object()
+            Start()
+            Try
+                Dim sheet As PTFormOptionQuotesSheet = Open(Of PTFormOptionQuotesSheet)(_main.QuotesToolStrip, "Option quotes sheet")
+                Dim view As ProTrader.Controls.PTGridDEView = sheet.PtGridOptionView
+                Dim result As New List(Of Object)
+                For Each product As String In {"EUR/USD", "GBP/USD"}
+                    sheet.PTQuoteGridView.SetRowCellValue(0, sheet.PTQuoteGridView.Columns("col.cross.rate"), product)
+                    result.Add(WaitFor(Function() view.DataRowCount > 0 AndAlso sheet.PTQuoteGridView.GetRowCellDisplayText(0, "col.cross.rate") = product))
+                    sheet.PtGridOptionDE.Refresh()
+                    result.Add(view.Bands.Cast(Of DevExpress.XtraGrid.Views.BandedGrid.GridBand)().Count(Function(b) IsNumeric(b.Name)))
+                Next
+                Return result.ToArray()
+            Finally
+                [Stop]()
+            End Try
+        End Function
+
         ''' <summary>Picks EUR/USD under the Quotes tool strip's Option map: the map's title and whether its strikes showed.</summary>
         Public Function OptionMapFromQuotes() As Object()
             Start()
@@ -207,6 +229,11 @@ Public Class QuoteScreensTests
         Assert.Equal("Option quotes - USD/JPY  " & CStr(result(3)), CStr(result(0)))
         Assert.Equal({2, 0}, {CInt(result(1)), CInt(result(2))})
         Assert.True(CBool(result(4)))
+    End Sub
+
+    <Fact>
+    Public Sub TheOptionQuotesSheetGoesToAProductWithFewerExpiries()
+        Assert.Equal(New Object() {True, 4, True, 2}, _standIn.InClientDomain(Of Program)().OptionQuotesSheetOfFewerExpiries())
     End Sub
 
     <Fact>

@@ -215,9 +215,9 @@ Namespace Controls
             Return False
         End Function
 
-        ''' <summary>A product picker over the long names of the company's symbols.</summary>
+        ''' <summary>A product picker over the long names of the company's symbols; its list scrolls in the window's scroll bar style.</summary>
         Private Function CreateProductComboBox() As PTDevxRepositoryItemComboBox
-            Dim combo As New PTDevxRepositoryItemComboBox
+            Dim combo As New PTDevxRepositoryItemComboBox With {.ScrollBarStyle = Main.Main.workspace.styles.window}
             Dim symbols As FxBPricesInterfaces.ISymbolCollection = Models.Application.ApplicationModel.SymbolsCompany
             If symbols IsNot Nothing Then combo.Items.AddRange(Enumerable.Range(1, symbols.Count).Select(Function(i) symbols(i).SymbolLongName).ToArray())
             Return combo
