@@ -179,13 +179,13 @@ Public Class Trading
     ''' An account's rows, as CBTPosition writes them: its open positions and waiting orders after
     ''' a first row (order 0) with its balances; or, closed, its closed and cancelled ones of the
     ''' coverage, newest first: all of them, those of the day anchor (CoverageForwardClosedToday) or
-    ''' those from anchor on (CoverageForwardClosedNoTrade). The user's own person number stands for
-    ''' all the accounts the user holds.
+    ''' those from anchor on (CoverageForwardClosedNoTrade). The user's own person number, and "*"
+    ''' (all persons, as the account screens offer it), stand for all the accounts the user holds.
     ''' </summary>
     Public Function Positions(accountNumber As String, closed As Boolean, anchor As Date, coverage As BridgeTraderReportCoverages) As String
         Dim account As Account = FindAccount(accountNumber)
         Dim held As IEnumerable(Of Account)
-        If accountNumber = _user.@person Then
+        If accountNumber = _user.@person OrElse accountNumber = "*" Then
             held = Accounts.Values
         ElseIf account IsNot Nothing Then
             held = {account}

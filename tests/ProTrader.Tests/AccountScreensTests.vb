@@ -173,12 +173,23 @@ Public Class AccountScreensTests
             Next
         End Sub
 
-        ''' <summary>Closed and cancelled positions opened from the menu: each row's order number, account, side, quantity and status.</summary>
-        Public Function ClosedRows() As String()
+        ''' <summary>
+        ''' Closed and cancelled positions opened from the menu, then updated for each person picked in
+        ''' turn ("*": all persons) once its rows show: each row's order number, account, side,
+        ''' quantity and status.
+        ''' </summary>
+        Public Function ClosedRows(ByVal ParamArray persons As String()) As String()
             ClickMenu("title.close.cancelled.positions")
             Dim closed As PTFormClosedCancelledPositions = Find(Of PTFormClosedCancelledPositions)()
-            WaitFor(Function() Rows(closed.PTClosedPositionsGridView).Count > 0)
-            Return Rows(closed.PTClosedPositionsGridView).Select(Function(r) Cells(r, "col.order.number", "col.account", "col.buy.or.sell", "col.quantity", "col.status")).ToArray()
+            Dim cellsOf As Func(Of String()) = Function() Rows(closed.PTClosedPositionsGridView).Select(Function(r) Cells(r, "col.order.number", "col.account", "col.buy.or.sell", "col.quantity", "col.status")).ToArray()
+            Dim accounts As Func(Of String()) = Function() cellsOf().Select(Function(r) r.Split(" "c)(1)).Distinct().ToArray()
+            WaitFor(Function() cellsOf().Length > 0)
+            For Each person As String In persons
+                closed.AccountSelector.AccountManager.SelectedPerson = person
+                closed.ButtonUpdate.PerformClick()
+                WaitFor(Function() If(person = "*", {"1001", "1002"}.All(Function(a) accounts().Contains(a)), accounts().SequenceEqual({person})))
+            Next
+            Return cellsOf()
         End Function
     End Class
 
@@ -254,7 +265,7 @@ Public Class AccountScreensTests
             Assert.Contains("Processed", statusAndListed(0))
             Assert.Equal("False", statusAndListed(1))
             program.CancelLimitOrders("1001", 12)
-            Dim closedRows As String() = program.ClosedRows()
+            Dim closedRows As String() = program.ClosedRows("1002", "*")
             Assert.Contains(orderNumber & " 1002 lbl.order.buy 1 lbl.order.status.closed", closedRows)
             Assert.True(closedRows.Count(Function(r) r.Contains(" 1001 lbl.order.buy 1 lbl.order.status.cancelled")) >= 12)
         Finally

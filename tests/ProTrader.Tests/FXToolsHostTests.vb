@@ -125,8 +125,9 @@ Public Class FXToolsHostTests
         ''' <summary>
         ''' The program started, a EUR/USD call of 30 days at the money bought on account 1001 as the
         ''' ticket sends it, then the risk manager's model on the program's service, for account 1001,
-        ''' with the same call simulated: whether every actual row has one of its symbols, the actual total's
-        ''' symbol (the grid shows a total's delta only with one), and the premium of the actual call and of the simulated one.
+        ''' with the same call simulated, and a buy limit far under the market waiting: whether every actual row has one of its symbols, the actual total's
+        ''' symbol (the grid shows a total's delta only with one), the premium of the actual call and of the simulated one,
+        ''' and the number of actual rows and of the account's filled positions.
         ''' </summary>
         Public Function RiskOfABoughtCall() As Object()
             Start()
@@ -137,7 +138,10 @@ Public Class FXToolsHostTests
                 Dim premium As Double = trading.bridgeTrader.AccountOptionQuote("1001", Eur, expiry, strike, False, OptionStrategies.Vanilla, 0).PriceData(PriceValueTypes.Ask)
                 Call New PTOrder(trading).OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.MARKET, BridgeTraderTimeInForce.None, Eur, premium, 1, 1001, strike,
                     BridgeTraderOptionType.call_option, expiry, -1, Nothing, HedgeType.None, False)
-                trading.bridgeTrader.Accounts.GetAccount("1001").Reload()
+                Call New PTOrder(trading).OpenOrder(BridgeTraderBuyIndicator.Buy, BridgeTraderOrderType.LIMIT, BridgeTraderTimeInForce.GTC, Eur, 0.5, 1, 1001, 0,
+                    BridgeTraderOptionType.NotOption, Date.MinValue, -1, Nothing, HedgeType.None, False)
+                Dim account As IBTAccount = trading.bridgeTrader.Accounts.GetAccount("1001")
+                account.Reload()
                 Dim model As New EvtaTro.Tools.RiskManager.View.ViewModel.RiskManagerViewModel(trading.GetFxBTraderService(), ProTrader.Main.Main.GetLanguageService())
                 model.LoadAccount("1001")
                 model.AddSimulated()
@@ -145,7 +149,8 @@ Public Class FXToolsHostTests
                 model.SimulatedRows(0).Strike = strike
                 model.Recalculate()
                 Dim bought = model.ActualView.TableData.Rows.First(Function(r) r.Type = Types.Call AndAlso r.Strike = strike)
-                Return {model.ActualView.TableData.Rows.All(Function(r) r.Symbol.GetValueOrDefault(-1) >= 0), model.ActualView.ActualTotal.Symbol, bought.Premium, model.SimulatedRows(0).Premium}
+                Return {model.ActualView.TableData.Rows.All(Function(r) r.Symbol.GetValueOrDefault(-1) >= 0), model.ActualView.ActualTotal.Symbol, bought.Premium, model.SimulatedRows(0).Premium,
+                        model.ActualView.TableData.Rows.Count, account.OpenPositions().Cast(Of IBTOpenPosition)().Count(Function(p) p.isFilled)}
             Finally
                 [Stop]()
             End Try
@@ -171,13 +176,14 @@ Public Class FXToolsHostTests
         Assert.Equal({"1", "3", "Processed", "3"}, _standIn.InClientDomain(Of Program)().ExecuteFromOneOfTwoTools())
     End Sub
 
-    ''' <summary>The risk manager names an account's positions by the tool's symbols, and values a held call as it values the same call simulated.</summary>
+    ''' <summary>The risk manager names an account's positions by the tool's symbols, values a held call as it values the same call simulated, and leaves waiting orders out.</summary>
     <Fact>
     Public Sub TheRiskManagerValuesAnAccountsPositionsAsItsSimulatedOnes()
         Dim result As Object() = _standIn.InClientDomain(Of Program)().RiskOfABoughtCall()
         Assert.True(CBool(result(0)))
         Assert.NotNull(result(1))
         Assert.InRange(CDbl(result(2)), CDbl(result(3)) * 0.99, CDbl(result(3)) * 1.01)
+        Assert.Equal(result(5), result(4))
     End Sub
 
     ''' <summary>

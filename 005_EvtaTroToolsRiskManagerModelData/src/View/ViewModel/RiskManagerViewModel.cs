@@ -70,7 +70,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
         }
 
         /// <summary>
-        /// Reads the account's open positions and values them: symbol as the tool's symbols name it,
+        /// Reads the account's filled open positions (not its waiting orders) and values them: symbol as the tool's symbols name it,
         /// the server's fill, offset, P/L and greeks, the premium as a simulated row's.
         /// </summary>
         public void LoadAccount(string personNumber)
@@ -78,7 +78,7 @@ namespace EvtaTro.Tools.RiskManager.View.ViewModel
             PersonNumber = personNumber;
             m_ActualRows = new List<PositionsTableRow>();
             IBTAccount account = m_Service.GetAccount(personNumber);
-            foreach (IBTOpenPosition p in (IEnumerable)account?.OpenPositions() ?? new object[0])
+            foreach (IBTOpenPosition p in ((IEnumerable)account?.OpenPositions() ?? new object[0]).Cast<IBTOpenPosition>().Where(p => p.isFilled))
             {
                 var position = new Position
                 {
