@@ -108,7 +108,6 @@ Public Class QuoteScreensTests
                 For Each product As String In {"EUR/USD", "GBP/USD"}
                     sheet.PTQuoteGridView.SetRowCellValue(0, sheet.PTQuoteGridView.Columns("col.cross.rate"), product)
                     result.Add(WaitFor(Function() view.DataRowCount > 0 AndAlso sheet.PTQuoteGridView.GetRowCellDisplayText(0, "col.cross.rate") = product))
-                    sheet.PtGridOptionDE.Refresh()
                     result.Add(view.Bands.Cast(Of DevExpress.XtraGrid.Views.BandedGrid.GridBand)().Count(Function(b) IsNumeric(b.Name)))
                 Next
                 Return result.ToArray()
