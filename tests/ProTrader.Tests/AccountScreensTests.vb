@@ -40,6 +40,10 @@ Public Class AccountScreensTests
             Return {Rows(accounts.PTAccountGridView).Select(Function(r) Cells(r, "col.account", "col.balance", "col.required.margin")).OrderBy(Function(r) r).ToArray(),
                     balances.Select(Function(b) String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1} {2}", b.AccountNumber, b.EndBalance, b.InitialMargin)).OrderBy(Function(r) r).ToArray()}
         End Function
+
+        ''' <summary>The person list of the ticket BuyFromTicket opened last.</summary>
+        Public Property TicketPersons As String()
+
         ''' <summary>
         ''' A ticket opened from a quote as the quote grids open it: buys lots of the symbol for the
         ''' account (with the size button of that label, if any), of the order type chosen (the ticket
@@ -52,6 +56,7 @@ Public Class AccountScreensTests
             ticket.DisplayForm()
             Dim form As PTFormOrder = CType(ticket, PTFormOrder)
             WaitFor(Function() form.ButtonBuy.Enabled)
+            TicketPersons = form.AccountSelector.cboPersons.Items.Cast(Of String)().ToArray()
             form.AccountSelector.AccountManager.SelectedPerson = account
             Dim sizeButton As RadioButton = {form.RadioButtonOne, form.RadioButtonTen, form.RadioButtonHundred}.FirstOrDefault(Function(b) b.Text = CStr(lots))
             If sizeButton IsNot Nothing Then sizeButton.PerformClick() Else form.NumericUpDownSize.Value = lots
@@ -212,6 +217,7 @@ Public Class AccountScreensTests
         program.Start()
         Try
             Assert.Contains("Processed", program.BuyFromTicket("EUR/USD", "1001", 2))
+            Assert.Equal({"100", "1001", "1002"}, program.TicketPersons)
             Assert.Contains(program.OpenPositionsRows(), Function(r) r.EndsWith(" 1001 EUR/USD lbl.order.buy 2 lbl.order.status.open"))
         Finally
             program.Stop()

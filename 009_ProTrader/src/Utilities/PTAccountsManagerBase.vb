@@ -24,7 +24,18 @@ Namespace Utilities
         Private mPersonIsVisible As Boolean = True
         Private mPersonIsTextBox As Boolean
 
-        Public Property ShowAllPersonItemForUnselectedOffice As Boolean = True
+        Private mShowAllPersonItemForUnselectedOffice As Boolean = True
+
+        ''' <summary>A change after Initialize lists the persons again.</summary>
+        Public Property ShowAllPersonItemForUnselectedOffice As Boolean
+            Get
+                Return mShowAllPersonItemForUnselectedOffice
+            End Get
+            Set(ByVal value As Boolean)
+                mShowAllPersonItemForUnselectedOffice = value
+                If mApplication IsNot Nothing Then UpdatePersons(SelectedOffice)
+            End Set
+        End Property
 
         Protected Sub New()
         End Sub
