@@ -147,6 +147,10 @@ namespace EvtaTro.Tools.Common.Services.Style
                     }
                 }
             }
+            else
+            {
+                navigator.MoveToChild(XPathNodeType.Element);
+            }
      
             try
             {
