@@ -316,6 +316,7 @@ namespace DevExpress.XtraEditors.Repository
     protected virtual void OnValueMemberChanged(string oldValue, string newValue) { }
 
     internal IList Rows => ListSource.GetList(dataSource);
+    public int GetDataSourceRowCount() => Rows.Count;
     internal object GetValue(object row) => ListSource.GetValue(row, valueMember);
     internal string GetText(object row, string member) => DisplayFormat.GetDisplayText(ListSource.GetValue(row, string.IsNullOrEmpty(member) ? displayMember : member));
     internal int IndexOfValue(object value)

@@ -45,8 +45,9 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Controls
             {
                 if (e.IsSpinUp) //spin up
                 {
-                        // No upper-bound check is made here before stepping up.
-                        lookUpEdit.ItemIndex += 1;
+                        // Step up only while a later item exists.
+                        if (lookUpEdit.ItemIndex < lookUpEdit.Properties.GetDataSourceRowCount() - 1)
+                            lookUpEdit.ItemIndex += 1;
                         return;
                 }
 
