@@ -111,6 +111,11 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
         {
             // Unlike the ApplyStyles overloads, this does not consult CanApplyStyles, so
             // applyStyles does not stop the chart style from being applied.
+            if (!m_CommonStyleCreated)
+            {
+                return;
+            }
+
             m_StylerFactory.CreateStyler(chartControl).ApplyStyle(chartControl);
         }
 
