@@ -29,7 +29,10 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers.Stylers
             gridControl.ForeColor = CommonStyle.styles.window.font.foreColor.ToCLRColor();
             // The main view is cast to GridView; a banded view is a GridView too, so it gets the
             // row styles and then its band headers.
-            ApplyStyleToGridView((GridView)gridControl.MainView);
+            if (gridControl.MainView is GridView)
+            {
+                ApplyStyleToGridView((GridView)gridControl.MainView);
+            }
             if (gridControl.MainView is BandedGridView)
             {
                 ApplyStyleToBandedGridView((BandedGridView)gridControl.MainView);
