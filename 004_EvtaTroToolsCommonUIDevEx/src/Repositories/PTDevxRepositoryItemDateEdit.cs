@@ -55,12 +55,11 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Repositories {
 		}
 
 		/// <summary>
-		/// With no subscriber, local midnight is converted to UTC. For example, at UTC+2 the result
-		/// is 22:00 on the previous day, so .Date gives that day.
+		/// With no subscriber, local midnight of the current local day is returned.
 		/// </summary>
 		public DateTime GetCustomToday() {
 			EventHandler<CustomTodayEventArgs> handler = (EventHandler<CustomTodayEventArgs>)Events[fCustomToday];
-			if (handler == null) return DateTime.Today.ToUniversalTime();
+			if (handler == null) return DateTime.Today;
 			CustomTodayEventArgs e = new CustomTodayEventArgs();
 			handler(this, e);
 			return e.Today;
