@@ -679,9 +679,10 @@ namespace EvtaTro.Tools.RiskManager.UI.DevEx.Controls
         /// <param name="e">Event args.</param>
         private void gridView_CustomColumnDisplayText(object sender, CustomColumnDisplayTextEventArgs e)
         {
-            // The row is cast directly, and the greek and symbol checks below read it without
-            // testing for null.
+            // The row is cast directly. Handles without a data row keep their default text.
             PositionsTableRow rowData = (PositionsTableRow)gridView.GetRow(e.RowHandle);
+            if (rowData == null)
+                return;
             bool isGreek = false;
             PositionsTableColumns column = (PositionsTableColumns)e.Column.Tag;
 
