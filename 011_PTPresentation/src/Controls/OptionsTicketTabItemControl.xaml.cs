@@ -495,6 +495,7 @@ namespace PTPresentation.Controls
 
             // Label style changes restyle the spin box fonts and fore colours through
             // TicketViewStyle_PropertyChanged.
+            TicketViewStyle.Instance.PropertyChanged -= this.TicketViewStyle_PropertyChanged;
             TicketViewStyle.Instance.PropertyChanged += this.TicketViewStyle_PropertyChanged;
         }
 
@@ -571,7 +572,10 @@ namespace PTPresentation.Controls
         /// <param name="e"></param>
         private void datePicker_SelectionChanged(object sender, RoutedEventArgs e)
         {
-            (this.DataContext as OrderTicketOptionsTabViewModel).ExpiryText = ((RadDateTimePicker)this.datePicker).SelectedDate.Value.ToString(PTPresentation.Util.Strings.Instance.PTStrings.GetValue("other.format.option.sheet.date.pattern"));
+            if (((RadDateTimePicker)this.datePicker).SelectedDate.HasValue)
+            {
+                (this.DataContext as OrderTicketOptionsTabViewModel).ExpiryText = ((RadDateTimePicker)this.datePicker).SelectedDate.Value.ToString(PTPresentation.Util.Strings.Instance.PTStrings.GetValue("other.format.option.sheet.date.pattern"));
+            }
         }
 
         /// <summary>
@@ -625,9 +629,18 @@ namespace PTPresentation.Controls
             buyBinding.Source = e.NewValue;
             BindingOperations.SetBinding(this.OptionsQuoteControl.buyButton, Button.IsEnabledProperty, buyBinding);
 
-            // Dispatcher.Invoke runs the initialization synchronously, so the spin boxes are
-            // loaded before margin visibility is worked out below.
-            this.Dispatcher.Invoke(new InitializeControlsDelegate(this.InitializeUpDownControls));
+            OrderTicketOptionsTabViewModel oldViewModel = e.OldValue as OrderTicketOptionsTabViewModel;
+            if (oldViewModel != null)
+            {
+                oldViewModel.PropertyChanged -= this.OptionsTicketTabItemControl_PropertyChanged;
+            }
+
+            if (e.NewValue is OrderTicketOptionsTabViewModel)
+            {
+                // Dispatcher.Invoke runs the initialization synchronously, so the spin boxes are
+                // loaded before margin visibility is worked out below.
+                this.Dispatcher.Invoke(new InitializeControlsDelegate(this.InitializeUpDownControls));
+            }
 
             // Margin hints are set from the new view model's buy and sell state.
             UpdateMarginDataVisibility();
