@@ -292,8 +292,8 @@ Namespace FxBPrices
         ''' <summary>The account, the symbol and the settings models as one node (appended to parent when given).</summary>
         Friend Function ExportxmlEx(ByVal doc As XmlDocument, ByVal parent As Object) As XmlNode
             Dim node As XmlNode = modSharedFunctions.CreateXMLNode(doc, NodeName)
-            modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(node, AccountAttribute, _accountNumber)
-            modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(node, SymbolAttribute, _symbolName)
+            modSharedFunctions.SetXmlAttribute(node, AccountAttribute, _accountNumber)
+            modSharedFunctions.SetXmlAttribute(node, SymbolAttribute, _symbolName)
             _settings.XMLFormat = _xmlFormat
             node.AppendChild(CType(_settings, CCompanySettingsCollection).BuildXml(doc))
             If parent IsNot Nothing Then CType(parent, XmlNode).AppendChild(node)
@@ -302,8 +302,8 @@ Namespace FxBPrices
 
         ''' <summary>Reads a node of ExportxmlEx; replace replaces the settings it holds, else merges them.</summary>
         Friend Sub ImportxmlEx(ByVal node As XmlNode, ByVal replace As Boolean)
-            _accountNumber = modSharedFunctions.aYOagKLbMVXHKmGtmqNZrlDDuzLT(node, AccountAttribute)
-            _symbolName = modSharedFunctions.aYOagKLbMVXHKmGtmqNZrlDDuzLT(node, SymbolAttribute)
+            _accountNumber = modSharedFunctions.GetXmlAttribute(node, AccountAttribute)
+            _symbolName = modSharedFunctions.GetXmlAttribute(node, SymbolAttribute)
             For Each child As XmlNode In node.ChildNodes
                 Dim settingsNode As XmlNode = child
                 CType(_settings, CCompanySettingsCollection).ReadSettingsNode(settingsNode, replace)

@@ -137,7 +137,7 @@ Namespace FxBPrices
                         {"Underlying", underlyingRate}, {"Forward", ForwardRate}, {"Volatility", volatility.Trader},
                         {"VolatilityStatus", volatility.Status}, {"Domestic", interestRates.Domestic},
                         {"Foreign", interestRates.Foreign}, {"Days", dte_calculate_value}, {"SettingsDate", settingsDate}}
-                    modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(node, item.Key, item.Value)
+                    modSharedFunctions.SetXmlAttribute(node, item.Key, item.Value)
                 Next
                 Return node
             End Function

@@ -120,17 +120,17 @@ Namespace FxBPrices
         End Property
 
         Public Function ExportXml() As String Implements IPricesSettings.ExportXml
-            Return pzlhRWxumcfelrAlbQFhJWLkTZxk(New XmlDocument).OuterXml
+            Return BuildPeriodNodeWithExpiry(New XmlDocument).OuterXml
         End Function
 
         ''' <summary>Replaces the settings with those of the XML.</summary>
         Public Sub ImportXml(Xml As String) Implements IPricesSettings.ImportXml
-            TppWhuXISRwGBuqKnHdmkDMPHQLx(LoadNode(Xml), True)
+            ReadPeriodNode(LoadNode(Xml), True)
         End Sub
 
         ''' <summary>Sets only what the XML holds.</summary>
         Public Sub ImportXmlMerge(Xml As String) Implements IPricesSettings.ImportXmlMerge
-            TppWhuXISRwGBuqKnHdmkDMPHQLx(LoadNode(Xml), False)
+            ReadPeriodNode(LoadNode(Xml), False)
         End Sub
 
         Private Shared Function LoadNode(xml As String) As XmlNode
@@ -140,7 +140,7 @@ Namespace FxBPrices
         End Function
 
         ''' <summary>Reads a period node; replace first clears the values.</summary>
-        Friend Sub TppWhuXISRwGBuqKnHdmkDMPHQLx(ByVal node As XmlNode, ByVal replace As Boolean)
+        Friend Sub ReadPeriodNode(ByVal node As XmlNode, ByVal replace As Boolean)
             Dim texts As New Dictionary(Of String, String)
             For Each attribute As XmlAttribute In node.Attributes
                 texts(attribute.Name) = attribute.Value
@@ -153,15 +153,15 @@ Namespace FxBPrices
                 For Each text As KeyValuePair(Of String, String) In texts
                     Dim settingType As SettingValueTypes
                     Select Case text.Key
-                        Case modSharedFunctions.LqUgRaGCYIuwRoVpwlHmhcwDmGbWb, modSharedFunctions.vYexnvNbhuARZFwTEYHYrqwmldZr
-                            _expirationDate = modSharedFunctions.ZETAxyAfHLnSQcFKJotFwupufgCAA(text.Value)
+                        Case modSharedFunctions.ExpiryAttribName, modSharedFunctions.ExpiryNodeName
+                            _expirationDate = modSharedFunctions.ParseXmlDate(text.Value)
                         Case EntryDateName
-                            _entryDate = modSharedFunctions.ZETAxyAfHLnSQcFKJotFwupufgCAA(text.Value)
+                            _entryDate = modSharedFunctions.ParseXmlDate(text.Value)
                         Case TenorName
                             _tenor = text.Value
                         Case Else
                             If [Enum].TryParse(text.Key, settingType) AndAlso [Enum].IsDefined(GetType(SettingValueTypes), settingType) Then
-                                _values(settingType) = modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(text.Value, 0)
+                                _values(settingType) = modSharedFunctions.ParseXmlDouble(text.Value, 0)
                             End If
                     End Select
                 Next
@@ -173,7 +173,7 @@ Namespace FxBPrices
         ''' The period node; the expiry only as an attribute (an expiry element would keep the
         ''' exporter from adding the node). With OnlyExportGIDs, the expiry alone.
         ''' </summary>
-        Friend Function nqNIAvANPCFMKACPNxFtWrIhGBZBA(ByVal doc As XmlDocument) As XmlNode
+        Friend Function BuildPeriodNode(ByVal doc As XmlDocument) As XmlNode
             Dim node As XmlNode = NewNode(doc)
             If Not ElementLayout Then Write(node, ExpiryName, _expirationDate)
             If OnlyExportGIDs Then Return node
@@ -188,8 +188,8 @@ Namespace FxBPrices
         End Function
 
         ''' <summary>The period node with its expiry.</summary>
-        Friend Function pzlhRWxumcfelrAlbQFhJWLkTZxk(ByVal doc As XmlDocument) As XmlNode
-            Dim node As XmlNode = nqNIAvANPCFMKACPNxFtWrIhGBZBA(doc)
+        Friend Function BuildPeriodNodeWithExpiry(ByVal doc As XmlDocument) As XmlNode
+            Dim node As XmlNode = BuildPeriodNode(doc)
             If ElementLayout Then Write(node, ExpiryName, _expirationDate)
             Return node
         End Function
@@ -198,7 +198,7 @@ Namespace FxBPrices
         ''' What other holds differently, as a period node with other's values, its model number (when
         ''' set) and its expiry; a node with nothing in it when both are the same.
         ''' </summary>
-        Friend Function dybehXoAQoKcmeCyvUKChGHKBlOr(ByVal other As IPricesSettings) As XmlNode
+        Friend Function BuildDiffNode(ByVal other As IPricesSettings) As XmlNode
             Dim source As CPricesSettings = CType(other, CPricesSettings)
             Dim node As XmlNode = NewNode(New XmlDocument)
             If source._entryDate <> _entryDate Then Write(node, EntryDateName, source._entryDate)
@@ -224,7 +224,7 @@ Namespace FxBPrices
 
         Private ReadOnly Property ExpiryName As String
             Get
-                Return If(ElementLayout, modSharedFunctions.vYexnvNbhuARZFwTEYHYrqwmldZr, modSharedFunctions.LqUgRaGCYIuwRoVpwlHmhcwDmGbWb)
+                Return If(ElementLayout, modSharedFunctions.ExpiryNodeName, modSharedFunctions.ExpiryAttribName)
             End Get
         End Property
 
@@ -236,7 +236,7 @@ Namespace FxBPrices
             If ElementLayout Then
                 modSharedFunctions.AppendXmlNode(node, name, value)
             Else
-                modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(node, name, value)
+                modSharedFunctions.SetXmlAttribute(node, name, value)
             End If
         End Sub
 

@@ -195,7 +195,7 @@ Partial Friend Class PricesExporter
         ParseNode(oNode, bFromDB)
     End Sub
     ''' <summary>
-    ''' Reads either of two layouts. If the root is named hDLmlpluVJNZqsaaRGjXBIbQapreA, the values
+    ''' Reads either of two layouts. If the root is named CompanySettingsAttribNodeName, the values
     ''' are attributes; any other root name is read as the element layout. The reset on bFromDB
     ''' clears only format code, title and text; stored periods are not cleared. Unrecognised
     ''' attributes and elements are ignored.
@@ -207,45 +207,45 @@ Partial Friend Class PricesExporter
         If (oPrices Is Nothing) Then
             Return
         End If
-        If (oPrices.Name = FxBPrices.modSharedFunctions.hDLmlpluVJNZqsaaRGjXBIbQapreA) Then
+        If (oPrices.Name = FxBPrices.modSharedFunctions.CompanySettingsAttribNodeName) Then
             For Each oA As Xml.XmlAttribute In oPrices.Attributes
                 Dim sAttr As String = oA.Name
                 Select Case sAttr
-                    Case FxBPrices.modSharedFunctions.zfyimddSInRqkDHWRVfxlSAvuestA
-                        _formatCode = FxBPrices.modSharedFunctions.EtIlRCcRwkJgUyuzKvEEVjxadQsK(oA.Value)
-                    Case FxBPrices.modSharedFunctions.NshdsaDHNOJJHSHioCkFhtVdrXLrB
+                    Case FxBPrices.modSharedFunctions.FormatCodeAttribName
+                        _formatCode = FxBPrices.modSharedFunctions.ParseXmlShort(oA.Value)
+                    Case FxBPrices.modSharedFunctions.TitleAttribName
                         _title = oA.Value
-                    Case FxBPrices.modSharedFunctions.FNToxceRJEjAfMniODdMCmzqQlxlA
+                    Case FxBPrices.modSharedFunctions.TextAttribName
                         _text = oA.Value
-                    Case FxBPrices.modSharedFunctions.zrOuuDjvbsinDVJgUjmejXtkgfbaA
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oA.Value, 0))
-                    Case FxBPrices.modSharedFunctions.XmoEvmmyzztmtXZNwkVakGNGWSec
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oA.Value, 0))
-                    Case FxBPrices.modSharedFunctions.UEWUxwFOdxMDBouCfdoQKTRxvbuy
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eRate, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oA.Value, 0))
-                    Case FxBPrices.modSharedFunctions.WUHdrWefYXRHZnAqYXnQDWEdrWhM
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oA.Value, 0))
-                    Case FxBPrices.modSharedFunctions.MOuSwHEUanzfAaiBrKATXRlhAhNO
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oA.Value, 0))
-                    Case FxBPrices.modSharedFunctions.tZXKoFjgRYjAMoLdzTRDKbyEwaiU
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oA.Value, 0))
-                    Case FxBPrices.modSharedFunctions.aYhwzWtXsDjRifLdyzBsKGNHSNab
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oA.Value, 0))
-                    Case FxBPrices.modSharedFunctions.OLFjzAeVJuAnACUiTLFLhAWVydDA
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oA.Value, 0))
-                    Case FxBPrices.modSharedFunctions.mQnNunPbmAuaotvBwhJvhEMixuou
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oA.Value, 0))
-                    Case FxBPrices.modSharedFunctions.IYUZxGWpJMmXkeJzxJgdxNwbltql
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oA.Value, 0))
+                    Case FxBPrices.modSharedFunctions.AskQtyAttribName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty, FxBPrices.modSharedFunctions.ParseXmlDouble(oA.Value, 0))
+                    Case FxBPrices.modSharedFunctions.RateOldAttribName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld, FxBPrices.modSharedFunctions.ParseXmlDouble(oA.Value, 0))
+                    Case FxBPrices.modSharedFunctions.RateAttribName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eRate, FxBPrices.modSharedFunctions.ParseXmlDouble(oA.Value, 0))
+                    Case FxBPrices.modSharedFunctions.SwapPriceAttribName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice, FxBPrices.modSharedFunctions.ParseXmlDouble(oA.Value, 0))
+                    Case FxBPrices.modSharedFunctions.MSFactorAttribName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor, FxBPrices.modSharedFunctions.ParseXmlDouble(oA.Value, 0))
+                    Case FxBPrices.modSharedFunctions.BidCorrectionAttribName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection, FxBPrices.modSharedFunctions.ParseXmlDouble(oA.Value, 0))
+                    Case FxBPrices.modSharedFunctions.SpreadFactorAttribName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor, FxBPrices.modSharedFunctions.ParseXmlDouble(oA.Value, 0))
+                    Case FxBPrices.modSharedFunctions.Spread10MMAttribName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM, FxBPrices.modSharedFunctions.ParseXmlDouble(oA.Value, 0))
+                    Case FxBPrices.modSharedFunctions.SpreadCorrectionAttribName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection, FxBPrices.modSharedFunctions.ParseXmlDouble(oA.Value, 0))
+                    Case FxBPrices.modSharedFunctions.BidCorrectionOldAttribName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld, FxBPrices.modSharedFunctions.ParseXmlDouble(oA.Value, 0))
                 End Select
             Next
             For Each oNod As Xml.XmlNode In oPrices.ChildNodes
-                If (oNod.Name = FxBPrices.modSharedFunctions.IRgQRpQwqCjFfqsZBxMzOmpvesmx) Then
+                If (oNod.Name = FxBPrices.modSharedFunctions.ModelAttribNodeName) Then
                     ' Only the date part is used as the key, so entries for the same day share one
                     ' slot.
-                    Dim dExpiryDate As Date = FxBPrices.modSharedFunctions.ZETAxyAfHLnSQcFKJotFwupufgCAA(CStr(FxBPrices.modSharedFunctions.aYOagKLbMVXHKmGtmqNZrlDDuzLT(oNod, FxBPrices.modSharedFunctions.LqUgRaGCYIuwRoVpwlHmhcwDmGbWb)))
+                    Dim dExpiryDate As Date = FxBPrices.modSharedFunctions.ParseXmlDate(CStr(FxBPrices.modSharedFunctions.GetXmlAttribute(oNod, FxBPrices.modSharedFunctions.ExpiryAttribName)))
                     Dim dDate As Date = dExpiryDate.Date
-                    Dim oDelete As Xml.XmlAttribute = oNod.Attributes(FxBPrices.modSharedFunctions.ozrvYNuJlANiRGOwWMlTOUrNNGMM)
+                    Dim oDelete As Xml.XmlAttribute = oNod.Attributes(FxBPrices.modSharedFunctions.DeleteAttribName)
                     ' A deletion attribute counts only when its value is empty. Any other value
                     ' falls through to the load or merge below.
                     If (oDelete IsNot Nothing) AndAlso (oDelete.Value = "") Then
@@ -258,7 +258,7 @@ Partial Friend Class PricesExporter
                         ' exception leaves an empty entry under that date.
                         Dim oNew As New FxBPrices.CPricesSettings(_companyPrices, _calendar)
                         Me(dDate) = oNew
-                        oNew.TppWhuXISRwGBuqKnHdmkDMPHQLx(oNod, bFromDB)
+                        oNew.ReadPeriodNode(oNod, bFromDB)
                     Else
                         ' Otherwise the node is merged into the existing settings for that date,
                         ' or into a new one when none exists.
@@ -283,37 +283,37 @@ Partial Friend Class PricesExporter
             For Each oNode As Xml.XmlNode In oPrices.ChildNodes
                 Dim sNod As String = oNode.Name
                 Select Case sNod
-                    Case FxBPrices.modSharedFunctions.sEhxajbKeKjxuOUqnbqtjQyAuFXTA
-                        _formatCode = FxBPrices.modSharedFunctions.EtIlRCcRwkJgUyuzKvEEVjxadQsK(oNode.InnerText)
-                    Case FxBPrices.modSharedFunctions.ABuCBEheKANTxdEWxJBoNeZStrKrA
+                    Case FxBPrices.modSharedFunctions.FormatCodeNodeName
+                        _formatCode = FxBPrices.modSharedFunctions.ParseXmlShort(oNode.InnerText)
+                    Case FxBPrices.modSharedFunctions.TitleNodeName
                         _title = oNode.InnerText
-                    Case FxBPrices.modSharedFunctions.gAhtcyvRGBIYnGwSPoWUMesFeivh
+                    Case FxBPrices.modSharedFunctions.TextNodeName
                         _text = oNode.InnerText
-                    Case FxBPrices.modSharedFunctions.ICvdPkawOLmcNlBEpOshAKvwztDq
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oNode.InnerText, 0))
-                    Case FxBPrices.modSharedFunctions.QXVRlnVMAUJpBHXXCDSlwgfTHofj
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oNode.InnerText, 0))
-                    Case FxBPrices.modSharedFunctions.lPoHySyscLgiGblZwOTsnftYpiRn
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eRate, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oNode.InnerText, 0))
-                    Case FxBPrices.modSharedFunctions.OmJgsVAxigTOfoqFuCNupqKsJPzXA
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oNode.InnerText, 0))
-                    Case FxBPrices.modSharedFunctions.ulAnVtBQtwwoCPppgdKADzALcoJfb
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oNode.InnerText, 0))
-                    Case FxBPrices.modSharedFunctions.WXUtpvTByJvyCDBwILBxNbYSlTMS
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oNode.InnerText, 0))
-                    Case FxBPrices.modSharedFunctions.qSQyWZiGdSGgZeLOMrpLBkWaVtRB
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oNode.InnerText, 0))
-                    Case FxBPrices.modSharedFunctions.KzyTnrRzDNUpwiMIoPorvpsgGWsQ
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oNode.InnerText, 0))
-                    Case FxBPrices.modSharedFunctions.CiEgWYaqngktAFFHLlkJpvgZuppqA
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oNode.InnerText, 0))
-                    Case FxBPrices.modSharedFunctions.thgmsLCGhovdOBQcbsFrKlOaQaxK
-                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld, FxBPrices.modSharedFunctions.HswnmNnOyjeeyBlIQdVYtUYiTSLaA(oNode.InnerText, 0))
-                    Case FxBPrices.modSharedFunctions.IHRXMMktclWFyOzDJfHVKniDDHBEA
-                        Dim oExpiryNode As Xml.XmlNode = oNode.SelectSingleNode(FxBPrices.modSharedFunctions.vYexnvNbhuARZFwTEYHYrqwmldZr)
+                    Case FxBPrices.modSharedFunctions.AskQtyNodeName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty, FxBPrices.modSharedFunctions.ParseXmlDouble(oNode.InnerText, 0))
+                    Case FxBPrices.modSharedFunctions.RateOldNodeName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld, FxBPrices.modSharedFunctions.ParseXmlDouble(oNode.InnerText, 0))
+                    Case FxBPrices.modSharedFunctions.RateNodeName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eRate, FxBPrices.modSharedFunctions.ParseXmlDouble(oNode.InnerText, 0))
+                    Case FxBPrices.modSharedFunctions.SwapPriceNodeName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice, FxBPrices.modSharedFunctions.ParseXmlDouble(oNode.InnerText, 0))
+                    Case FxBPrices.modSharedFunctions.MSFactorNodeName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor, FxBPrices.modSharedFunctions.ParseXmlDouble(oNode.InnerText, 0))
+                    Case FxBPrices.modSharedFunctions.BidCorrectionNodeName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection, FxBPrices.modSharedFunctions.ParseXmlDouble(oNode.InnerText, 0))
+                    Case FxBPrices.modSharedFunctions.SpreadFactorNodeName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor, FxBPrices.modSharedFunctions.ParseXmlDouble(oNode.InnerText, 0))
+                    Case FxBPrices.modSharedFunctions.Spread10MMNodeName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM, FxBPrices.modSharedFunctions.ParseXmlDouble(oNode.InnerText, 0))
+                    Case FxBPrices.modSharedFunctions.SpreadCorrectionNodeName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection, FxBPrices.modSharedFunctions.ParseXmlDouble(oNode.InnerText, 0))
+                    Case FxBPrices.modSharedFunctions.BidCorrectionOldNodeName
+                        SetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld, FxBPrices.modSharedFunctions.ParseXmlDouble(oNode.InnerText, 0))
+                    Case FxBPrices.modSharedFunctions.ModelNodeName
+                        Dim oExpiryNode As Xml.XmlNode = oNode.SelectSingleNode(FxBPrices.modSharedFunctions.ExpiryNodeName)
                         ' Period elements without an expiry child are skipped without error.
                         If (oExpiryNode IsNot Nothing) Then
-                            Dim dExpiryDate As Date = FxBPrices.modSharedFunctions.ZETAxyAfHLnSQcFKJotFwupufgCAA(oExpiryNode.InnerText)
+                            Dim dExpiryDate As Date = FxBPrices.modSharedFunctions.ParseXmlDate(oExpiryNode.InnerText)
                             Dim dDate As Date = dExpiryDate.Date
                             Dim oDelete As Xml.XmlAttribute = oNode.Attributes(FxBPrices.modSharedFunctions.jbNaCPqBoAtVowKHqDnMVGJmHgaM)
                             If (oDelete IsNot Nothing) AndAlso (oDelete.Value = "") Then
@@ -323,7 +323,7 @@ Partial Friend Class PricesExporter
                             ElseIf bFromDB Then
                                 Dim oNew As New FxBPrices.CPricesSettings(_companyPrices, _calendar)
                                 Me(dDate) = oNew
-                                oNew.TppWhuXISRwGBuqKnHdmkDMPHQLx(oNode, bFromDB)
+                                oNew.ReadPeriodNode(oNode, bFromDB)
                             Else
                                 Dim oChild As FxBPricesInterfaces.IPricesSettings = Me(dDate)
                                 If (oChild Is Nothing) Then
@@ -343,102 +343,102 @@ Partial Friend Class PricesExporter
         End If
     End Sub
     ''' <summary>
-    ''' fbxErrorString selects the root mbLteHfwreKFfvwCeXiqpUoGpjIc and writes values as child
-    ''' elements. Every other format uses root hDLmlpluVJNZqsaaRGjXBIbQapreA with attributes,
+    ''' fbxErrorString selects the root CompanySettingsNodeName and writes values as child
+    ''' elements. Every other format uses root CompanySettingsAttribNodeName with attributes,
     ''' matching the two branches of ParseNode. A zero format code, zero numbers and empty strings
     ''' are left out, so a reader cannot tell zero from absent.
     ''' </summary>
     Friend Function BuildXmlNode(ByRef oXMLDoc As Xml.XmlDocument, Optional ByVal bForceAllDates As Boolean = False) As Xml.XmlNode
         Dim oRet As Xml.XmlNode
         If (Me._xmlFormat <> FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
-            oRet = FxBPrices.modSharedFunctions.CreateXMLNode(oXMLDoc, FxBPrices.modSharedFunctions.hDLmlpluVJNZqsaaRGjXBIbQapreA)
+            oRet = FxBPrices.modSharedFunctions.CreateXMLNode(oXMLDoc, FxBPrices.modSharedFunctions.CompanySettingsAttribNodeName)
         Else
-            oRet = FxBPrices.modSharedFunctions.CreateXMLNode(oXMLDoc, FxBPrices.modSharedFunctions.mbLteHfwreKFfvwCeXiqpUoGpjIc)
+            oRet = FxBPrices.modSharedFunctions.CreateXMLNode(oXMLDoc, FxBPrices.modSharedFunctions.CompanySettingsNodeName)
         End If
         If (Me._xmlFormat <> FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
             If (Me._formatCode <> 0) Then
-                FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.zfyimddSInRqkDHWRVfxlSAvuestA, Me._formatCode)
+                FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.FormatCodeAttribName, Me._formatCode)
             End If
             If (_title.Length > 0) Then
-                FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.NshdsaDHNOJJHSHioCkFhtVdrXLrB, _title)
+                FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.TitleAttribName, _title)
             End If
             If (_text.Length > 0) Then
-                FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.FNToxceRJEjAfMniODdMCmzqQlxlA, _text)
+                FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.TextAttribName, _text)
             End If
             ' _onlyExportGids drops only the data values; format code, title and text are still
             ' written.
             If Not (Me._onlyExportGids) Then
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.zrOuuDjvbsinDVJgUjmejXtkgfbaA, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty))
+                    FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.AskQtyAttribName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.XmoEvmmyzztmtXZNwkVakGNGWSec, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld))
+                    FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.RateOldAttribName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRate) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.UEWUxwFOdxMDBouCfdoQKTRxvbuy, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRate))
+                    FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.RateAttribName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRate))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.WUHdrWefYXRHZnAqYXnQDWEdrWhM, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice))
+                    FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.SwapPriceAttribName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.MOuSwHEUanzfAaiBrKATXRlhAhNO, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor))
+                    FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.MSFactorAttribName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.tZXKoFjgRYjAMoLdzTRDKbyEwaiU, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection))
+                    FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.BidCorrectionAttribName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.aYhwzWtXsDjRifLdyzBsKGNHSNab, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor))
+                    FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.SpreadFactorAttribName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.OLFjzAeVJuAnACUiTLFLhAWVydDA, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM))
+                    FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.Spread10MMAttribName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.mQnNunPbmAuaotvBwhJvhEMixuou, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection))
+                    FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.SpreadCorrectionAttribName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oRet, FxBPrices.modSharedFunctions.IYUZxGWpJMmXkeJzxJgdxNwbltql, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld))
+                    FxBPrices.modSharedFunctions.SetXmlAttribute(oRet, FxBPrices.modSharedFunctions.BidCorrectionOldAttribName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld))
                 End If
             End If
         Else
             If (Me._formatCode <> 0) Then
-                FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.sEhxajbKeKjxuOUqnbqtjQyAuFXTA, Me._formatCode)
+                FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.FormatCodeNodeName, Me._formatCode)
             End If
             If (_title.Length > 0) Then
-                FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.ABuCBEheKANTxdEWxJBoNeZStrKrA, _title)
+                FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.TitleNodeName, _title)
             End If
             If (_text.Length > 0) Then
-                FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.gAhtcyvRGBIYnGwSPoWUMesFeivh, _text)
+                FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.TextNodeName, _text)
             End If
             If Not (Me._onlyExportGids) Then
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.ICvdPkawOLmcNlBEpOshAKvwztDq, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.AskQtyNodeName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eAskQty))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.QXVRlnVMAUJpBHXXCDSlwgfTHofj, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.RateOldNodeName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRateOld))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRate) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.lPoHySyscLgiGblZwOTsnftYpiRn, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRate))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.RateNodeName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eRate))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.OmJgsVAxigTOfoqFuCNupqKsJPzXA, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.SwapPriceNodeName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSwapPrice))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.ulAnVtBQtwwoCPppgdKADzALcoJfb, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.MSFactorNodeName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eMSFactor))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.WXUtpvTByJvyCDBwILBxNbYSlTMS, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.BidCorrectionNodeName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrection))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.qSQyWZiGdSGgZeLOMrpLBkWaVtRB, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.SpreadFactorNodeName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadFactor))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.KzyTnrRzDNUpwiMIoPorvpsgGWsQ, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.Spread10MMNodeName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpread10MM))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.CiEgWYaqngktAFFHLlkJpvgZuppqA, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.SpreadCorrectionNodeName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eSpreadCorrection))
                 End If
                 If (Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld) <> 0.0R) Then
-                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.thgmsLCGhovdOBQcbsFrKlOaQaxK, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld))
+                    FxBPrices.modSharedFunctions.AppendXmlNode(oRet, FxBPrices.modSharedFunctions.BidCorrectionOldNodeName, Me.GetDataValue(FxBPricesInterfaces.SAMDataValues.eBidCorrectionOld))
                 End If
             End If
         End If
@@ -450,34 +450,34 @@ Partial Friend Class PricesExporter
                 oP.XMLFormat = Me._xmlFormat
                 Dim oCP As FxBPrices.CPricesSettings = CType(oP, FxBPrices.CPricesSettings)
                 Dim oNode As Xml.XmlNode
-                ' bForceAllDates picks pzlhRWxumcfelrAlbQFhJWLkTZxk; otherwise
-                ' nqNIAvANPCFMKACPNxFtWrIhGBZBA is used.
+                ' bForceAllDates picks BuildPeriodNodeWithExpiry; otherwise
+                ' BuildPeriodNode is used.
                 If bForceAllDates Then
-                    oNode = oCP.pzlhRWxumcfelrAlbQFhJWLkTZxk(oXMLDoc)
+                    oNode = oCP.BuildPeriodNodeWithExpiry(oXMLDoc)
                 Else
-                    oNode = oCP.nqNIAvANPCFMKACPNxFtWrIhGBZBA(oXMLDoc)
+                    oNode = oCP.BuildPeriodNode(oXMLDoc)
                 End If
                 ' A period node with neither attributes nor child elements is omitted.
                 If (oNode.ChildNodes.Count > 0) Or (oNode.Attributes.Count > 0) Then
-                    If (oNode.SelectSingleNode(FxBPrices.modSharedFunctions.vYexnvNbhuARZFwTEYHYrqwmldZr) Is Nothing) Then
+                    If (oNode.SelectSingleNode(FxBPrices.modSharedFunctions.ExpiryNodeName) Is Nothing) Then
                         If (Me._xmlFormat = FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
                             ' The element is imported into the period node's own document, because
                             ' AppendChild throws ArgumentException for a node owned by another
                             ' document.
-                            Dim oExpiryNode As Xml.XmlNode = oNode.OwnerDocument.ImportNode(FxBPrices.modSharedFunctions.CreateXMLNode(oXMLDoc, FxBPrices.modSharedFunctions.vYexnvNbhuARZFwTEYHYrqwmldZr), True)
+                            Dim oExpiryNode As Xml.XmlNode = oNode.OwnerDocument.ImportNode(FxBPrices.modSharedFunctions.CreateXMLNode(oXMLDoc, FxBPrices.modSharedFunctions.ExpiryNodeName), True)
                             ' CStr formats the date with the current culture.
                             oExpiryNode.InnerText = CStr(oP.ExpirationDate)
                             oNode.AppendChild(oExpiryNode)
                         Else
-                            FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oNode, FxBPrices.modSharedFunctions.LqUgRaGCYIuwRoVpwlHmhcwDmGbWb, oP.ExpirationDate)
+                            FxBPrices.modSharedFunctions.SetXmlAttribute(oNode, FxBPrices.modSharedFunctions.ExpiryAttribName, oP.ExpirationDate)
                         End If
                         ' When ExpiryDays reads zero, the expiration month (1 to 12) is added to
                         ' the node as an extra attribute. Its name depends on the format.
                         If (oCP._SettingsData(FxBPricesInterfaces.SettingValueTypes.EXP_ExpiryDays, True) = 0.0R) Then
                             If (Me._xmlFormat = FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
-                                FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oNode, FxBPrices.modSharedFunctions.zmjrLtAEWeZTqpBlEHNMpYTufSiK, oP.ExpirationDate.Month)
+                                FxBPrices.modSharedFunctions.SetXmlAttribute(oNode, FxBPrices.modSharedFunctions.ModelNodeExpiryMonthAttribName, oP.ExpirationDate.Month)
                             Else
-                                FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oNode, FxBPrices.modSharedFunctions.PzTvgtzxqTdcrkWGJtgVcYvFXrTh, oP.ExpirationDate.Month)
+                                FxBPrices.modSharedFunctions.SetXmlAttribute(oNode, FxBPrices.modSharedFunctions.ExpiryMonthAttribName, oP.ExpirationDate.Month)
                             End If
                         End If
                         oRet.AppendChild(oNode)
@@ -490,7 +490,7 @@ Partial Friend Class PricesExporter
     ''' <summary>
     ''' Builds a difference export between this exporter and e. Periods found only in e are written
     ''' in full, periods found only here get a deletion marker, and periods in both get the node
-    ''' from dybehXoAQoKcmeCyvUKChGHKBlOr.
+    ''' from BuildDiffNode.
     ''' </summary>
     Friend Function ExportToXml(ByRef e As PricesExporter) As Xml.XmlNode
         Dim oRet As New Xml.XmlDocument
@@ -505,7 +505,7 @@ Partial Friend Class PricesExporter
         oOtherTmp.AppendChild(e.BuildXmlNode(oOtherTmp, True))
         ' The header comparison result becomes the root, and every period node below is appended
         ' under it through ChildNodes(0).
-        oRet.AppendChild(oRet.ImportNode(FxBPrices.modSharedFunctions.wCWbgDVGgYHKtHKUNoUNkxvJveDY(oTmp, oOtherTmp), True))
+        oRet.AppendChild(oRet.ImportNode(FxBPrices.modSharedFunctions.BuildHeaderDiffNode(oTmp, oOtherTmp), True))
         e._xmlFormat = oFormat
 
         Dim oOtherSettings As Generic.SortedList(Of Date, FxBPricesInterfaces.IPricesSettings) = e.SettingsCollection
@@ -517,13 +517,13 @@ Partial Friend Class PricesExporter
                 If (oOtherSettings.ContainsKey(oP.ExpirationDate.Date)) Then
                     Dim oOtherP As FxBPricesInterfaces.IPricesSettings = e(oP.ExpirationDate)
                     If (oOtherP IsNot Nothing) Then
-                        Dim oPeriodNode As Xml.XmlNode = CType(oP, FxBPrices.CPricesSettings).dybehXoAQoKcmeCyvUKChGHKBlOr(oOtherP)
+                        Dim oPeriodNode As Xml.XmlNode = CType(oP, FxBPrices.CPricesSettings).BuildDiffNode(oOtherP)
                         If ((oPeriodNode.ChildNodes.Count > 0) Or (oPeriodNode.Attributes.Count > 0)) Then
                             If (CType(oP, FxBPrices.CPricesSettings)._SettingsData(FxBPricesInterfaces.SettingValueTypes.EXP_ExpiryDays, True) = 0.0R) Then
                                 If (Me._xmlFormat = FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
-                                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oPeriodNode, FxBPrices.modSharedFunctions.zmjrLtAEWeZTqpBlEHNMpYTufSiK, oP.ExpirationDate.Month)
+                                    FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodNode, FxBPrices.modSharedFunctions.ModelNodeExpiryMonthAttribName, oP.ExpirationDate.Month)
                                 Else
-                                    FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oPeriodNode, FxBPrices.modSharedFunctions.PzTvgtzxqTdcrkWGJtgVcYvFXrTh, oP.ExpirationDate.Month)
+                                    FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodNode, FxBPrices.modSharedFunctions.ExpiryMonthAttribName, oP.ExpirationDate.Month)
                                 End If
                             End If
                             oRet.ChildNodes(0).AppendChild(oRet.ImportNode(oPeriodNode, True))
@@ -532,26 +532,26 @@ Partial Friend Class PricesExporter
                 Else
                     Dim oPeriodsRoot As Xml.XmlNode
                     If (Me._xmlFormat = FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
-                        oPeriodsRoot = FxBPrices.modSharedFunctions.CreateXMLNode(oRet, FxBPrices.modSharedFunctions.IHRXMMktclWFyOzDJfHVKniDDHBEA)
-                        FxBPrices.modSharedFunctions.AppendXmlNode(oPeriodsRoot, FxBPrices.modSharedFunctions.vYexnvNbhuARZFwTEYHYrqwmldZr, FxBPrices.modSharedFunctions.NqFNFGGmZNeqwxnaQYQXmyFsecBC(oP.ExpirationDate))
-                        FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oPeriodsRoot, FxBPrices.modSharedFunctions.jbNaCPqBoAtVowKHqDnMVGJmHgaM, "0S")
+                        oPeriodsRoot = FxBPrices.modSharedFunctions.CreateXMLNode(oRet, FxBPrices.modSharedFunctions.ModelNodeName)
+                        FxBPrices.modSharedFunctions.AppendXmlNode(oPeriodsRoot, FxBPrices.modSharedFunctions.ExpiryNodeName, FxBPrices.modSharedFunctions.FormatXmlDate(oP.ExpirationDate))
+                        FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodsRoot, FxBPrices.modSharedFunctions.jbNaCPqBoAtVowKHqDnMVGJmHgaM, "0S")
                     Else
-                        oPeriodsRoot = FxBPrices.modSharedFunctions.CreateXMLNode(oRet, FxBPrices.modSharedFunctions.IRgQRpQwqCjFfqsZBxMzOmpvesmx)
-                        FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oPeriodsRoot, FxBPrices.modSharedFunctions.LqUgRaGCYIuwRoVpwlHmhcwDmGbWb, FxBPrices.modSharedFunctions.NqFNFGGmZNeqwxnaQYQXmyFsecBC(oP.ExpirationDate))
+                        oPeriodsRoot = FxBPrices.modSharedFunctions.CreateXMLNode(oRet, FxBPrices.modSharedFunctions.ModelAttribNodeName)
+                        FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodsRoot, FxBPrices.modSharedFunctions.ExpiryAttribName, FxBPrices.modSharedFunctions.FormatXmlDate(oP.ExpirationDate))
                         ' The empty value is what ParseNode treats as a removal in the attribute
                         ' layout.
-                        FxBPrices.modSharedFunctions.enTWeSqBywKKQWJruGctfuFlHvXs(oPeriodsRoot, FxBPrices.modSharedFunctions.ozrvYNuJlANiRGOwWMlTOUrNNGMM, "")
+                        FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodsRoot, FxBPrices.modSharedFunctions.DeleteAttribName, "")
                     End If
                     oRet.ChildNodes(0).AppendChild(oRet.ImportNode(oPeriodsRoot, True))
                 End If
             Next
         End SyncLock
 
-        ' Here a full node is built with nqNIAvANPCFMKACPNxFtWrIhGBZBA, and no month attribute is
+        ' Here a full node is built with BuildPeriodNode, and no month attribute is
         ' added.
         For Each oOtherP As FxBPricesInterfaces.IPricesSettings In oOtherSettings.Values
             If Not (_settings.ContainsKey(oOtherP.ExpirationDate.Date)) Then
-                oRet.ChildNodes(0).AppendChild(oRet.ImportNode(CType(oOtherP, FxBPrices.CPricesSettings).nqNIAvANPCFMKACPNxFtWrIhGBZBA(oRet), True))
+                oRet.ChildNodes(0).AppendChild(oRet.ImportNode(CType(oOtherP, FxBPrices.CPricesSettings).BuildPeriodNode(oRet), True))
             End If
         Next
         Return oRet.ChildNodes(0)
