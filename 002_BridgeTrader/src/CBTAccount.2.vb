@@ -50,7 +50,7 @@ Partial Public Class CBTAccount
             SyncLock l_container.SyncRoot
                 ' Cast is lazy, so the positions are only read when BuildPositionsSummary loops
                 ' over them. That loop has to stay inside this lock.
-                Dim l_positions As IEnumerable(Of IBTOpenPosition) = CType(l_container.SXnHLiZiPjyaBdrKehcQZQpPdOlbA(Product), IEnumerable).Cast(Of IBTOpenPosition)()
+                Dim l_positions As IEnumerable(Of IBTOpenPosition) = CType(l_container.GetByProduct(Product), IEnumerable).Cast(Of IBTOpenPosition)()
                 l_summary = BuildPositionsSummary(l_positions, Product)
             End SyncLock
         Else
@@ -390,7 +390,7 @@ Partial Public Class CBTAccount
         End Function
 
         Private Function GetCurrentLiquidityInfo() As IAccountLiquidityInfo Implements IBTAccountBalanceInfo.GetCurrentLiquidityInfo
-            Return New hEOJieNYOtZbXLgfaXkmjfcSGwEo(Me)
+            Return New AccountLiquidityInfo(Me)
         End Function
 
         Private ReadOnly Property Multiplier As Double Implements IBTAccountBalanceInfo.Multiplier

@@ -54,7 +54,7 @@ Partial Public Class CBTAccount
             ' ratio under 1.0 counts as a deficit. The second test holds only when
             ' MarginAdjustment is positive, because dCashBalance is dInitialMargin minus that
             ' adjustment.
-            If (DirectCast(liquidityInfo, hEOJieNYOtZbXLgfaXkmjfcSGwEo)(EndCash, dInitialMargin) AndAlso dInitialMargin > dCashBalance) Then disableV2 = True
+            If (DirectCast(liquidityInfo, AccountLiquidityInfo)(EndCash, dInitialMargin) AndAlso dInitialMargin > dCashBalance) Then disableV2 = True
 
             ' Code 16 takes precedence over 15, so an account that meets both conditions reports
             ' 16.
@@ -108,7 +108,7 @@ Partial Public Class CBTAccount
         ''' <summary>
         ''' Represents the liquidity info of a snapshot of an account.
         ''' </summary>
-        Private Class hEOJieNYOtZbXLgfaXkmjfcSGwEo
+        Private Class AccountLiquidityInfo
             Implements IAccountLiquidityInfo
 
             Private Const MaxMarginPercent As Double = 9999999999.0
@@ -380,12 +380,12 @@ Partial Public Class CBTAccount
     ''' </summary>
     Private Class AccountProductKey : Implements IEquatable(Of AccountProductKey)
 
-        Public ReadOnly DRAMNBEpCauibOYJMVodSCnnDFLdA As String
-        Public ReadOnly xIoeTDcYzfTvxnPJmmtbdtOggZRT As String
+        Public ReadOnly AccountNumber As String
+        Public ReadOnly Product As String
 
         Public Sub New(ByVal firstKey As String, ByVal secondKey As String)
-            DRAMNBEpCauibOYJMVodSCnnDFLdA = firstKey
-            xIoeTDcYzfTvxnPJmmtbdtOggZRT = secondKey
+            AccountNumber = firstKey
+            Product = secondKey
         End Sub
 
         Public Overrides Function Equals(ByVal obj As Object) As Boolean
@@ -396,7 +396,7 @@ Partial Public Class CBTAccount
         Private Function IEquatable_Equals(ByVal other As AccountProductKey) As Boolean Implements IEquatable(Of AccountProductKey).Equals
             If other Is Nothing Then Return False
             If ReferenceEquals(Me, other) Then Return True
-            Return DRAMNBEpCauibOYJMVodSCnnDFLdA = other.DRAMNBEpCauibOYJMVodSCnnDFLdA AndAlso xIoeTDcYzfTvxnPJmmtbdtOggZRT = other.xIoeTDcYzfTvxnPJmmtbdtOggZRT
+            Return AccountNumber = other.AccountNumber AndAlso Product = other.Product
         End Function
         ' GetHashCode override
         Public Overrides Function GetHashCode() As Integer
@@ -408,8 +408,8 @@ Partial Public Class CBTAccount
             ' If a key is Nothing, its GetHashCode call throws. The exception is swallowed and the
             ' hash keeps the value it had before that step.
             Try
-                hash = hash * 23 + DRAMNBEpCauibOYJMVodSCnnDFLdA.GetHashCode()
-                hash = hash * 23 + xIoeTDcYzfTvxnPJmmtbdtOggZRT.GetHashCode()
+                hash = hash * 23 + AccountNumber.GetHashCode()
+                hash = hash * 23 + Product.GetHashCode()
             Catch ex As Exception
             End Try
             Return FxBPrices.modSharedFunctions.LongToIntegerNoOverflow(hash)

@@ -4,17 +4,17 @@ Partial Public Class CBTAccount
 
     Partial Private Class PositionsCache
 
-        Public Function OTVlgbmjgIKtlxAYgcZhmFkcClem(accountNumber As String) As IBTAccountBalanceInfo
+        Public Function GetAccountBalance(accountNumber As String) As IBTAccountBalanceInfo
             Dim rv As IBTAccountBalanceInfo = Nothing
 
             If Not AccountBalances.TryGetValue(accountNumber, rv) Then
-                Dim positions = ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber)
+                Dim positions = GetByAccount(accountNumber)
 
                 If positions IsNot Nothing Then
                     If Not positions.Any Then
                         rv = New CBTAccountBalanceInfo(mBridgeTrader, accountNumber)
                     Else
-                        Dim accountMarks = eQiyXlXSkBBgbdUodbSWGqTYonCx(accountNumber)
+                        Dim accountMarks = GetAccountSnapshot(accountNumber)
 
                         rv = New CBTAccountBalanceInfo(mBridgeTrader, positions, accountMarks)
                         ' A cached summary is returned as is until this cache entry is replaced,
@@ -26,18 +26,18 @@ Partial Public Class CBTAccount
             Return rv
         End Function
 
-        Public Function mVNEWAccimsvePkyueNrwDZoMRFK(accountNumber As String) As PositionsCache
-            Return mVNEWAccimsvePkyueNrwDZoMRFK(ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber))
+        Public Function CreateCache(accountNumber As String) As PositionsCache
+            Return CreateCache(GetByAccount(accountNumber))
         End Function
 
-        Public Function mVNEWAccimsvePkyueNrwDZoMRFK() As PositionsCache
-            Return mVNEWAccimsvePkyueNrwDZoMRFK(AllPositions)
+        Public Function CreateCache() As PositionsCache
+            Return CreateCache(AllPositions)
         End Function
 
         ''' <summary>
         ''' A null sequence gives an empty container bound to the same trader.
         ''' </summary>
-        Private Function mVNEWAccimsvePkyueNrwDZoMRFK(positions As IEnumerable(Of IBTPosition)) As PositionsCache
+        Private Function CreateCache(positions As IEnumerable(Of IBTPosition)) As PositionsCache
             Dim rv As New PositionsCache(mBridgeTrader)
 
             If positions IsNot Nothing Then
@@ -65,43 +65,43 @@ Partial Public Class CBTAccount
         ''' This and the accessors below return the fields themselves, not copies. Changes made by
         ''' callers alter this object's state.
         ''' </summary>
-        Public Function wfkSniuKwxlabRvwgzWvtESkBGVh() As Dictionary(Of Long, IBTPosition)
+        Public Function GetPositionsByOrder() As Dictionary(Of Long, IBTPosition)
             Return PositionsByOrder
         End Function
 
-        Public Function ptgiuUSwmtmGLPBjNNpkfFAbPDuB() As List(Of IBTPosition)
+        Public Function GetAllPositions() As List(Of IBTPosition)
             Return AllPositions
         End Function
 
-        Public Function cYJGuvbKGXjBXuaALFZfHeIEGhshb() As Dictionary(Of String, List(Of IBTPosition))
+        Public Function GetPositionsByAccount() As Dictionary(Of String, List(Of IBTPosition))
             Return PositionsByAccount
         End Function
 
-        Public Function cHYCZujruXhgoUInGgulGQuNehLFA() As List(Of IBTPosition)
+        Public Function GetOrderPositions() As List(Of IBTPosition)
             Return OrderPositions
         End Function
 
-        Public Function NNMbPLBpXrpgcaRAmQKTQicoNPsI() As List(Of IBTOpenPosition)
+        Public Function GetOpenPositions() As List(Of IBTOpenPosition)
             Return OpenPositions
         End Function
 
-        Public Function ipygGsqxJIfZNUNvjaOnISndaCIhA(accountNumber As String) As IEnumerable(Of IBTPosition)
-            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(accountNumber, SummaryScope.Account)
+        Public Function GetByAccount(accountNumber As String) As IEnumerable(Of IBTPosition)
+            Return GetPositions(accountNumber, SummaryScope.Account)
         End Function
 
-        Public Function OKrilTULhEuuiVaaxiSWADromfbbb(accountNumbers As IEnumerable(Of String)) As IEnumerable(Of IBTPosition)
-            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(accountNumbers, SummaryScope.Account)
+        Public Function GetByAccounts(accountNumbers As IEnumerable(Of String)) As IEnumerable(Of IBTPosition)
+            Return GetPositions(accountNumbers, SummaryScope.Account)
         End Function
 
-        Public Function SXnHLiZiPjyaBdrKehcQZQpPdOlbA(product As String) As IEnumerable(Of IBTPosition)
-            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(product, SummaryScope.Product)
+        Public Function GetByProduct(product As String) As IEnumerable(Of IBTPosition)
+            Return GetPositions(product, SummaryScope.Product)
         End Function
 
-        Public Function lgLvENVBxDQwfxYXqoqCrQYNDyYr(products As IEnumerable(Of String)) As IEnumerable(Of IBTPosition)
-            Return LbFPUuWMQtuneyGncaCkHQdCIvqb(products, SummaryScope.Product)
+        Public Function GetByProducts(products As IEnumerable(Of String)) As IEnumerable(Of IBTPosition)
+            Return GetPositions(products, SummaryScope.Product)
         End Function
 
-        Private Function LbFPUuWMQtuneyGncaCkHQdCIvqb(key As String, kind As SummaryScope) As IEnumerable(Of IBTPosition)
+        Private Function GetPositions(key As String, kind As SummaryScope) As IEnumerable(Of IBTPosition)
             Dim positions As List(Of IBTPosition) = Nothing
 
             ' A null or empty key yields no positions.
@@ -119,7 +119,7 @@ Partial Public Class CBTAccount
             Return If(positions, Enumerable.Empty(Of IBTPosition)())
         End Function
 
-        Private Function LbFPUuWMQtuneyGncaCkHQdCIvqb(keys As IEnumerable(Of String), kind As SummaryScope) As IEnumerable(Of IBTPosition)
+        Private Function GetPositions(keys As IEnumerable(Of String), kind As SummaryScope) As IEnumerable(Of IBTPosition)
             Dim result As IEnumerable(Of IBTPosition)
 
             ' Null or empty keys return the whole list instead of an empty result. Account
@@ -127,7 +127,7 @@ Partial Public Class CBTAccount
             ' filtering reads AllPositions.
             If keys?.Any Then
                 If keys.Count = 1 Then
-                    result = LbFPUuWMQtuneyGncaCkHQdCIvqb(keys.First, kind)
+                    result = GetPositions(keys.First, kind)
                 Else
                     ' The filter is lazy. It is evaluated on enumeration against the list as it is
                     ' then, and it calls keys.Contains for each position. Keys may be enumerated
@@ -155,7 +155,7 @@ Partial Public Class CBTAccount
             Return result
         End Function
 
-        Public Function eQiyXlXSkBBgbdUodbSWGqTYonCx(accountNumber As String) As AccountBalanceSnapshot
+        Public Function GetAccountSnapshot(accountNumber As String) As AccountBalanceSnapshot
             Dim acccountMarks As AccountBalanceSnapshot = Nothing
 
             ' A null or empty account number returns Nothing instead of throwing on the dictionary
@@ -167,41 +167,41 @@ Partial Public Class CBTAccount
             Return acccountMarks
         End Function
 
-        Public Function fyTRwvCyrlwmBMeFNAwGpFLBFany() As IEnumerable(Of String)
+        Public Function GetProducts() As IEnumerable(Of String)
             ' These return live key collections. Changing the dictionary while enumerating one
             ' throws.
             Return ProductCount.Keys
         End Function
 
-        Public Function hMNYeATMBfSRaPLHaUNKRwobelBR() As IEnumerable(Of String)
+        Public Function GetSpotProducts() As IEnumerable(Of String)
             Return SpotProductCount.Keys
         End Function
 
-        Public Function kfJEFpLdlXGKzaRXJfBdprewOeMK() As IEnumerable(Of String)
+        Public Function GetOptionProducts() As IEnumerable(Of String)
             Return OptionProductCount.Keys
         End Function
 
-        Public Function HAAetiQyavCbeTozmwAXHQwfoDAl() As IEnumerable(Of String)
+        Public Function GetAccountNumbers() As IEnumerable(Of String)
             Return AccountInfos.Keys
         End Function
 
-        Public Function EfZerVroUsEEJqYjOlbIfmpbuojM(key As String) As Boolean
+        Public Function ContainsAccount(key As String) As Boolean
             Return AccountInfos.ContainsKey(key)
         End Function
 
-        Public Function ovsWtUmtuLDjMcyJKDKkIoPzdyYx() As HashSet(Of String)
+        Public Function GetDemoAccounts() As HashSet(Of String)
             Return DemoAccounts
         End Function
 
-        Public Function gBAeeTgpWOjuiOtLnpSRfmvKxdyEc() As HashSet(Of String)
+        Public Function GetKnownAccounts() As HashSet(Of String)
             Return KnownAccounts
         End Function
 
-        Public Function ZaZRnxYcNnIVdymIlDbUHffeaIawA() As Dictionary(Of AccountProductKey, Double)
+        Public Function GetProductMargins() As Dictionary(Of AccountProductKey, Double)
             Return ProductMargins
         End Function
 
-        Public Function vvuRZkNZIpmiHubssMkSzEJUurOu(orderId As Long) As IBTOpenPosition
+        Public Function GetPositionByOrder(orderId As Long) As IBTOpenPosition
             Dim rv As IBTPosition = Nothing
             PositionsByOrder.TryGetValue(orderId, rv)
             ' Returns Nothing both when the order id is unknown and when the stored position is

@@ -25,7 +25,7 @@ Partial Public Class CBTAccount
 
     Public Sub New(ByVal accountNumber As String, ByVal holder As CBTAccount)
         Me.New(accountNumber, holder.m_btl)
-        mPositions = holder.OpenPositionsContainer.mVNEWAccimsvePkyueNrwDZoMRFK(accountNumber)
+        mPositions = holder.OpenPositionsContainer.CreateCache(accountNumber)
     End Sub
 
     Public ReadOnly Property AccountNumber As String Implements IBTAccount.AccountNumber
@@ -44,7 +44,7 @@ Partial Public Class CBTAccount
 
     ''' <summary>True when this account's rows hold accountNumber's.</summary>
     Public Function HasAccount(ByVal accountNumber As String) As Boolean
-        Return mPositions IsNot Nothing AndAlso mPositions.EfZerVroUsEEJqYjOlbIfmpbuojM(accountNumber)
+        Return mPositions IsNot Nothing AndAlso mPositions.ContainsAccount(accountNumber)
     End Function
 
     ''' <summary>
@@ -83,8 +83,8 @@ Partial Public Class CBTAccount
         Dim result As New ArrayList
         Dim container = OpenPositionsContainer
         SyncLock container.SyncRoot
-            For Each account As String In container.HAAetiQyavCbeTozmwAXHQwfoDAl()
-                result.Add(container.OTVlgbmjgIKtlxAYgcZhmFkcClem(account))
+            For Each account As String In container.GetAccountNumbers()
+                result.Add(container.GetAccountBalance(account))
             Next
         End SyncLock
         Return result
@@ -92,24 +92,24 @@ Partial Public Class CBTAccount
 
     ''' <summary>Every order and position row.</summary>
     Public Function OpenPositions() As ArrayList Implements IBTAccount.OpenPositions
-        Return New ArrayList(OpenPositionsContainer.cHYCZujruXhgoUInGgulGQuNehLFA())
+        Return New ArrayList(OpenPositionsContainer.GetOrderPositions())
     End Function
 
     ''' <summary>The group orders, one position per group with the members' quantities summed.</summary>
     Public Function GroupPositions() As ArrayList Implements IBTAccount.GroupPositions
-        Return New ArrayList(OpenPositionsContainer.NNMbPLBpXrpgcaRAmQKTQicoNPsI())
+        Return New ArrayList(OpenPositionsContainer.GetOpenPositions())
     End Function
 
     Public Function OpenPosition(ByVal orderNumber As Long) As IBTOpenPosition Implements IBTAccount.OpenPosition
-        Return OpenPositionsContainer.vvuRZkNZIpmiHubssMkSzEJUurOu(orderNumber)
+        Return OpenPositionsContainer.GetPositionByOrder(orderNumber)
     End Function
 
     Public Function OpenPositionByPositionNumber(ByVal positionNumber As Long) As IBTOpenPosition Implements IBTAccount.OpenPositionByPositionNumber
-        Return OpenPositionsContainer.cHYCZujruXhgoUInGgulGQuNehLFA().OfType(Of IBTOpenPosition).FirstOrDefault(Function(p) p.PositionNumber = positionNumber)
+        Return OpenPositionsContainer.GetOrderPositions().OfType(Of IBTOpenPosition).FirstOrDefault(Function(p) p.PositionNumber = positionNumber)
     End Function
 
     Public Function OpenPositionByGroupOrderNumber(ByVal groupOrderNumber As Long, ByVal accountNumber As String) As IBTOpenPosition Implements IBTAccount.OpenPositionByGroupOrderNumber
-        Return OpenPositionsContainer.cHYCZujruXhgoUInGgulGQuNehLFA().OfType(Of IBTOpenPosition).FirstOrDefault(Function(p) p.GroupOrderNumber = groupOrderNumber AndAlso p.AccountNumber = accountNumber)
+        Return OpenPositionsContainer.GetOrderPositions().OfType(Of IBTOpenPosition).FirstOrDefault(Function(p) p.GroupOrderNumber = groupOrderNumber AndAlso p.AccountNumber = accountNumber)
     End Function
 
     ''' <summary>
@@ -131,8 +131,8 @@ Partial Public Class CBTAccount
             Dim result As New List(Of IBTAccountProductSummary)
             Dim container = OpenPositionsContainer
             SyncLock container.SyncRoot
-                For Each product As String In container.hMNYeATMBfSRaPLHaUNKRwobelBR()
-                    Dim positions As List(Of IBTPosition) = container.SXnHLiZiPjyaBdrKehcQZQpPdOlbA(product).ToList()
+                For Each product As String In container.GetSpotProducts()
+                    Dim positions As List(Of IBTPosition) = container.GetByProduct(product).ToList()
                     result.Add(New CBTAccountProductSummary(positions, positions(0).BaseCurrency, product, BridgeTraderTxnTypes.SpotTrade))
                 Next
             End SyncLock
@@ -148,7 +148,7 @@ Partial Public Class CBTAccount
         Dim container = OpenPositionsContainer
         Dim positions As List(Of IBTOpenPosition)
         SyncLock container.SyncRoot
-            positions = container.SXnHLiZiPjyaBdrKehcQZQpPdOlbA(product).OfType(Of IBTOpenPosition).Where(Function(p) p.isFilled AndAlso p.AccountNumber = mAccountNumber).ToList()
+            positions = container.GetByProduct(product).OfType(Of IBTOpenPosition).Where(Function(p) p.isFilled AndAlso p.AccountNumber = mAccountNumber).ToList()
         End SyncLock
         If newOrders IsNot Nothing Then positions.AddRange(newOrders)
         Return CalculateSpanMargin(m_btl.SessionID, positions, prices, underlying)
@@ -168,7 +168,7 @@ Partial Public Class CBTAccount
             Dim newOrders As List(Of IBTOpenPosition) = product.Select(Function(o) NewOrderPosition(o, prices, underlying)).ToList()
             added += ProductMargin(prices.Symbol.SymbolLongName, prices, underlying, newOrders) - ProductMargin(prices.Symbol.SymbolLongName, prices, underlying)
         Next
-        Dim balance As CBTAccountBalanceInfo = CType(OpenPositionsContainer.OTVlgbmjgIKtlxAYgcZhmFkcClem(mAccountNumber), CBTAccountBalanceInfo)
+        Dim balance As CBTAccountBalanceInfo = CType(OpenPositionsContainer.GetAccountBalance(mAccountNumber), CBTAccountBalanceInfo)
         Return balance.CreateWithAdjustments(0, added, 0, Nothing)
     End Function
 
