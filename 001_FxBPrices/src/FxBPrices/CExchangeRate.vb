@@ -13,7 +13,7 @@ Public Class CExchangeRate
     Public Const HISTORIC_PRICE_MINUTES As Integer = -5
 
     ''' <summary>
-    ''' The texts of these names are not in the first commit; each holds its own name as a
+    ''' The texts of these names are unknown here; each holds its own name as a
     ''' placeholder. CExchangeRate_Base joins two currencies into a symbol name (CCY1, it,
     ''' CCY2), so the pricing server names its symbols with it.
     ''' </summary>

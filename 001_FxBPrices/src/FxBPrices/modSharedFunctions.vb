@@ -5,8 +5,8 @@ Imports FxBPricesInterfaces
 Namespace FxBPrices
 
     ''' <summary>
-    ''' Helpers and XML names shared by the prices classes. The texts of most XML names are not in
-    ''' the first commit, so each holds the code's obfuscated name as a placeholder (see the README).
+    ''' Helpers and XML names shared by the prices classes. The texts of most XML names are unknown
+    ''' here, so each holds the code's obfuscated name as a placeholder (see the README).
     ''' </summary>
     Public Module modSharedFunctions
 
