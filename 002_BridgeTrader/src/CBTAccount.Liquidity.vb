@@ -188,22 +188,16 @@ Partial Public Class CBTAccount
                 ' These checks read the fields, which are NaN only when a catch block set them.
                 ' Otherwise the accumulated totals are rounded to the account's decimals.
                 If Not Double.IsNaN(DayCashPNL) Then
-                    Dim roundedDayCash = modBridgeTraderHelper.Round(dayCashTotal, decimals)
-                    _dayCashPnl = roundedDayCash
+                    _dayCashPnl = modBridgeTraderHelper.Round(dayCashTotal, decimals)
 
                 End If
                 If Not Double.IsNaN(OptionValue) Then
-                    Dim optionSum = optionTotal
-
-                    Dim roundedOption = modBridgeTraderHelper.Round(optionSum, decimals)
-
-                    _optionValue = roundedOption
+                    _optionValue = modBridgeTraderHelper.Round(optionTotal, decimals)
 
                 End If
                 If Not Double.IsNaN(NetLiquidity) Then
 
-                    Dim roundedLiquidity = modBridgeTraderHelper.Round(liquidity, decimals)
-                    _netLiquidity = roundedLiquidity
+                    _netLiquidity = modBridgeTraderHelper.Round(liquidity, decimals)
 
                     Dim dInitialMargin = balance.InitialMargin
                     Dim dCreditLine = balance.CreditLine

@@ -305,8 +305,7 @@ Partial Public Class CBridgeTrader
         End If
         ' If no accounts are returned, the result is an empty array rather than Nothing.
         Dim a() As Integer = l.Values.ToArray
-        Dim t() As String = (From size As Integer In a Select CStr(size)).ToArray
-        Return t
+        Return (From size As Integer In a Select CStr(size)).ToArray
     End Function
 
     ''' <summary>

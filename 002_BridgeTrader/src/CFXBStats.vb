@@ -117,7 +117,7 @@ Public Class CFXBStats
     Sub SendHeartbeat()
         ' _bridgeTrader must be a non-null CBridgeTrader here, or reading AppName throws. The
         ' constructor calls this only after checking for Nothing.
-        RecordEvent(CStr(""), CType(_bridgeTrader, CBridgeTrader).AppName, CStr("Heartbeat"), CStr("app"), CInt(1))
+        RecordEvent("", CType(_bridgeTrader, CBridgeTrader).AppName, "Heartbeat", "app", 1)
     End Sub
     ''' <summary>
     ''' The end-of-session record is added inside the lock so it goes out in this batch. For

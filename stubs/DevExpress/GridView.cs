@@ -128,7 +128,7 @@ namespace DevExpress.XtraGrid.Views.Grid
 
     protected virtual ScrollInfo CreateScrollInfo() => new ScrollInfo(this);
     protected internal virtual ScrollInfo ScrollInfo => scrollInfo ?? (scrollInfo = CreateScrollInfo());
-    protected internal virtual GridViewInfo ViewInfo => (GridViewInfo)GetViewInfo();
+    protected internal virtual GridViewInfo ViewInfo => GetViewInfo();
     public new virtual GridViewInfo GetViewInfo() => (GridViewInfo)base.GetViewInfo();
     internal override void OnGridChanged() { scrollInfo?.Detach(); scrollInfo = null; }
 

@@ -30,7 +30,7 @@ Namespace FxBPrices
             Next i
             mcolCompanyPrices.Clear()
             ' The zero value clears all export options. XMLFormat is not reset here.
-            m_ExportOptions = CType(0, ExportOptionValues)
+            m_ExportOptions = ExportOptionValues.None
             m_OnlyExportIDs = False
         End Sub
         Private Sub Add(CompanyPrices As ICompanyPrices) Implements ICompanyPricesCollection.Add

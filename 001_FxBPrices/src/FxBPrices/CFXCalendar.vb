@@ -295,8 +295,7 @@ Public Class CFXCalendar
 
     Function BusinessDaysCount(todayUTC As Date, tenor As String, ccy1 As String, ccy2 As String) As Integer Implements FxBPricesInterfaces.IFXCalendar.BusinessDaysCount
         ' Read notes from FxBPricesInterfaces
-        Dim dayCache = Me.DteCache(todayUTC, tenor, ccy1, ccy2)
-        Return dayCache.business
+        Return Me.DteCache(todayUTC, tenor, ccy1, ccy2).business
     End Function
 
     Function BusinessDaysCount(todayUTC As Date, expiryUTC As Date, ccy1 As String, ccy2 As String) As Integer Implements FxBPricesInterfaces.IFXCalendar.BusinessDaysCount
@@ -306,8 +305,7 @@ Public Class CFXCalendar
 
     Function VolatilityWeight(todayUTC As Date, tenor As String, ccy1 As String, ccy2 As String) As Double Implements FxBPricesInterfaces.IFXCalendar.VolatilityWeight
         ' Read notes from FxBPricesInterfaces
-        Dim dayCache = Me.DteCache(todayUTC, tenor, ccy1, ccy2)
-        Return dayCache.volweight
+        Return Me.DteCache(todayUTC, tenor, ccy1, ccy2).volweight
     End Function
 
     Function VolatilityWeight(todayUTC As Date, expiryUTC As Date, ccy1 As String, ccy2 As String) As Double Implements FxBPricesInterfaces.IFXCalendar.VolatilityWeight

@@ -206,7 +206,7 @@ Partial Public Class COptionQuote
             ddr.Prices = prices
             Return UnderlyingValue
         End If
-        Return CDbl(integ)
+        Return integ
     End Function
 
     Private Function ForwardRate(ByVal priceType As MelneVioInterfaces.PriceValueTypes) As Double Implements MelneVioInterfaces.IOptionQuote.ForwardRate
@@ -222,7 +222,7 @@ Partial Public Class COptionQuote
             If (intRate = 0 Or priceType = MelneVioInterfaces.PriceValueTypes.NoPriceValueType) Then
                 Dim ctrl = GetCachedOptionData(priceType)
                 ForwardRate = CalculateForwardRate(ctrl.underlyingRate, ctrl.interestRates, ctrl.dte_calculate_value, ctrl.daysToExpire.daysInYear)
-            Else : Return CDbl(intRate)
+            Else : Return intRate
             End If
         Catch ex As Exception
             Return 0

@@ -230,12 +230,10 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Controls
 
         private DialogResult GetShowMessageResult()
         {
-            var result = MessageBox.Show(
+            return MessageBox.Show(
                 LanguageService.GetString("tools.risk.message.executetext"),
                 LanguageService.GetString("tools.risk.message.executecaption"),
                 MessageBoxButtons.YesNo, MessageBoxIcon.Question);
-
-            return result;
         }
 
         /// <summary>

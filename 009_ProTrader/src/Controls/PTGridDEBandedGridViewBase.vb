@@ -1628,7 +1628,7 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
     Protected Sub ApplyComboBoxStyle(ByVal cb As DevExpress.XtraEditors.Repository.RepositoryItemPopupBase)
         If cb IsNot Nothing Then
             Dim windowStyle As workspace.PTWindowStyle = Main.Main.workspace.styles.window
-            With CType(cb, DevExpress.XtraEditors.Repository.RepositoryItemPopupBase)
+            With cb
                 .Appearance.Font = Style.fontRow.ToFont
                 .Appearance.ForeColor = Style.fontRow.foreColor.ToColor
                 .AppearanceDropDown.BackColor = windowStyle.textBoxBackColor.ToColor

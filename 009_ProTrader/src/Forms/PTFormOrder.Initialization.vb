@@ -228,10 +228,10 @@ Partial Public Class PTFormOrder
                     Dim pos As IBTPosition = mAccount.OpenPositionByPositionNumber(mOpenPosition.PositionNumber)
                     If pos IsNot Nothing Then max = pos.Quantity
                 End If
-                If max > 0 Then NumericUpDownSize.Maximum = CLng(max)
+                If max > 0 Then NumericUpDownSize.Maximum = max
                 ' For close and change mOpenPosition must not be Nothing, and a size above the
                 ' maximum set here would throw.
-                NumericUpDownSize.Value = CLng(size)
+                NumericUpDownSize.Value = size
             End If
         Else
             If mCustomOrderSize > 0 Then

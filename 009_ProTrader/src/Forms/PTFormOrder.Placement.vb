@@ -691,11 +691,11 @@ Namespace Forms
                     Try
                         ' Starts with the original requested price. A Yes replaces it with the
                         ' settled price from the result.
-                        price = CDbl(DirectCast(results.ExtraData, Object())(3))
+                        price = CDbl(results.ExtraData(3))
 
                         If results.Result = vbYes Then
-                            Dim orders As IOrders = CType(CType(results.ExtraData, Object())(0), IOrders)
-                            price = CDbl(CType(CType(results.ExtraData, Object())(4), IOrderResult).SettledPrice)
+                            Dim orders As IOrders = CType(results.ExtraData(0), IOrders)
+                            price = CType(results.ExtraData(4), IOrderResult).SettledPrice
 
                             UpdateCursor(Cursors.WaitCursor)
 
@@ -716,8 +716,8 @@ Namespace Forms
 
                             mOrder.BTLPlaceOrder(orders, Nothing, True)
                         Else
-                            Dim buyOrSell As BridgeTraderInterfaces.BridgeTraderBuyIndicator = CInt(DirectCast(results.ExtraData, Object())(1))
-                            Dim orderQty As Long = CLng(DirectCast(results.ExtraData, Object())(2))
+                            Dim buyOrSell As BridgeTraderInterfaces.BridgeTraderBuyIndicator = CInt(results.ExtraData(1))
+                            Dim orderQty As Long = CLng(results.ExtraData(2))
 
 
                             UpdateWithProcessOrderFormResults(buyOrSell, orderQty, price)

@@ -406,11 +406,11 @@ Namespace Forms
                 ' places.
                 If Not String.IsNullOrEmpty(product) And CheckBoxContingent.Checked Then
                     stoplimit = GetStopLimitValue(dblLimit, product, BridgeTraderOrderType.Stop, PTOrderOperationType.Close)
-                    SetLimitIncrement(CInt(Models.Application.ApplicationModel.GetSymbolDecimalPlaces(product)), NumericUpDownContStop)
+                    SetLimitIncrement(Models.Application.ApplicationModel.GetSymbolDecimalPlaces(product), NumericUpDownContStop)
                     NumericUpDownContStop.Value = New Decimal(stoplimit)
 
                     stoplimit = GetStopLimitValue(dblLimit, product, BridgeTraderOrderType.Limit, PTOrderOperationType.Close)
-                    SetLimitIncrement(CInt(Models.Application.ApplicationModel.GetSymbolDecimalPlaces(product)), NumericUpDownContLimit)
+                    SetLimitIncrement(Models.Application.ApplicationModel.GetSymbolDecimalPlaces(product), NumericUpDownContLimit)
                     NumericUpDownContLimit.Value = New Decimal(stoplimit)
 
                     FillExtCombos(BridgeTraderOrderType.Stop, cboOrderTypeContStopExt)

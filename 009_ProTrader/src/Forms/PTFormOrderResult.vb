@@ -711,7 +711,7 @@ Public Class PTFormOrderResult
          If Integer.TryParse(cboLots.Text, newqty) Then
 
             'check the limit first of all
-            Dim maxQty As Integer = CInt(Main.ptApplication.QuantityLimit)
+            Dim maxQty As Integer = Main.ptApplication.QuantityLimit
             ' Typed values above QuantityLimit are capped. Writing Text re-enters this handler
             ' with the capped value, which then passes the check. For example, with a limit of 50,
             ' typing 80 leaves 50 in the box and on every open order.

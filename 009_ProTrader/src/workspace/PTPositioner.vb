@@ -138,7 +138,7 @@ Public Class PTPositioner
         If toolWindow.FloatingParent IsNot Nothing Then
             ' The floating host's client area gets the form's size from before it was hosted, not
             ' the capped size.
-            CType(toolWindow.FloatingParent, Form).ClientSize = CType(prevSize, Drawing.Size)
+            CType(toolWindow.FloatingParent, Form).ClientSize = prevSize
         End If
 
         Return toolWindow
