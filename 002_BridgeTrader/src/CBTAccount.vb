@@ -83,7 +83,7 @@ ByVal bt As Double _
 
         marginBase = margin
 
-        If mgnCalcStyle = 0 Then
+        If mgnCalcStyle = MarginCalcStyle.SPAN Then
 
             Dim onlyLongOptions As Boolean = True
             If AcctSummary.OptionShortQty > 0 OrElse AcctSummary.OpenSpotQty > 0 Then

@@ -28,7 +28,7 @@ Partial Public Class CBridgeTrader
             ' fetch a response stream from the response and begin reading it
             Dim stream As Stream = response.GetResponseStream
             so.ResponseStream = stream
-            stream.BeginRead(so.BufferRead, 0, 1024, AddressOf ReadCallback, so)
+            stream.BeginRead(so.BufferRead, 0, BufferSize, AddressOf ReadCallback, so)
         Catch ex As Exception
 
             so.RequestError = ex
@@ -60,7 +60,7 @@ Partial Public Class CBridgeTrader
                 Dim result As System.String = New System.String(chars, 0, len)
                 result = Encoding.UTF8.GetString(state.BufferRead, 0, read)
                 state.RequestData.Append(result)
-                stream.BeginRead(state.BufferRead, 0, 1024, AddressOf ReadCallback, state)
+                stream.BeginRead(state.BufferRead, 0, BufferSize, AddressOf ReadCallback, state)
             Else
                 state.Completed = True
                 stream.Close()

@@ -89,12 +89,12 @@ Partial Public Class CBridgeTrader
                     End If
 
                     ' A contingent stop or limit is sent only when its TimeInForce is non-zero.
-                    If openOrder.ContingentStop.TimeInForce <> 0 Then
+                    If openOrder.ContingentStop.TimeInForce <> BridgeTraderTimeInForce.undefined Then
                         data &= vbCrLf & "OrderType   --> " & CInt(GetPositionType(BridgeTraderOrderType.StopLimit, openOrder.ContingentStop.TimeInForce))
                         data &= vbCrLf & "Price  _----> " & FormatNullableDouble(openOrder.ContingentStop.RequestedPrice, 0.0)
                     End If
 
-                    If openOrder.ContingentLimit.TimeInForce <> 0 Then
+                    If openOrder.ContingentLimit.TimeInForce <> BridgeTraderTimeInForce.undefined Then
                         data &= vbCrLf & "OrderType   --> " & CInt(GetPositionType(BridgeTraderOrderType.Limit, openOrder.ContingentLimit.TimeInForce))
                         data &= vbCrLf & "Price       --> " & FormatNullableDouble(openOrder.ContingentLimit.RequestedPrice, 0.0)
                     End If

@@ -46,7 +46,7 @@ Partial Public Class COptionQuote
                     farStatus = ComputeVolatilityStatus(pricesSettings, feedType, currentValue, referenceValue, True)
                     vol = InterpolateVolatility(dayCache, daysValue, nearPoint.DayCache, farPoint.DayCache, nearStatus, farStatus, AllowOneOfOutRangeMaxDTE, OverrideVolatility)
                 End If
-                If (vol.Status = 0) Then
+                If (vol.Status = genericStatus.Failed) Then
                     currentValue = 0
                     Exit Do
                 End If

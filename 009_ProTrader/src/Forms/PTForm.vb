@@ -822,10 +822,10 @@ Namespace Forms
 
         Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
             '-----------------------------------------------------------------------------
-            If m.Msg() = 161 Then
+            If m.Msg() = Msgs.WM_NCLBUTTONDOWN Then
                 Debug.WriteLine("ptform::WM_NCLBUTTONDOWN")
                 mMouseDragging = True
-            ElseIf m.Msg() = 160 Then
+            ElseIf m.Msg() = Msgs.WM_NCLBUTTONUP Then
                 Debug.WriteLine("ptform::WM_NCLBUTTONUP")
                 mMouseDragging = False
             End If
@@ -839,7 +839,7 @@ Namespace Forms
 
                 If Me.WindowState = FormWindowState.Normal Then
                     Select Case m.Msg
-                        Case 70
+                        Case Msgs.WM_WINDOWPOSCHANGING
 
                     End Select
 

@@ -459,17 +459,17 @@ SuppressLabelStatusEmpty:
                 End If
 
 
-                If (lIsSell And orderType = 2) Or (lIsBuy And orderType = 4) Then
+                If (lIsSell And orderType = BridgeTraderOrderType.StopOrder) Or (lIsBuy And orderType = BridgeTraderOrderType.LimitOrder) Then
                     val = valPlus
                 End If
-                If (lIsBuy And orderType = 2) Or (lIsSell And orderType = 4) Then
+                If (lIsBuy And orderType = BridgeTraderOrderType.StopOrder) Or (lIsSell And orderType = BridgeTraderOrderType.LimitOrder) Then
                     val = valMinus
                 End If
             Else
-                If (IsSell And orderType = 2) Or (IsBuy And orderType = 4) Then
+                If (IsSell And orderType = BridgeTraderOrderType.StopOrder) Or (IsBuy And orderType = BridgeTraderOrderType.LimitOrder) Then
                     val = valMinus
                 End If
-                If (IsSell And orderType = 4) Or (IsBuy And orderType = 2) Then
+                If (IsSell And orderType = BridgeTraderOrderType.LimitOrder) Or (IsBuy And orderType = BridgeTraderOrderType.StopOrder) Then
                     val = valPlus
                 End If
             End If
