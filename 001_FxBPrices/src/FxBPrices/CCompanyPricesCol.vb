@@ -130,13 +130,13 @@ Namespace FxBPrices
                 If doc.ChildNodes.Count > 0 Then
                     ' If the root element has another name, the collection stays empty after the
                     ' clear above.
-                    If doc.ChildNodes(0).Name = CompanyPricesColTag Then
-                        j = doc.ChildNodes(0).ChildNodes.Count - 1
+                    If doc.DocumentElement.Name = CompanyPricesColTag Then
+                        j = doc.DocumentElement.ChildNodes.Count - 1
                         For i = 0 To j
                             ' Each imported entry shares this collection's remote object and
                             ' settings-GID flag.
                             cp = New CCompanyPrices(m_FxBPrices, m_OnlyExportSettingsGIDs)
-                            cp.ImportxmlEx(doc.ChildNodes(0).ChildNodes(i), True)
+                            cp.ImportxmlEx(doc.DocumentElement.ChildNodes(i), True)
                             mcolCompanyPrices.Add(cp)
                         Next i
                     End If
