@@ -91,7 +91,7 @@ Partial Public Class CCompanySettings
 
     Friend Function GetEnumerator() As IEnumerator
         SyncLock (CType(mSettingsData.SettingsCollection, ICollection).SyncRoot)
-            Return mSettingsData.SettingsCollection.Values.GetEnumerator
+            Return New List(Of IPricesSettings)(mSettingsData.SettingsCollection.Values).GetEnumerator
         End SyncLock
     End Function
 
