@@ -32,6 +32,11 @@ Public Class CompanySettingsTests
         Assert.Equal(0.11, Atm(imported, April))
         Assert.Equal(June, imported.Settings.PricesSettings(June).ExpirationDate)
         Assert.Equal(Entered, imported.Settings.PricesSettings(June).EntryDate)
+
+        ' A text that begins with an XML declaration imports the same.
+        Dim declared As ICompanyPrices = CompanyPrices("1003", "")
+        declared.SettingsModels.ImportXML("<?xml version=""1.0"" encoding=""utf-8""?>" & xml)
+        Assert.Equal(0.11, Atm(declared, April))
     End Sub
 
     <Fact>

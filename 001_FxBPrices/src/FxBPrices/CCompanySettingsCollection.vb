@@ -242,7 +242,7 @@ Namespace FxBPrices
         End Sub
 
         ''' <summary>
-        ''' An empty string does nothing. Only the document's first child is read, and it is skipped
+        ''' An empty string does nothing. Only the document's root element is read, and it is skipped
         ''' silently when it carries attributes.
         ''' </summary>
         Private Sub ImportXmlData(ByVal pXml As String, ByVal pReplace As Boolean)
@@ -256,9 +256,9 @@ Namespace FxBPrices
                 ' the input.
                 ApplicationXMLData.XmlResolver = Nothing
                 ApplicationXMLData.LoadXml(pXml)
-                If ApplicationXMLData.ChildNodes.Count > 0 AndAlso ApplicationXMLData.ChildNodes(0).Attributes.Count <= 0 Then
+                If ApplicationXMLData.DocumentElement IsNot Nothing AndAlso ApplicationXMLData.DocumentElement.Attributes.Count <= 0 Then
 
-                    XmlNode = ApplicationXMLData.ChildNodes(0)
+                    XmlNode = ApplicationXMLData.DocumentElement
 
                     ReadSettingsNode(XmlNode, pReplace)
 
