@@ -26,6 +26,7 @@ Namespace FxBPrices
             If IsNumeric(Index) Then
                 i = Index
             Else
+                If Not mNameCollection.ContainsKey(Index) Then Throw New ArgumentException("No feed has this name.", "Index")
                 i = mNameCollection.Item(Index)
             End If
 
@@ -34,6 +35,7 @@ Namespace FxBPrices
         End Function
 
         Public Function ItemBySourceID(ByVal SourceID As Integer) As CDataFeed
+            If Not mSourceIDiDCollection.ContainsKey(SourceID) Then Throw New ArgumentException("No feed has this source ID.", "SourceID")
             Dim i As Integer = mSourceIDiDCollection.Item(SourceID)
             Return (mDataFeedsList.Item(i))
         End Function
