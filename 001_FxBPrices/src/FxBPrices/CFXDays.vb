@@ -113,17 +113,19 @@ Namespace FxBPrices
             If loadedDays IsNot Nothing AndAlso loadedDays.Count <> 0 Then
                 ' The storage folder is watched even after loading from the application folder, so
                 ' a file placed there later triggers a reload.
-                If mStorageWatcher Is Nothing AndAlso Not String.IsNullOrEmpty(mStoragePath) Then
-                    SetFileWatch(mStorageWatcher, mStoragePath, mFileName)
-                End If
-                ' Once the storage copy is in use, changes in the application folder no longer
-                ' reload the calendar.
-                If loadedFromStorage Then
-                    RemoveFileWatcher(Me.mAppWatcher)
-                    Me.mAppWatcher = Nothing
-                ElseIf mAppWatcher Is Nothing Then
-                    SetFileWatch(mAppWatcher, mAppPath, mFileName)
-                End If
+                SyncLock (mLock)
+                    If mStorageWatcher Is Nothing AndAlso Not String.IsNullOrEmpty(mStoragePath) Then
+                        SetFileWatch(mStorageWatcher, mStoragePath, mFileName)
+                    End If
+                    ' Once the storage copy is in use, changes in the application folder no longer
+                    ' reload the calendar.
+                    If loadedFromStorage Then
+                        RemoveFileWatcher(Me.mAppWatcher)
+                        Me.mAppWatcher = Nothing
+                    ElseIf mAppWatcher Is Nothing Then
+                        SetFileWatch(mAppWatcher, mAppPath, mFileName)
+                    End If
+                End SyncLock
 
                 ' The collection and a fresh index are swapped in under the lock, so readers never
                 ' see the index half built.
@@ -174,7 +176,7 @@ Namespace FxBPrices
                 watcher.Filter = filter
                 ' Watcher handlers run on other threads, which is why every access goes through
                 ' mLock.
-                watcher.NotifyFilter = NotifyFilters.Size Or NotifyFilters.LastWrite Or NotifyFilters.CreationTime Or NotifyFilters.Security
+                watcher.NotifyFilter = NotifyFilters.FileName Or NotifyFilters.Size Or NotifyFilters.LastWrite Or NotifyFilters.CreationTime Or NotifyFilters.Security
                 AddHandler watcher.Changed, AddressOf OnFileChanged
                 AddHandler watcher.Created, AddressOf OnFileCreated
                 AddHandler watcher.Deleted, AddressOf OnFileDeleted
@@ -219,7 +221,7 @@ Namespace FxBPrices
                 Return result
             End Get
             Set(ByVal value As Version)
-                Add(New CFXDay(New DateTime(1900, 1, 1), "VERSION", value.ToString, False))
+                Add(New CFXDay(New DateTime(1900, 1, 1), "yyyy.MM.dd", value.ToString, False))
             End Set
         End Property
 
