@@ -218,7 +218,7 @@ Namespace FxBPrices
                 ' at all, the result is TimeSpan.Zero (midnight).
                 If Not RefreshInterval.HasValue Then
                     Dim c As IPricesSettings = lookupModel0Cache()
-                    If OptionContext.ModelSettings IsNot Nothing Then
+                    If OptionContext.ModelSettings IsNot Nothing AndAlso c IsNot Nothing Then
                         Return c.ExpirationDate.TimeOfDay
                     End If
                     If c IsNot Nothing Then
