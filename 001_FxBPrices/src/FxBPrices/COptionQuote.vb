@@ -111,7 +111,11 @@ Partial Public Class COptionQuote
   ''' </summary>
   Default Public ReadOnly Property EntryDateUsed(ByVal PriceType As PriceValueTypes) As Date
     Get
-      Return GetCachedOptionData(PriceType).settingsDate
+      Dim data As accountOptionDataCache = GetCachedOptionData(PriceType)
+      If data Is Nothing Then
+        Return Nothing
+      End If
+      Return data.settingsDate
     End Get
   End Property
 
