@@ -116,6 +116,7 @@ Public Class OptionQuoteTests
         q.StrikePrice = 1.12
         q.ExpirationDate = Expiry.Date
         Assert.Equal(PriceDataStatus.bad, CType(q, IOptionQuote).Status())
+        Assert.Equal(0.0, CType(q, IOptionQuote).GreekDataRaw(GreekValueTypes.Strike, PriceValueTypes.Ask))
         q.NoDataBehavior = NoDataHandlingMode.returnMinValue
         Assert.Equal(Double.MinValue, Mid(q))
         q.NoDataBehavior = NoDataHandlingMode.throwException

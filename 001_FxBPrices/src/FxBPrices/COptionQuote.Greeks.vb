@@ -284,13 +284,15 @@ ExitPath:
             End If
         Else
             Dim cache As accountOptionDataCache = GetCachedOptionData(priceType)
-            rd = cache.interestRates.Domestic
-            rf = cache.interestRates.Foreign
-            dte = cache.dte_calculate_value
-            spot = cache.underlyingRate
-            vol = cache.volatility.Trader
-            strike = cache.Strike
-            daysInYear = cache.daysToExpire.daysInYear
+            If cache IsNot Nothing AndAlso cache.interestRates IsNot Nothing Then
+                rd = cache.interestRates.Domestic
+                rf = cache.interestRates.Foreign
+                dte = cache.dte_calculate_value
+                spot = cache.underlyingRate
+                vol = cache.volatility.Trader
+                strike = cache.Strike
+                daysInYear = cache.daysToExpire.daysInYear
+            End If
         End If
 
         Select Case greekType
