@@ -58,6 +58,7 @@ Public Class BTRemotingClient
 
     Private _sessionLogTime As DateTime = CalendarLoadTimeStamp
     Private _approximateLogTime As DateTime = CalendarLoadTimeStamp
+    Private _lockSessionTime As Object = New Object
 
     Private CoTrader As CBridgeTrader
 
@@ -142,24 +143,28 @@ Public Class BTRemotingClient
     ''' </summary>
     Friend Function SessionTime() As DateTime
 
-        If Subscribed Then
+        SyncLock _lockSessionTime
 
-            If _sessionLogTime.Equals(CalendarLoadTimeStamp) OrElse
-                DateTime.UtcNow.Subtract(_approximateLogTime).TotalSeconds >= 5 * 60 Then
+            If Subscribed Then
 
-                _sessionLogTime = RemotingServer().ServerDateTime()
+                If _sessionLogTime.Equals(CalendarLoadTimeStamp) OrElse
+                    DateTime.UtcNow.Subtract(_approximateLogTime).TotalSeconds >= 5 * 60 Then
 
-                _approximateLogTime = DateTime.UtcNow
+                    _sessionLogTime = RemotingServer().ServerDateTime()
 
-                WriteSessionLog("session time updated -- " & _sessionLogTime.ToString("HH:mm:ss.fff"))
+                    _approximateLogTime = DateTime.UtcNow
+
+                    WriteSessionLog("session time updated -- " & _sessionLogTime.ToString("HH:mm:ss.fff"))
+
+                End If
 
             End If
 
-        End If
+            If _sessionLogTime.Equals(CalendarLoadTimeStamp) Then Return DateTime.UtcNow
 
-        If _sessionLogTime.Equals(CalendarLoadTimeStamp) Then Return DateTime.UtcNow
+            Return _sessionLogTime.AddMilliseconds(DateTime.UtcNow.Subtract(_approximateLogTime).TotalMilliseconds)
 
-        Return _sessionLogTime.AddMilliseconds(DateTime.UtcNow.Subtract(_approximateLogTime).TotalMilliseconds)
+        End SyncLock
 
     End Function
 
@@ -1347,7 +1352,7 @@ Public Class BTRemotingClient
 
                     WriteExceptionEntry("ConnectedToServer() error", ex)
 
-                    If ex.Message.IndexOf(ccErrExpiredSession) > 0 Then
+                    If ex.Message.IndexOf(ccErrExpiredSession) >= 0 Then
 
                         _reconnectSettings = Nothing
 
