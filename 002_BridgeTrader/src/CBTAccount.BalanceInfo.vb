@@ -323,7 +323,7 @@ Partial Public Class CBTAccount
             m_dblMarginPercentMaintenance = p_Source.m_dblMarginPercentMaintenance
 
             m_dblCreditLine = p_Source.CreditLine
-            m_dblEndBalance = p_Source.EndBalance
+            m_dblEndBalance = p_Source.m_dblEndBalance
             m_dblInitialMargin = p_Source.m_dblInitialMargin
             m_dblMultiplier = p_Source.Multiplier
 
