@@ -52,13 +52,9 @@ ByVal bt As Double _
 
         If useAccountMargin Then
             defaultMargin = bm.Settings.GetSAMData(SAMDataValues.DefaultMarginPercentSpot)
-            ' The per-account "Margin%" setting is read only when there is no non-option quantity.
-            ' Otherwise the default spot percent applies.
-            If AcctSummary.NonOptionQty = 0 Then
-                margin = m_btl.RemotingClient.Configuration.GetConfigurationDouble(AcctNumber, psym, "Margin%", "", defaultMargin)
-            Else
-                margin = defaultMargin
-            End If
+            ' The per-account "Margin%" setting is read for every account.
+            ' The default spot percent applies when it is not set.
+            margin = m_btl.RemotingClient.Configuration.GetConfigurationDouble(AcctNumber, psym, "Margin%", "", defaultMargin)
         Else
             Try
                 margin = bm.Settings.GetSAMData(SAMDataValues.DefaultMarginPercentOption)
@@ -176,7 +172,7 @@ ByVal bt As Double _
                         ' And binds tighter than Or. Spot positions always skip option pricing,
                         ' and short legs skip it only under fixed margin. Both keep volatility 0.
                         If p1.isSpot Or (p1.isOpen And p1.isSell Or p1.isClose And p1.isBuy) And UseFixedMargin Then
-                            If p1.isSpot Then basePrice = underlyingValue
+                            If p1.isSpot Then basePrice = underlyingValue Else basePrice = 0
                             vol = 0
                         Else
                             forwardRate = 0
@@ -300,6 +296,8 @@ ByVal bt As Double _
 
                         If p1.isSpot Then
                             scenarioPrice = scenarioUnderlying
+                        ElseIf mm.Quote Is Nothing Then
+                            scenarioPrice = mm.BasePrice
                         Else
                             CType(mm.Quote, FxBPrices.COptionQuote).OverrideUnderlyingValue = scenarioUnderlying
                             ' The forward rate is moved to the scenario underlying as well.

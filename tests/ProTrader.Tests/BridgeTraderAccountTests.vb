@@ -121,6 +121,15 @@ Public Class BridgeTraderAccountTests
         Assert.Equal(3000, a.ProductMargin("EURUSD", Prices(1000), 1.2))
     End Sub
 
+    ''' <summary>A sold call under a fixed per-lot margin is margined without pricing it.</summary>
+    <Fact>
+    Public Sub ASoldOptionUnderFixedMarginIsMargined()
+        Dim a = Account(Trader(MarginStyle(0)), Row(100, 1, "B", "F", 2, 1.1),
+            Row(100, 2, "S", "F", 1, 0.01).Replace("<txn_type>0</txn_type>", "<txn_type>1</txn_type><option_type>1</option_type><strike_price>1.2</strike_price>"))
+
+        Assert.Null(Record.Exception(Sub() a.ProductMargin("EURUSD", Prices(1000), 1.2)))
+    End Sub
+
     <Fact>
     Public Sub NoPositionsNoMargin()
         Dim a = Account(Trader(MarginStyle(0)), Row(100, 1, "B", "F", 2, 1.1))
