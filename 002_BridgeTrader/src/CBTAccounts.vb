@@ -54,13 +54,15 @@ Public Class CBTAccounts
 
     Public Function GetOpenPosition(orderNumber As String) As IBTOpenPosition
         Dim f As IBTOpenPosition = Nothing
-        For Each c As IBTAccount In fAccounts.Values
-            ' Long.Parse throws on a non-numeric order number. If several accounts hold it, the
-            ' last one enumerated wins. Nothing means no account has it.
-            If c.OpenPosition(Long.Parse(orderNumber)) IsNot Nothing Then
-                f = c.OpenPosition(Long.Parse(orderNumber))
-            End If
-        Next
+        SyncLock CType(fAccounts, ICollection).SyncRoot
+            For Each c As IBTAccount In fAccounts.Values
+                ' Long.Parse throws on a non-numeric order number. If several accounts hold it, the
+                ' last one enumerated wins. Nothing means no account has it.
+                If c.OpenPosition(Long.Parse(orderNumber)) IsNot Nothing Then
+                    f = c.OpenPosition(Long.Parse(orderNumber))
+                End If
+            Next
+        End SyncLock
         Return f
     End Function
 
