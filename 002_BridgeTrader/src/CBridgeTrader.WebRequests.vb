@@ -38,7 +38,7 @@ Partial Public Class CBridgeTrader
             xmlDoc.LoadXml(s)
 
             ' Loop through the XML tree
-            For Each xmlNode1 In xmlDoc.ChildNodes.Item(0).ChildNodes
+            For Each xmlNode1 In xmlDoc.DocumentElement.ChildNodes
                 ' Add new locale to array
                 If lngIdx = 0 Then
                     ' The first node discards the previous array. If the root has no children, the
@@ -144,7 +144,7 @@ Partial Public Class CBridgeTrader
             End If
             ' The stamp counts milliseconds since 1 Jan 2000 UTC. For example, one minute after
             ' midnight on that day gives 60000.
-            queryString = queryString & [Module].u(Of String)(477287UI) & CStr(DateTime.UtcNow.Subtract(New DateTime(2000, 1, 1)).TotalMilliseconds)
+            queryString = queryString & [Module].u(Of String)(477287UI) & CStr(CLng(Math.Floor(DateTime.UtcNow.Subtract(New DateTime(2000, 1, 1)).TotalMilliseconds)))
         End If
 
         If method = btlGetPost.btlGET Then
@@ -176,7 +176,7 @@ Partial Public Class CBridgeTrader
             myHttpWebRequest.ContentType = [Module].t(Of String)(1821458972UI)
         Else
             myHttpWebRequest.Method = [Module].u(Of String)(337248003UI)
-            myHttpWebRequest.ContentLength = queryString.Length
+            myHttpWebRequest.ContentLength = System.Text.Encoding.UTF8.GetByteCount(queryString)
             myHttpWebRequest.ContentType = [Module].x(Of String)(769544023UI)
             Dim streamPost As IO.StreamWriter = Nothing
 
