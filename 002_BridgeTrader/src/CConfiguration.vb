@@ -335,7 +335,7 @@ Partial Public Class CConfiguration
                 Dim currChildSubNode As Xml.XmlNode = modBridgeTraderHelper.XMLAppendChildNode(oDoc, currChildNode, "rowconfig")
 
                 modBridgeTraderHelper.XMLCreateAttribute(oDoc, currChildSubNode, _
-                    "as_office", currConfig.personNumber)
+                    "as_person", currConfig.personNumber)
                 If currConfig.symID.HasValue Then _
                     modBridgeTraderHelper.XMLCreateAttribute(oDoc, currChildSubNode, _
                         "as_symbol_id", currConfig.symID)
@@ -644,7 +644,7 @@ Partial Public Class CConfiguration
             If Me.PersonNumber <> other.PersonNumber Then Return False
             If Not StringsEqual(Me.ValidStart, other.ValidStart) Then Return False
             If Not StringsEqual(Me.ValidEnd, other.ValidEnd) Then Return False
-            If Me.SymbolID <> other.SymbolID Then Return False
+            If Not Me.SymbolID.Equals(other.SymbolID) Then Return False
 
             Return True
         End Function
@@ -920,13 +920,15 @@ Partial Public Class CConfiguration
 
         Try
 
+            Dim result As String
             SyncLock Me.m_lock
                 ' The export is built once and reused until the next load replaces the data.
                 If Me.m_exportedXml Is Nothing Then _
                     Me.m_exportedXml = Me.m_configurationData.ToXml()
+                result = Me.m_exportedXml
             End SyncLock
 
-            Return Me.m_exportedXml
+            Return result
 
         Catch e As Exception
 
