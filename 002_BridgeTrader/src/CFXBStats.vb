@@ -128,7 +128,11 @@ Public Class CFXBStats
         SyncLock CType(_stats, ICollection).SyncRoot
 
             If sessionEnd Then
-                _stats.Add(New CFXBStatSession(_bridgeTrader, False))
+                If _bridgeTrader IsNot Nothing Then
+                    _stats.Add(New CFXBStatSession(_bridgeTrader, False))
+                Else
+                    _stats.Add(New CFXBStatSession(_data, False))
+                End If
             End If
             ' The list is cleared only after serialization returns, so records are kept if
             ' serialization throws.
