@@ -282,12 +282,14 @@ Public Class COrderOpenOptionMultileg : Inherits COrder : Implements IOrderOpenO
         Dim ix As Integer
         Dim pom As Boolean = False
 
-        For ix = 0 To Count - 1 Step 1
-            If (Me(ix).ExecutionResult Is Nothing) Then
-                pom = True
-                Exit For
-            End If
-        Next
+        SyncLock _lock
+            For ix = 0 To Count - 1 Step 1
+                If (Me(ix).ExecutionResult Is Nothing) Then
+                    pom = True
+                    Exit For
+                End If
+            Next
+        End SyncLock
         Return pom
 
     End Function
