@@ -27,7 +27,7 @@ Public Class COrderOptionLeg : Implements IOrderOptionLeg
     ''' qty, expire_date, option_type and buyind must be present in JSON or deserialization fails.
     ''' </summary>
     <JsonRequired()> <DataMember(Name:="qty")> Private _Qty As Integer
-    <JsonRequired()> <DataMember(Name:="requested_price", EmitDefaultValue:=False)> Private _RequestedPrice As Double?
+    <DataMember(Name:="requested_price", EmitDefaultValue:=False)> Private _RequestedPrice As Double?
     <DataMember(Name:="results", EmitDefaultValue:=False)> Private _Result As COrderResult
 
     Public Sub New()
