@@ -56,9 +56,9 @@ Public Class CSpreads
         Dim obSB As New System.Text.StringBuilder("")
         For Each rk As RequestKey In mSpreads.Keys
             x = "<Spread SpreadNumber=""" & rk.DealerIntervention & """ Symbol=""" & rk.Symbol & """>" & _
-                "<SpotSpreadIncrement><Bid>" & Me.SpotBidIncrement(AccountNumber, rk.Symbol) & "</Bid>" & _
-                 "<Ask>" & Me.SpotAskIncrement(AccountNumber, rk.Symbol) & "</Ask></SpotSpreadIncrement>" & _
-            "<OptionSpreadIncrement><Bid>" & Me.OptionBidIncrement(AccountNumber, rk.Symbol) & "</Bid><Ask>" & Me.OptionAskIncrement(AccountNumber, rk.Symbol) & "</Ask>" & _
+                "<SpotSpreadIncrement><Bid>" & Me.SpotBidIncrement(AccountNumber, rk.Symbol).ToString(Globalization.CultureInfo.InvariantCulture) & "</Bid>" & _
+                 "<Ask>" & Me.SpotAskIncrement(AccountNumber, rk.Symbol).ToString(Globalization.CultureInfo.InvariantCulture) & "</Ask></SpotSpreadIncrement>" & _
+            "<OptionSpreadIncrement><Bid>" & Me.OptionBidIncrement(AccountNumber, rk.Symbol).ToString(Globalization.CultureInfo.InvariantCulture) & "</Bid><Ask>" & Me.OptionAskIncrement(AccountNumber, rk.Symbol).ToString(Globalization.CultureInfo.InvariantCulture) & "</Ask>" & _
             "</OptionSpreadIncrement></Spread>"
             obSB.Append(x)
         Next
@@ -101,12 +101,14 @@ Public Class CSpreads
                     ' Spread number and symbol come from the element itself. Each child is then
                     ' read as one account entry, with 0 or empty passed as fallbacks.
                     For Each child As XmlNode In xml.ChildNodes
-                        cv = New SpreadValueType
-                        cv.AccountNumber = modBridgeTraderHelper.GetChildNodeValue(child, "AccountNumber", "")
-                        cv.TxnType = CType(CInt(modBridgeTraderHelper.GetChildNodeValue(child, "TxnType", "0")), BridgeTraderInterfaces.BridgeTraderTxnTypes)
-                        cv.Ask = Double.Parse(modBridgeTraderHelper.GetChildNodeValue(child, "Ask", "0"), Globalization.CultureInfo.InvariantCulture)
-                        cv.Bid = Double.Parse(modBridgeTraderHelper.GetChildNodeValue(child, "Bid", "0"), Globalization.CultureInfo.InvariantCulture)
-                        StoreSpreadIncrement(SpreadNumber, s, cv)
+                        If child.Name <> "SpreadNumber" AndAlso child.Name <> "Symbol" Then
+                            cv = New SpreadValueType
+                            cv.AccountNumber = modBridgeTraderHelper.GetChildNodeValue(child, "AccountNumber", "")
+                            cv.TxnType = CType(CInt(modBridgeTraderHelper.GetChildNodeValue(child, "TxnType", "0")), BridgeTraderInterfaces.BridgeTraderTxnTypes)
+                            cv.Ask = Double.Parse(modBridgeTraderHelper.GetChildNodeValue(child, "Ask", "0"), Globalization.CultureInfo.InvariantCulture)
+                            cv.Bid = Double.Parse(modBridgeTraderHelper.GetChildNodeValue(child, "Bid", "0"), Globalization.CultureInfo.InvariantCulture)
+                            StoreSpreadIncrement(SpreadNumber, s, cv)
+                        End If
                     Next
                 End If
             Next
@@ -125,10 +127,10 @@ Public Class CSpreads
             dict = New Dictionary(Of SpreadKey, SpreadValueType)
             mSpreads.Add(rk, dict)
             ' Each request key is reachable both by symbol and by spread number text. Add throws
-            ' if a symbol or spread number turns up under a second key, or if a symbol equals some
-            ' spread number's text.
+            ' if a symbol turns up under a second key, or if a symbol equals some spread number's
+            ' text. A spread number that covers several symbols keeps its latest key.
             mRequestKeys.Add(rk.Symbol, rk)
-            mRequestKeys.Add(rk.DealerIntervention.ToString, rk)
+            mRequestKeys(rk.DealerIntervention.ToString) = rk
         End If
         ' Throws on a second entry for the same account and trade type under one spread number and
         ' symbol.

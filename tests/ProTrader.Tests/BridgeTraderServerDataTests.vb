@@ -136,6 +136,18 @@ Public Class BridgeTraderServerDataTests
         Assert.Equal("none", config.GetConfigurationString(100, "7", "Limits", "Other", "none"))
     End Sub
 
+    ''' <summary>A person's row for symbol 0 and their row for no symbol are two rows.</summary>
+    <Fact>
+    Public Sub ARowForSymbolZeroIsKeptApartFromTheRowForNoSymbol()
+        Dim client As New BTRemotingClient(Nothing)
+        client.LoadConfiguration("<configuration><rowconfigtags rowcategory=""Limits""><rowconfigtag rowtag=""MaxQty"" rowindex=""0"">" &
+            ConfigRow("10", 100, "0", Nothing, Nothing) & ConfigRow("20", 100, Nothing, Nothing, Nothing) & "</rowconfigtag></rowconfigtags></configuration>", False)
+        Dim config As IConfiguration = client.Configuration()
+
+        Assert.Equal("10", config.GetConfigurationString(100, "0", "Limits", "MaxQty", ""))
+        Assert.Equal("20", config.GetConfigurationString(100, Nothing, "Limits", "MaxQty", ""))
+    End Sub
+
     ''' <summary>A row valid Monday 08:00 to Friday 18:00 of the effective date's week.</summary>
     <Fact>
     Public Sub ConfigurationRowsCanBeValidOnWeekdays()
@@ -182,6 +194,17 @@ Public Class BridgeTraderServerDataTests
         Assert.Equal(0.0005, spreads.SpotBidIncrement("100", "EURUSD"), 10)
         Assert.Equal(0.002, spreads.OptionAskIncrement("100", "EURUSD"), 10)
         Assert.Equal(0, spreads.SpotAskIncrement("100", "GBPUSD"))
+    End Sub
+
+    ''' <summary>The server gives all its symbols one spread number; each symbol's increments are read.</summary>
+    <Fact>
+    Public Sub OneSpreadNumberCoversSeveralSymbols()
+        Dim client As New BTRemotingClient(Nothing)
+        client.LoadSpreads("<spreads>" &
+            "<SpotSpreadIncrement SpreadNumber=""1"" Symbol=""EURUSD""><Account AccountNumber=""100"" TxnType=""0"" Ask=""0.0002"" Bid=""0.0001"" /></SpotSpreadIncrement>" &
+            "<SpotSpreadIncrement SpreadNumber=""1"" Symbol=""GBPUSD""><Account AccountNumber=""100"" TxnType=""0"" Ask=""0.0003"" Bid=""0.0001"" /></SpotSpreadIncrement></spreads>")
+
+        Assert.Equal(0.0003, DirectCast(client, IBTRemotingClient).Spreads().SpotAskIncrement("100", "GBPUSD"), 10)
     End Sub
 
 End Class
