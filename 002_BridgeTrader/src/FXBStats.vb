@@ -88,7 +88,7 @@ Public MustInherit Class CFXBStat
         ' The first call stamps server time. If the server cannot be read, it stamps local UTC and
         ' sets fDateIsSet. A later call shifts that local stamp once by server minus local time:
         ' server 12:00:05 against local 12:00:00 gives 5000 ms, so the stamp moves 5 s later. If
-        ' ServerDateTime throws on that call, actOffset stays 0, yet the flag is still cleared.
+        ' ServerDateTime throws on that call, the stamp and the flag are kept for a later call.
         If Date.Compare(EventDate, Date.MinValue) = 0 Then
             If Date.Compare(gOffset, Date.MinValue) > 0 Then
                 EventDate = gOffset
@@ -96,7 +96,7 @@ Public MustInherit Class CFXBStat
                 EventDate = Date.UtcNow
                 fDateIsSet = True
             End If
-        ElseIf fDateIsSet Then
+        ElseIf fDateIsSet AndAlso Date.Compare(gOffset, Date.MinValue) > 0 Then
             EventDate = EventDate.AddMilliseconds(actOffset)
             fDateIsSet = False
         End If
