@@ -291,6 +291,7 @@ Namespace Controls
         End Sub
 
         Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
+            MyBase.OnVisibleChanged(e)
             ' Layout is recomputed every time visibility changes, including the first hide in New.
             SetComboSizes()
         End Sub
@@ -361,6 +362,8 @@ Namespace Controls
                 ' Reloads the person list for the newly chosen office.
                 mAccountManager.UpdatePersons(mAccountManager.SelectedOffice)
             Catch ex As Exception
+                cboPersons.Items.Clear()
+                mMsgBox.ErrorMsg(ex)
             Finally
                 ' Finally runs even after the early Return. Any office index change, including
                 ' clearing it, marks the workspace as changed.
@@ -380,7 +383,7 @@ Namespace Controls
             If String.IsNullOrEmpty(person) OrElse person.Trim = "" Then
 
                 mMsgBox.ErrorMsg("error.value.is.required")
-                cboPersons.Focus()
+                TextBoxPerson.Focus()
                 Return False
 
             ElseIf person.IndexOf("*") >= 0 Then
@@ -395,7 +398,7 @@ Namespace Controls
             ElseIf mAccountManager.SelectedPerson = mPersonText Or mustBeInTheList Then
 
                 mMsgBox.ErrorMsg("error.invalid.account.number")
-                cboPersons.Focus()
+                TextBoxPerson.Focus()
                 Return False
 
             Else
