@@ -5,6 +5,7 @@ Partial Class PTActivityControl
     'UserControl overrides dispose to clean up the component list.
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
+            StopAnimation()
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If
