@@ -190,8 +190,13 @@ Partial Public Class PTActivityControl
 
     Public Sub StartAnimation()
         mRunning = True
-        ' The thread is created once in the constructor. Because a Thread can be started only
-        ' once, a second call throws ThreadStateException.
+        ' The thread is first created in the constructor. A Thread can be started only once, so a
+        ' thread that has already run is replaced by a new one.
+        If (mThread.ThreadState And System.Threading.ThreadState.Unstarted) = 0 Then
+            mThread = New System.Threading.Thread(mThreadMethod)
+            mThread.SetApartmentState(System.Threading.ApartmentState.STA)
+            mThread.Name = "ProTrader.ActivityIndicator"
+        End If
         mThread.Start()
     End Sub
     Public Sub StopAnimation()
@@ -230,6 +235,10 @@ Partial Public Class PTActivityControl
         BackgroundImage = Nothing
         mInterval.Reset()
 
+    End Sub
+    Private Sub ShowFrame(ByVal frame As System.Drawing.Image)
+        BackgroundImage = Nothing
+        BackgroundImage = frame
     End Sub
     Private Sub ValidateIndex(ByVal index As Integer, ByVal name As String)
 
@@ -313,8 +322,11 @@ Partial Public Class PTActivityControl
             ' The image is replaced only when the frame index changes.
             If currentIndex <> mCurrentIndex Then
 
-                BackgroundImage = Nothing
-                BackgroundImage = mImageList.Images(mCurrentIndex)
+                If InvokeRequired Then
+                    BeginInvoke(New Action(Of System.Drawing.Image)(AddressOf ShowFrame), mImageList.Images(mCurrentIndex))
+                Else
+                    ShowFrame(mImageList.Images(mCurrentIndex))
+                End If
 
             End If
 
