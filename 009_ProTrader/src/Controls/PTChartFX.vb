@@ -160,14 +160,20 @@ Public Class PTChartFX
                 Return
             End If
 
-            If m_dtFinancial.Rows.Count > 0 Then
+            If m_dtFinancial.Rows.Count > 0 AndAlso m_dtUpdates.Rows.Count > 0 Then
                 Dim rowIndex As Integer = 0
 
                 ' adjust timeshift of realtime operations (now - history) to match
-                While Not m_dtFinancial.Rows(0)("Date").Equals(m_dtUpdates.Rows(0)("Date"))
-                    m_dtFinancial.Rows(0).Delete()
+                While rowIndex < m_dtFinancial.Rows.Count AndAlso Not m_dtFinancial.Rows(rowIndex)("Date").Equals(m_dtUpdates.Rows(0)("Date"))
                     rowIndex += 1
                 End While
+                If rowIndex >= m_dtFinancial.Rows.Count Then
+                    m_dtUpdates = Nothing
+                    Return
+                End If
+                For i As Integer = 1 To rowIndex
+                    m_dtFinancial.Rows(0).Delete()
+                Next
 
                 ' remove current row and replace its value with last update value
                 m_dtFinancial.Rows.RemoveAt(m_dtFinancial.Rows.Count - 1)
