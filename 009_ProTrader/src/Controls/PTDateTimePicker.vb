@@ -139,6 +139,8 @@ Public Class PTDateTimePicker
 			If Date.Compare(e.Day.Date, Me.MaxDate.Date) > 0 Then
 				e.Element.Visibility = ElementVisibility.Hidden
 				Return
+			Else
+				e.Element.Visibility = ElementVisibility.Visible
 			End If
 		End If
 
