@@ -157,10 +157,11 @@ Public Class PTGridDE
 		Me.setViewInfo()
 		If Not Me.m_ptViewInfo Is Nothing Then
 
-			' Example: client height 300, top 20, content 150 gives 150. Content 400 is capped at
+			' Example: parent client height 300, top 20, content 150 gives 150. Content 400 is capped at
 			' 280.
 			Dim nHeight As Integer = Me.m_ptViewInfo.CalcRealViewHeight(New Rectangle(0, 0, Me.ClientSize.Width, Me.ClientSize.Height))
-			nHeight = Math.Min(Me.ClientSize.Height - Me.Location.Y, nHeight)
+			Dim nAvailable As Integer = If(Me.Parent IsNot Nothing, Me.Parent.ClientSize.Height, Me.ClientSize.Height)
+			nHeight = Math.Min(nAvailable - Me.Location.Y, nHeight)
 
 			Me.Size = New Size(Me.Width, nHeight)
             ' Lets the view recompute its layout for the new size.
