@@ -52,10 +52,27 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
                 RemoveHandler Main.Main.workspace.OnLanguageUpdate, AddressOf UpdateLanguage
                 RemoveHandler Main.Main.workspace.OnStyleChange, AddressOf UpdateStyle
             End If
+            For Each f As Font In m_linkCellFonts.Values
+                f.Dispose()
+            Next
+            m_linkCellFonts.Clear()
         End If
 
         MyBase.Dispose(disposing)
     End Sub
+
+    Private m_rowFont As Font
+    Private m_linkCellFonts As New Dictionary(Of Tuple(Of String, Single, GraphicsUnit, FontStyle, FontStyle), Font)
+
+    Private Function GetLinkCellFont(ByVal baseFont As Font, ByVal fontStyle As FontStyle) As Font
+        Dim key As Tuple(Of String, Single, GraphicsUnit, FontStyle, FontStyle) = Tuple.Create(baseFont.Name, baseFont.Size, baseFont.Unit, baseFont.Style, fontStyle)
+        Dim result As Font = Nothing
+        If Not m_linkCellFonts.TryGetValue(key, result) Then
+            result = New Font(baseFont, fontStyle)
+            m_linkCellFonts(key) = result
+        End If
+        Return result
+    End Function
 
     Protected Sub LogBenchmarkerStats(prefix As String, bm As IBenchmarker)
         ApplicationModel.ProcessBenchmarkerStats(prefix, bm, AddressOf LogMsgWithGridName, True)
@@ -370,10 +387,13 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
                 MyBase.Assign(v, copyEvents)
                 If copyEvents Then
                     Dim bv As PTGridDEBandedGridViewBase = TryCast(v, PTGridDEBandedGridViewBase)
-                    Events.AddHandler(PTGridDEBandedGridViewBase.doubleClickRowCellKey, bv.Events.Item(PTGridDEBandedGridViewBase.doubleClickRowCellKey))
-                    Events.AddHandler(PTGridDEBandedGridViewBase.showRowCellMenuKey, bv.Events.Item(PTGridDEBandedGridViewBase.showRowCellMenuKey))
-                    Events.AddHandler(PTGridDEBandedGridViewBase.linkCellClickedKey, bv.Events.Item(PTGridDEBandedGridViewBase.linkCellClickedKey))
-                    Events.AddHandler(PTGridDEBandedGridViewBase.hoverRowCellKey, bv.Events.Item(PTGridDEBandedGridViewBase.hoverRowCellKey))
+                    If bv IsNot Nothing Then
+                        Events.AddHandler(PTGridDEBandedGridViewBase.doubleClickRowCellKey, bv.Events.Item(PTGridDEBandedGridViewBase.doubleClickRowCellKey))
+                        Events.AddHandler(PTGridDEBandedGridViewBase.showRowCellMenuKey, bv.Events.Item(PTGridDEBandedGridViewBase.showRowCellMenuKey))
+                        Events.AddHandler(PTGridDEBandedGridViewBase.linkCellClickedKey, bv.Events.Item(PTGridDEBandedGridViewBase.linkCellClickedKey))
+                        Events.AddHandler(PTGridDEBandedGridViewBase.hoverRowCellKey, bv.Events.Item(PTGridDEBandedGridViewBase.hoverRowCellKey))
+                        Events.AddHandler(PTGridDEBandedGridViewBase.spinEditClickCellKey, bv.Events.Item(PTGridDEBandedGridViewBase.spinEditClickCellKey))
+                    End If
 
                 End If
             Finally
@@ -616,7 +636,9 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
     Public EnableHighlightTracking As Boolean = True
     Protected Sub SetEvenOddRowStyle(ByVal RowHandle As Integer, ByVal appearance As DevExpress.Utils.AppearanceObject)
         If Style.fontRow IsNot Nothing Then
-            appearance.Font = Style.fontRow.ToFont
+            ' One row font is kept and made again only when the style's row font changes.
+            If Not Style.fontRow.IsEqual(m_rowFont) Then m_rowFont = Style.fontRow.ToFont
+            appearance.Font = m_rowFont
         End If
 
         'even/odd row background colors
@@ -780,7 +802,7 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
             Dim isEmpty As Boolean
             If OptionsDetail.SmartDetailExpandButtonMode = DetailExpandButtonMode.CheckAllDetails Then
                 isEmpty = True
-                For i As Integer = 0 To GetRelationCount(e.RowHandle)
+                For i As Integer = 0 To GetRelationCount(e.RowHandle) - 1
                     If Not IsMasterRowEmptyEx(e.RowHandle, i) Then
                         isEmpty = False
                         Exit For
@@ -814,9 +836,9 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
                 If MouseOverRowHandle = e.RowHandle And MouseOverColumnFieldName = e.Column.FieldName Then
                     cellFontStyle = FontStyle.Underline
                 End If
-                ' A new Font is created on each draw of a link cell, so it always derives from the
-                ' current appearance font.
-                e.Appearance.Font = New Font(e.Appearance.Font, cellFontStyle)
+                ' The link font is cached per appearance font and style, so it always derives from
+                ' the current appearance font.
+                e.Appearance.Font = GetLinkCellFont(e.Appearance.Font, cellFontStyle)
             End If
         End If
         MyBase.RaiseCustomDrawCell(e)
@@ -1613,7 +1635,7 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
     End Sub
 
     Private Sub OnDrawFilterPopupDropDownItem(ByVal sender As Object, ByVal e As ListBoxDrawItemEventArgs)
-        If (e.State And CType(-1, DrawItemState)) <> 0 OrElse (e.State And CType(-1, DrawItemState)) <> 0 Then
+        If (e.State And DrawItemState.Selected) <> 0 OrElse (e.State And DrawItemState.HotLight) <> 0 Then
             e.Appearance.BackColor = Main.Main.workspace.styles.window.dropDownHighlightColor.ToColor
             e.Appearance.ForeColor = Style.fontRow.foreColor.ToColor
         End If
