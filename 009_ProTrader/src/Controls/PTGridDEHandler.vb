@@ -190,7 +190,7 @@ Namespace Controls
                         ' drop-down.
                         Me.View.ShowEditor()
                         Dim c As PopupBaseEdit = TryCast(Me.View.ActiveEditor, ComboBoxEdit)
-                        c.ShowPopup()
+                        If c IsNot Nothing Then c.ShowPopup()
 
                     Else
 
