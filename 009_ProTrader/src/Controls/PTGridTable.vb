@@ -77,7 +77,7 @@ Public Class PTGridCell
 			If Me.Value.[GetType]().Equals(obj.Value.[GetType]()) AndAlso Me.Value.ToString() = obj.Value.ToString() Then
 				Return True
 			Else
-				Return Me.Value.Equals(obj)
+				Return Me.Value.Equals(obj.Value)
 			End If
 		Else
 			Return False
