@@ -131,7 +131,7 @@ Partial Public Class PTRadDock
     Protected Overrides Sub OnActiveWindowChanging(e As DockWindowCancelEventArgs)
         MyBase.OnActiveWindowChanging(e)
         Try
-            If Not e.Cancel Then
+            If Not e.Cancel AndAlso e.DockWindow.DockManager.ActiveWindow IsNot Nothing Then
                 e.DockWindow.DockManager.ActiveWindow.SetDockWindowStyle(False)
             End If
         Catch ex As Exception
@@ -162,9 +162,11 @@ Partial Public Class PTRadDock
         e.MenuItems.Add(editWindowCaptionMenuItem)
 
         Dim menuStyle As PTMainMenuStyle = Main.Main.workspace.styles.mainForm.menuStyle
-        ' Every item, including the rename item just added, is cast to RadMenuItem and styled.
+        ' Every RadMenuItem, including the rename item just added, is styled; other items are skipped.
         ' This also builds a new Font per item on every opening.
-        For Each item As RadMenuItem In e.MenuItems
+        For Each menuItem As RadMenuItemBase In e.MenuItems
+            Dim item As RadMenuItem = TryCast(menuItem, RadMenuItem)
+            If item Is Nothing Then Continue For
             item.Font = menuStyle.font.ToFont()
             item.ForeColor = menuStyle.font.foreColor.ToColor()
             item.GetChildByTypeAndClass(Of Telerik.WinControls.Primitives.FillPrimitive)("RadMenuItemFillPrimitive").BackColor = menuStyle.backColor.ToColor()
