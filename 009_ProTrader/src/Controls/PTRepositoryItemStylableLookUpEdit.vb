@@ -46,9 +46,9 @@ Public Class PTRepositoryItemStylableLookUpEdit
     Protected Overrides Sub OnDataSourceChanged()
         Dim listSource As IListSource = TryCast(DataSource, IListSource)
         If listSource IsNot Nothing Then
-            ' An IListSource whose ContainsListCollection is False gives an empty list, so Items
-            ' is never Nothing.
-            m_items = If(listSource.ContainsListCollection, listSource.GetList(), New ArrayList())
+            ' An IListSource gives the list returned by GetList, or an empty list if that is
+            ' Nothing, so Items is never Nothing.
+            m_items = If(listSource.GetList(), New ArrayList())
         Else
             ' Nothing, or any source that is not an IList, also gives an empty list.
             m_items = If(TryCast(DataSource, IList), New ArrayList())
