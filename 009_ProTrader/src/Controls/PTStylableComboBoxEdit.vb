@@ -56,8 +56,8 @@ Public Class PTStylableComboBoxEdit
                         Else
                             'bind via ilistsource
                             Dim source As IListSource = DirectCast(value, IListSource)
-                            ' An IListSource without a list collection leaves the items empty.
-                            If source.ContainsListCollection Then
+                            ' An IListSource with a list collection leaves the items empty.
+                            If Not source.ContainsListCollection Then
                                 Properties.Items.AddRange(source.GetList())
                             End If
                         End If
