@@ -30,7 +30,7 @@ Public Class AccountSelectorTests
         ''' <summary>
         ''' The persons listed with no office chosen; those of office 0; the person chosen after
         ''' the list was refreshed; the office and person saved; the person of a second selector
-        ''' that loaded them.
+        ''' that loaded them; how often choosing the office told of it.
         ''' </summary>
         Public Function ChooseAndKeep() As String()
             ProTrader.Main.Main.config = New ProTrader.config.PTConfiguration()
@@ -43,6 +43,8 @@ Public Class AccountSelectorTests
                 selector.Initialize(_application, New System.Windows.Forms.ToolTip, Models.Application.ApplicationModel.AppMsgBox)
                 Dim manager = selector.AccountManager
                 Dim unselected As String = Persons(selector)
+                Dim officeChanges As Integer = 0
+                AddHandler selector.cboOffices.SelectedIndexChanged, Sub() officeChanges += 1
                 manager.SelectedOffice = "0"
                 Dim ofOffice As String = Persons(selector)
                 manager.SelectedPerson = "1002"
@@ -53,7 +55,7 @@ Public Class AccountSelectorTests
                 Dim other As New PTAccountSelector
                 other.Initialize(_application, New System.Windows.Forms.ToolTip, Models.Application.ApplicationModel.AppMsgBox)
                 other.AccountManager.Load(saved)
-                Return {unselected, ofOffice, kept, saved.office & "/" & saved.person, other.AccountManager.SelectedPerson}
+                Return {unselected, ofOffice, kept, saved.office & "/" & saved.person, other.AccountManager.SelectedPerson, CStr(officeChanges)}
             Finally
                 _application.Logoff()
             End Try
@@ -63,7 +65,7 @@ Public Class AccountSelectorTests
     <Fact>
     Public Sub ListsThePersonsOfAnOfficeAndKeepsTheChoice()
         Dim program As Program = _standIn.InClientDomain(Of Program)()
-        Assert.Equal({"*,100,1001,1002", "100,1001,1002", "1002", "0/1002", "1002"}, program.ChooseAndKeep())
+        Assert.Equal({"*,100,1001,1002", "100,1001,1002", "1002", "0/1002", "1002", "1"}, program.ChooseAndKeep())
     End Sub
 
 End Class

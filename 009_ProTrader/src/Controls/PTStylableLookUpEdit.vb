@@ -31,6 +31,7 @@ Public Class PTStylableLookUpEdit
 #Region "Member variable"
 
     Private m_selectedIndex As Integer = -1
+    Private m_settingSelectedIndex As Boolean = False
 
 #End Region
 
@@ -68,9 +69,12 @@ Public Class PTStylableLookUpEdit
     Protected Overrides Sub OnEditValueChanged()
         ' The index is found by searching the items for EditValue, and is -1 if no row holds that
         ' value. SelectedIndexChanged is raised on every edit value change, even when the index
-        ' stays the same, and before the base EditValueChanged handlers run.
-        m_selectedIndex = Properties.GetDataSourceRowIndex(EditValue)
-        OnSelectedIndexChanged(EventArgs.Empty)
+        ' stays the same, and before the base EditValueChanged handlers run. When the change comes
+        ' from the SelectedIndex setter, that setter stores the index and raises the event instead.
+        If Not m_settingSelectedIndex Then
+            m_selectedIndex = Properties.GetDataSourceRowIndex(EditValue)
+            OnSelectedIndexChanged(EventArgs.Empty)
+        End If
         MyBase.OnEditValueChanged()
     End Sub
 
@@ -136,10 +140,15 @@ Public Class PTStylableLookUpEdit
                 If value < 0 OrElse value >= Items.Count Then
                     value = -1
                 Else
-                    ' Assigning EditValue runs OnEditValueChanged, which stores the first matching
-                    ' index and raises the event. The line below then stores the requested index
-                    ' instead. Example: if rows 1 and 3 share a value, setting 3 keeps 3.
-                    EditValue = Properties.GetDataSourceValue(value)
+                    ' Assigning EditValue runs OnEditValueChanged, which leaves the index and the
+                    ' event to this setter. The line below then stores the requested index.
+                    ' Example: if rows 1 and 3 share a value, setting 3 keeps 3.
+                    m_settingSelectedIndex = True
+                    Try
+                        EditValue = Properties.GetDataSourceValue(value)
+                    Finally
+                        m_settingSelectedIndex = False
+                    End Try
                 End If
 
                 m_selectedIndex = value
