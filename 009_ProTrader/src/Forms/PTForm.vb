@@ -665,7 +665,7 @@ Namespace Forms
         Public Shared Sub CloseAllModalForms()
             '-----------------------------------------------------------------------------
             Dim frm As Form
-            For Each frm In mModalForms
+            For Each frm In mModalForms.ToArray()
                 frm.Close()
             Next
         End Sub
