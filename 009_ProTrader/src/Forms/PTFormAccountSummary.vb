@@ -203,8 +203,8 @@ Public Class PTFormAccountSummary
         Catch ex As Exception
             mMsgBox.LogErrorMsg("ptformaccountsummary_updaterows", ex)
         Finally
-            ' Runs on every exit, including the early Exit Sub paths. Within this form, this is
-            ' the only place the update button is turned back on.
+            ' Runs on every exit, including the early Exit Sub paths. Apart from the failed or
+            ' rejected update clicks, this is where the update button is turned back on.
             EnableUpdateButton(ButtonUpdate, True)
         End Try
     End Sub
@@ -415,6 +415,7 @@ Public Class PTFormAccountSummary
             ButtonUpdate.Enabled = False
             mAccount.Reload()
         Catch ex As Exception
+            EnableUpdateButton(ButtonUpdate, True)
             mMsgBox.ErrorMsg(ex)
         Finally
             Me.Cursor = Cursors.Default
@@ -436,11 +437,12 @@ Public Class PTFormAccountSummary
             End If
 
             If Not AccountSelector.Validateperson(False) Then
+                EnableUpdateButton(ButtonUpdate, True)
                 Exit Sub
             End If
 
-            ' The button stays disabled from here on. Within this form, only UpdateRows turns it
-            ' back on.
+            ' The button stays disabled from here on. Within this form, only UpdateRows or a
+            ' failure turns it back on.
             ButtonUpdate.Enabled = False
             ' If we already have an account for an initialized person (with no account number set)
             ' or from the same person just reload the account
@@ -473,6 +475,7 @@ Public Class PTFormAccountSummary
             UpdateRows(forceBestFit)
 
         Catch ex As Exception
+            EnableUpdateButton(ButtonUpdate, True)
             mMsgBox.ErrorMsg(ex)
         Finally
             UpdateCursor(Cursors.Default)
