@@ -509,6 +509,7 @@ Public Class PTFormClosedCancelledPositions
             End If
         Catch ex As Exception
             Cursor = Cursors.Default
+            EnableFilterUpdateControls(True)
             mMsgBox.ErrorMsg(ex)
         Finally
             Cursor = Cursors.Default
@@ -571,12 +572,14 @@ Public Class PTFormClosedCancelledPositions
                 mPositions = mAccount.ClosedCancelledPositions(mClosedPosAnchorDate, rptlimit)
             End Using
 
-            ' createRows runs on this worker thread. Only EnableFilterUpdateControls marshals
-            ' itself to the UI thread.
-            createRows(forceBestFit)
+            ' createRows touches the grid and the picker, so it is marshalled to the UI thread.
+            Me.Invoke(New Action(Of Boolean)(AddressOf createRows), forceBestFit)
         Catch ex As Exception
             'This error does not have a message to user because it is part of a blocking update
             mMsgBox.LogErrorMsg("PTFormClosedCancelledPositions.GetClosedPositions", ex)
+            If IsHandleCreated AndAlso Not IsDisposed Then
+                EnableFilterUpdateControls(True)
+            End If
         End Try
     End Sub
 
@@ -642,7 +645,7 @@ Public Class PTFormClosedCancelledPositions
 
     'enables the controls on this form so halt/start
     Private Sub EnableFilterUpdateControls(ByVal bEnable As Boolean)
-        ' createRows can finish on a thread-pool thread, so the call is marshalled with a blocking
+        ' GetClosedPositions can call this on a thread-pool thread, so the call is marshalled with a blocking
         ' Invoke. The picker stays disabled for All even when enabling.
         If Me.InvokeRequired Then
             Dim d As New dlgEnableFilter(AddressOf EnableFilterUpdateControls)
