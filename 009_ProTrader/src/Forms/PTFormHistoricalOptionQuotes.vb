@@ -146,8 +146,10 @@ Public Class PTFormHistoricalOptionQuotes
                 Exit Sub
             End If
 
-            ' The fetch runs on a thread-pool thread, and forceBestFit travels as the boxed state.
-            Threading.ThreadPool.QueueUserWorkItem(AddressOf GetHistoricPrice, forceBestFit)
+            ' The fetch runs on a thread-pool thread. forceBestFit, the symbol and the date are read here
+            ' and travel together as the state.
+            Dim symbolShortName As String = Models.Application.ApplicationModel.SymbolShortName(Me.PTQuoteGridView.GetRowCellDisplayText(0, "col.cross.rate"))
+            Threading.ThreadPool.QueueUserWorkItem(AddressOf GetHistoricPrice, New Object() {forceBestFit, symbolShortName, Me.DateTimePicker.Value})
 
         Catch ex As Exception
             Cursor = Cursors.Default
@@ -157,15 +159,33 @@ Public Class PTFormHistoricalOptionQuotes
 
     Private Sub GetHistoricPrice(ByVal state As Object)
         Try
-            Dim forceBestFit As Boolean = CType(state, Boolean)
+            Dim args As Object() = CType(state, Object())
+            Dim forceBestFit As Boolean = CType(args(0), Boolean)
 
             Dim SIC As String
             Dim CompanyPrices As ICompanyPrices
 
-            SIC = Models.Application.ApplicationModel.SymbolShortName(Me.PTQuoteGridView.GetRowCellDisplayText(0, "col.cross.rate"))
+            SIC = CType(args(1), String)
 
-            CompanyPrices = ptApplication.GetHistoricPrice(SIC, Me.DateTimePicker.Value)
+            CompanyPrices = ptApplication.GetHistoricPrice(SIC, CType(args(2), Date))
 
+            Me.BeginInvoke(New Action(Of ICompanyPrices, Boolean)(AddressOf ShowHistoricPrice), CompanyPrices, forceBestFit)
+
+        Catch ex As Exception
+            If IsHandleCreated AndAlso Not IsDisposed Then
+                Me.BeginInvoke(New Action(Of Exception)(AddressOf ShowHistoricPriceError), ex)
+            End If
+        End Try
+
+    End Sub
+
+    Private Sub ShowHistoricPriceError(ByVal ex As Exception)
+        Cursor = Cursors.Default
+        mMsgBox.ErrorMsg(ex)
+    End Sub
+
+    Private Sub ShowHistoricPrice(ByVal CompanyPrices As ICompanyPrices, ByVal forceBestFit As Boolean)
+        Try
             If CompanyPrices Is Nothing Then
                 ClearGrid()
                 Exit Sub
@@ -181,7 +201,9 @@ Public Class PTFormHistoricalOptionQuotes
             UpdateData(mCurrentPrice.SymbolLongName, mCurrentCompanyPrices, False, forceBestFit)
 
         Catch ex As Exception
-
+            mMsgBox.ErrorMsg(ex)
+        Finally
+            Cursor = Cursors.Default
         End Try
 
     End Sub
