@@ -515,8 +515,8 @@ Public Class PTFormOpenPositions
 
 
                                         ' For example, order 4711 gives the filter
-                                        ' "col.order.number = 4711".
-                                        Dim foundRow = m_dsClosePendings.Tables(0).Select(String.Format("{0} = {1}", "col.order.number", pos.OrderNumber))
+                                        ' "[col.order.number] = 4711".
+                                        Dim foundRow = m_dsClosePendings.Tables(0).Select(String.Format("[{0}] = {1}", "col.order.number", pos.OrderNumber))
 
                                         Dim exsistingRow As DataRow
 
@@ -549,6 +549,7 @@ Public Class PTFormOpenPositions
                             End Using
                         Catch ex As Exception
                             'Do not let non critical error (could be caused by gui being disposed) stop all other positions being added
+                            mMsgBox.LogErrorMsg("ptformopenpositions_createrows_position", ex)
                         End Try
                     Next
 
@@ -1261,6 +1262,7 @@ Public Class PTFormOpenPositions
         Dim dr As DataRow = grid.GetDataRow(e.HitInfo.RowHandle)
 
         If dr IsNot Nothing Then
+            mSelectedPosition = CType(dr("pos"), IBTOpenPosition)
             If ptUser.currentUser.AllowCashTrading Or ptUser.currentUser.AllowOptionTrading Then
 
 
