@@ -32,6 +32,8 @@ Public Class PTFormOptionQuotes
     ''' </summary>
     Private mRowFromATM As Integer? = Nothing
     Protected mTradingIsAllowed As Boolean = True
+    Private mBoldFont As Font
+    Private mBoldFontBase As Font
 #End Region
 
     Private ReadOnly oqForTooltips As New Dictionary(Of Integer, IOptionQuote)
@@ -550,7 +552,7 @@ Public Class PTFormOptionQuotes
                         If PtGridOptionView("col.gamma") Then
                             update("col.gamma") = optQuote.GreekData(GreekValueTypes.gamma)
                         End If
-                        If PtGridOptionView("col.last") Then
+                        If PtGridOptionView("col.psi") Then
                             update("col.psi") = optQuote.GreekData(GreekValueTypes.psi)
                         End If
                         If PtGridOptionView("col.rho") Then
@@ -812,7 +814,7 @@ Public Class PTFormOptionQuotes
         ' A focused ask column gives a buy alert at the ask price. Any other column gives a sell
         ' alert at the bid price.
         Dim isBuy As Boolean = (PtGridOptionView.FocusedColumn.FieldName = "col.ask")
-        Dim strike As Double = CDbl(PtGridOptionView.GetFocusedRowCellValue("col.strike"))
+        Dim strike As Double = CDbl(PtGridOptionView.GetRowCellValue(PtGridOptionView.MenuShownForRowHandle, "col.strike"))
         Dim price As Double
         Try
             If isBuy Then
@@ -860,7 +862,7 @@ Public Class PTFormOptionQuotes
         ' Item, so two rows are bolded: for an index of 5, handles 4 and 5, the strikes either
         ' side of the money.
         If e.RowHandle + 1 = mAtTheMoneyRow Or e.RowHandle + 1 = mAtTheMoneyRow + 1 Then
-            e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.Font = GetBoldFont(e.Appearance.Font)
             If e.Column.FieldName = "col.bid" OrElse e.Column.FieldName = "col.ask" Then
                 ' Bid and ask cells whose colour already differs from the row font colour keep it.
                 ' Only cells still in the default colour take the ATM colour.
@@ -871,8 +873,24 @@ Public Class PTFormOptionQuotes
             e.Appearance.ForeColor = Main.workspace.styles.grid.ATMRowColor.ToColor
         End If
         If e.Column.FieldName = "col.strike" Then
-            e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.Font = GetBoldFont(e.Appearance.Font)
         End If
+    End Sub
+    Private Function GetBoldFont(ByVal baseFont As Font) As Font
+        If mBoldFont IsNot Nothing AndAlso baseFont Is mBoldFont Then Return mBoldFont
+        If mBoldFont Is Nothing OrElse Not baseFont.Equals(mBoldFontBase) Then
+            If mBoldFont IsNot Nothing Then mBoldFont.Dispose()
+            mBoldFontBase = baseFont
+            mBoldFont = New Font(baseFont, FontStyle.Bold)
+        End If
+        Return mBoldFont
+    End Function
+    Private Sub PTFormOptionQuotes_DisposedBoldFont(sender As Object, e As EventArgs) Handles Me.Disposed
+        If mBoldFont IsNot Nothing Then
+            mBoldFont.Dispose()
+            mBoldFont = Nothing
+        End If
+        mBoldFontBase = Nothing
     End Sub
     Private Sub PtGridOptionView_MergedData(sender As Object, e As ProTrader.Controls.PTGridDEView.mergedDataEventArgs) Handles PtGridOptionView.MergedData
         If mCenterATMRows OrElse mRowFromATM IsNot Nothing Then
