@@ -116,6 +116,32 @@ Public Class QuoteScreensTests
             End Try
         End Function
 
+        ''' <summary>
+        ''' Opens the Option quotes sheet on EUR/USD, focuses its first row and adds an alert from
+        ''' the third row's menu over an ask: the third row's strike and the alert's.
+        ''' </summary>
+        Public Function AlertFromTheOptionQuotesSheet() As Double()
+            Start()
+            Try
+                Dim sheet As PTFormOptionQuotesSheet = Open(Of PTFormOptionQuotesSheet)(_main.QuotesToolStrip, "Option quotes sheet")
+                Dim view As ProTrader.Controls.PTGridDEView = sheet.PtGridOptionView
+                sheet.PTQuoteGridView.SetRowCellValue(0, sheet.PTQuoteGridView.Columns("col.cross.rate"), "EUR/USD")
+                WaitFor(Function() view.DataRowCount > 2)
+                view.FocusedRowHandle = 0
+                view.FocusedColumn = view.Columns.Cast(Of DevExpress.XtraGrid.Views.BandedGrid.BandedGridColumn)().First(Function(c) c.OwnerBand IsNot Nothing AndAlso c.OwnerBand.Name = "col.ask")
+                view.ContextMenu.Show(sheet, Drawing.Point.Empty)
+                view.MenuShownForRowHandle = 2
+                view.ContextMenu.Items.Cast(Of ToolStripItem)().Single(Function(i) "menu.add.alert".Equals(i.Tag)).PerformClick()
+                view.ContextMenu.Close()
+                Dim dialog As PTFormAlert = Application.OpenForms.OfType(Of PTFormAlert)().Single()
+                Dim result As Double() = {CDbl(view.GetRowCellValue(2, "col.strike")), dialog.Alert.strike}
+                dialog.Close()
+                Return result
+            Finally
+                [Stop]()
+            End Try
+        End Function
+
         ''' <summary>Picks EUR/USD under the Quotes tool strip's Option map: the map's title and whether its strikes showed.</summary>
         Public Function OptionMapFromQuotes() As Object()
             Start()
@@ -233,6 +259,12 @@ Public Class QuoteScreensTests
     <Fact>
     Public Sub TheOptionQuotesSheetGoesToAProductWithFewerExpiries()
         Assert.Equal(New Object() {True, 4, True, 2}, _standIn.InClientDomain(Of Program)().OptionQuotesSheetOfFewerExpiries())
+    End Sub
+
+    <Fact>
+    Public Sub AnAlertFromTheOptionQuotesSheetTakesTheStrikeOfTheRowItsMenuWasOpenedOn()
+        Dim result As Double() = _standIn.InClientDomain(Of Program)().AlertFromTheOptionQuotesSheet()
+        Assert.Equal(result(0), result(1))
     End Sub
 
     <Fact>

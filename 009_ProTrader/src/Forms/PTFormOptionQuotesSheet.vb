@@ -156,8 +156,8 @@ Public Class PTFormOptionQuotesSheet
         End If
 
         Dim expiryIx = GetExpiryForColumn(e.col)
-        Dim opt As IOptionQuote = PtGridOptionView.GetRowCellValue(e.rowHandle, String.Format("oq-{0}", expiryIx))
-        If Not opt.Status(priceType) = PriceDataStatus.Valid Then
+        Dim opt As IOptionQuote = TryCast(PtGridOptionView.GetRowCellValue(e.rowHandle, String.Format("oq-{0}", expiryIx)), IOptionQuote)
+        If opt Is Nothing OrElse Not opt.Status(priceType) = PriceDataStatus.Valid Then
             Return
         End If
         Dim optionType As fxbOptionType
@@ -187,11 +187,22 @@ Public Class PTFormOptionQuotesSheet
                 e.Cache.FillRectangle(b, r)
                 ' draw text
                 Dim cr = e.Info.CaptionRect
-                e.Appearance.DrawString(e.Cache, e.Band.Caption, cr, New SolidBrush(e.Band.AppearanceHeader.ForeColor))
+                Using fb = New SolidBrush(e.Band.AppearanceHeader.ForeColor)
+                    e.Appearance.DrawString(e.Cache, e.Band.Caption, cr, fb)
+                End Using
                 e.Handled = True
             End Using
         End If
     End Sub
+
+    Private ReadOnly mBoldFonts As New Dictionary(Of String, Font)
+
+    ''' <summary>One bold font per base font, made at its first paint and kept with the form.</summary>
+    Private Function GetBoldFont(ByVal baseFont As Font) As Font
+        Dim key As String = baseFont.ToString()
+        If Not mBoldFonts.ContainsKey(key) Then mBoldFonts(key) = New Font(baseFont, FontStyle.Bold)
+        Return mBoldFonts(key)
+    End Function
 
     Private Sub PtGridOptionView_CustomDrawCell(sender As Object, e As DevExpress.XtraGrid.Views.Base.RowCellCustomDrawEventArgs) Handles PtGridOptionView.CustomDrawCell
         Dim fieldName As String = GetFieldNameForColumn(e.Column)
@@ -199,7 +210,7 @@ Public Class PTFormOptionQuotesSheet
         ' mid; atmRow 2 bolds rows 1 and 2. This relies on the rows being sorted by ascending
         ' strike, as set in CreateOptionGridColumns.
         If (e.RowHandle + 1 = m_currentSelectedExpiryTab.atmRow Or e.RowHandle + 1 = m_currentSelectedExpiryTab.atmRow + 1) Then
-            e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.Font = GetBoldFont(e.Appearance.Font)
             ' Bid and ask cells keep any colour already set on them; only the default row colour
             ' is replaced with the ATM colour.
             If (fieldName <> "col.bid" AndAlso fieldName <> "col.ask") OrElse (e.Appearance.ForeColor() = Main.workspace.styles.grid.fontRow.foreColor) Then
@@ -207,7 +218,7 @@ Public Class PTFormOptionQuotesSheet
             End If
         End If
         If (fieldName = "col.strike") Then
-            e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.Font = GetBoldFont(e.Appearance.Font)
         End If
     End Sub
 
@@ -264,9 +275,11 @@ Public Class PTFormOptionQuotesSheet
             ElseIf m_currentSelectedExpiryTab.selectedExpiryIndex < 1 Then
                 m_currentSelectedExpiryTab.selectedExpiryIndex = i
             End If
-            ' This is overwritten on every pass, so after the loop it holds the decimals for the
-            ' last expiry in the list.
-            m_currentSelectedExpiryTab.strikeDecimals = Models.Application.ApplicationModel.GetStrikeDecimalPlaces(symbol, exp.expiryDate)
+            ' This is set for the first expiry and for the selected one, so after the loop it
+            ' holds the decimals for the selected expiry, or the first when none matched.
+            If i = 1 OrElse i = m_currentSelectedExpiryTab.selectedExpiryIndex Then
+                m_currentSelectedExpiryTab.strikeDecimals = Models.Application.ApplicationModel.GetStrikeDecimalPlaces(symbol, exp.expiryDate)
+            End If
             i += 1
         Next
 
@@ -867,7 +880,7 @@ Public Class PTFormOptionQuotesSheet
 
         Dim col = PtGridOptionView.FocusedColumn
         Dim isBuy As Boolean = (GetFieldNameForColumn(col) = "col.ask")
-        Dim strike As Double = PtGridOptionView.GetFocusedRowCellValue("col.strike")
+        Dim strike As Double = PtGridOptionView.GetRowCellValue(myRowHandle, "col.strike")
         Dim price As Double = Utilities.Conversion.StrToDouble(PtGridOptionView.GetRowCellValue(myRowHandle, col).ToString())
         With alert
             .productLongName = TryCast(PTQuoteGridView.GetRowCellValue(0, "col.cross.rate"), String)
