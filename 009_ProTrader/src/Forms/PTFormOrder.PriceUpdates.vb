@@ -187,11 +187,11 @@ Partial Public Class PTFormOrder
                         UpdateSellText(CStr(ButtonSell.Tag) + "  " + mAtSymbol + "  " + Format.FormatPrice(mLastBid, product, False))
                     End If
                 End If
-SuppressLabelStatusEmpty:
 
                 If LabelStatus.Text = mNoOfferThisExpiry Then
                     SetStatus("")
                 End If
+SuppressLabelStatusEmpty:
 
             End If
             ' This is a one-shot switch: the first price update after the flag is set enables
