@@ -183,7 +183,7 @@ Namespace Forms
                             requestedPrice = openOrder.RequestedPrice.GetValueOrDefault
                         ElseIf e.Orders.Count = 1 AndAlso TypeOf e.Orders(0) Is IOrderClose Then
                             Dim closeOrder As IOrderClose = CType(e.Orders(0), IOrderClose)
-                            quantity = closeOrder.Quantity.Value
+                            quantity = closeOrder.Quantity.GetValueOrDefault(If(mOpenPosition Is Nothing, 0, CInt(mOpenPosition.Quantity)))
                             requestedPrice = closeOrder.RequestedPrice.GetValueOrDefault
                         End If
 
