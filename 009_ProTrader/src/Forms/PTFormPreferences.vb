@@ -120,10 +120,13 @@ Public Partial Class PTFormPreferences
                 ' Tag holds the string key for the check box text, not the text itself.
                 .Tag = "lbl.win.style.use.look.and.feel" 'Use Look And Feel instead of backcolor
                 .Checked = mWorkspace.styles.window.useLookAndFeel
-                .Width = .CreateGraphics.MeasureString(.Text, .Font).Width
-                ' Height is twice the measured line height, rounded by CInt. A measured height of
-                ' 13.6 becomes 14, giving a height of 28.
-                .Height = CInt(.CreateGraphics.MeasureString(.Text, .Font).Height) * 2
+                mTempUseLookAndFeel = mWorkspace.styles.window.useLookAndFeel
+                Using g As System.Drawing.Graphics = .CreateGraphics
+                    .Width = g.MeasureString(.Text, .Font).Width
+                    ' Height is twice the measured line height, rounded by CInt. A measured height of
+                    ' 13.6 becomes 14, giving a height of 28.
+                    .Height = CInt(g.MeasureString(.Text, .Font).Height) * 2
+                End Using
                 AddHandler .Click, AddressOf WindowStyle_UseLookAndFeel_Click
             End With
 
@@ -183,7 +186,10 @@ Public Partial Class PTFormPreferences
     ''' </summary>
     Public Sub WindowStyle_BackColor_OnSave(ByRef sender As PTPreferenceItem)
         mWorkspace.styles.window.backColor.SetFrom(sender.value)
+        mWorkspace.styles.window.useLookAndFeel = mTempUseLookAndFeel
     End Sub
+
+    Private mTempUseLookAndFeel As Boolean
 
     Public Sub WindowStyle_ButtonBackColor_OnSave(ByRef sender As PTPreferenceItem)
         mWorkspace.styles.window.buttonBackColor.SetFrom(sender.value)
@@ -207,12 +213,12 @@ Public Partial Class PTFormPreferences
     End Sub
 
     ''' <summary>
-    ''' This writes useLookAndFeel straight into the workspace styles when the box is clicked,
-    ''' rather than through an OnSave handler. The value has already changed by the time Apply is
-    ''' pressed. The late-bound sender.checked call needs Option Strict Off.
+    ''' This records useLookAndFeel in mTempUseLookAndFeel when the box is clicked; the back-colour
+    ''' OnSave handler writes it into the workspace styles when Apply is pressed. The late-bound
+    ''' sender.checked call needs Option Strict Off.
     ''' </summary>
     Private Sub WindowStyle_UseLookAndFeel_Click(sender As Object, e As System.EventArgs)
-        mWorkspace.styles.window.useLookAndFeel = sender.checked
+        mTempUseLookAndFeel = sender.checked
 
         ' The select and set-default buttons of both colour items follow the check box, mirroring
         ' the isEnabled rule set when the panel was built.
@@ -432,7 +438,7 @@ Public Partial Class PTFormPreferences
             item = .AddNewItem("lbl.cash.cntrl.style.backcolor.label.high.low") ' H/L Label BGC
             With item
                 .value = mWorkspace.styles.cashCntrl.backColorLabelHighLow.ToColor
-                .defaultValue = defaultCashStyles.backColorValueHighColor.ToColor
+                .defaultValue = defaultCashStyles.backColorLabelHighLow.ToColor
             End With
             AddHandler item.OnSave, AddressOf CashControl_BackColorLabelHighLow_OnSave
 
@@ -1722,12 +1728,13 @@ Public Partial Class PTFormPreferences
     Private mStyles As TreeNode
 
     ''' <summary>
-    ''' Each call adds a new root styles node and rebuilds every panel from the current workspace
+    ''' Each call replaces the root styles node and rebuilds every panel from the current workspace
     ''' styles. mPanels is filled in the call order below, which is also the order in which Save
     ''' runs.
     ''' </summary>
     Private Sub CreateStyles()
         Const cStyles As String = "title.styles"
+        If mStyles IsNot Nothing Then mStyles.Remove()
         mStyles = TreeView.Nodes.Add(cStyles, mStrings.GetValue(cStyles))
 
         ' mPanels and the right-hand controls are emptied first, so a reload does not keep saving
