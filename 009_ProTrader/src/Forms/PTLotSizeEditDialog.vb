@@ -137,17 +137,17 @@ Public Class PTLotSizeEditDialog
 
         ' Setting the increment raises LotsIncrementNumericUpDown_ValueChanged, which copies it as
         ' the step of the ten preset controls.
-        LotsIncrementNumericUpDown.Value = LotSizeFactoryPresets.Size1
-        Lots1NumericUpDown.Value = LotSizeFactoryPresets.Size1
-        Lots2NumericUpDown.Value = LotSizeFactoryPresets.Size2
-        Lots3NumericUpDown.Value = LotSizeFactoryPresets.Size3
-        Lots4NumericUpDown.Value = LotSizeFactoryPresets.Size4
-        Lots5NumericUpDown.Value = LotSizeFactoryPresets.Size5
-        Lots6NumericUpDown.Value = LotSizeFactoryPresets.Size6
-        Lots7NumericUpDown.Value = LotSizeFactoryPresets.Size7
-        Lots8NumericUpDown.Value = LotSizeFactoryPresets.Size8
-        Lots9NumericUpDown.Value = LotSizeFactoryPresets.Size9
-        Lots10NumericUpDown.Value = LotSizeFactoryPresets.Size10
+        LotsIncrementNumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size1), MaxLotSize)
+        Lots1NumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size1), MaxLotSize)
+        Lots2NumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size2), MaxLotSize)
+        Lots3NumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size3), MaxLotSize)
+        Lots4NumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size4), MaxLotSize)
+        Lots5NumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size5), MaxLotSize)
+        Lots6NumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size6), MaxLotSize)
+        Lots7NumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size7), MaxLotSize)
+        Lots8NumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size8), MaxLotSize)
+        Lots9NumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size9), MaxLotSize)
+        Lots10NumericUpDown.Value = Math.Min(CLng(LotSizeFactoryPresets.Size10), MaxLotSize)
 
     End Sub
 
