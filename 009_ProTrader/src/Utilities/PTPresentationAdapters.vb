@@ -274,7 +274,11 @@ Module PTPresentationAdapters
          ByVal ar As IAsyncResult)
          Dim deligate As UpdatePriceDeligate = CType(ar.AsyncState, UpdatePriceDeligate)
          Dim currentPrice As ICompanyPrices = Nothing
-         deligate.EndInvoke(currentPrice, ar)
+         Try
+            deligate.EndInvoke(currentPrice, ar)
+         Catch ex As Exception
+            ApplicationModel.Logger.WriteToLog(ex.ToString, LoggerConstants.LogLevel.ErrorLogLevel)
+         End Try
       End Sub
 
 
@@ -791,7 +795,7 @@ Module PTPresentationAdapters
       Private Sub OnUpdateSettings(ByRef companyPrice As ICompanyPrices)
          SyncLock mMonitorLock
             Dim quoteRequest As IQuoteRequest = ViewModel.QuoteRequest
-            If quoteRequest.Instrument.ID = companyPrice.Prices.Symbol Then
+            If companyPrice IsNot Nothing AndAlso quoteRequest.Instrument.ID = companyPrice.Prices.Symbol Then
                Select Case quoteRequest.Instrument.InstrumentType
                   Case InstrumentType.CFDOption, InstrumentType.FXOption
                      UpdateQuote(companyPrice, quoteRequest)
