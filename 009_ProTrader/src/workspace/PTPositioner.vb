@@ -113,7 +113,7 @@ Public Class PTPositioner
         Dim defaultSize As Drawing.Size = toolWindow.PreferredSize
         ' The float size is at least the form's size and is capped at the dock's size. It is used
         ' only to centre the window over the dock.
-        defaultSize = New Drawing.Size(Math.Max(form.Size.Width, defaultSize.Height), Math.Max(form.Size.Height, defaultSize.Height))
+        defaultSize = New Drawing.Size(Math.Max(form.Size.Width, defaultSize.Width), Math.Max(form.Size.Height, defaultSize.Height))
         defaultSize.Width = Math.Min(defaultSize.Width, radDock.Bounds.Width)
         defaultSize.Height = Math.Min(defaultSize.Height, radDock.Bounds.Height)
         toolWindow.Controls.Add(form)
@@ -145,7 +145,7 @@ Public Class PTPositioner
     End Function
 
     Private Function DockAndAutoHide(ByVal form As Form, ByVal position As DockPosition) As DockWindow
-        Dim hostWin As HostWindow = radDock.DockControl(form, DockPosition.Left)
+        Dim hostWin As HostWindow = radDock.DockControl(form, position)
         Dim dockWin As DockWindow = hostWin
         dockWin.DockState = DockState.AutoHide
         Return hostWin
