@@ -88,27 +88,27 @@ Namespace workspace
                 Return False
             End If
 
-            ' With Nullable operands, <> yields Nothing when either side is Nothing, and If treats
-            ' that as False. So an unset value on one side never makes the records unequal.
-            If Me.gradientStyle <> toObj.gradientStyle Then
+            ' Nullable.Equals treats two unset values as equal, and an unset value against a set
+            ' one as unequal.
+            If Not Nullable.Equals(Me.gradientStyle, toObj.gradientStyle) Then
                 Return False
             End If
 
-            If Me.numberOfColors <> toObj.numberOfColors Then
+            If Not Nullable.Equals(Me.numberOfColors, toObj.numberOfColors) Then
                 Return False
             End If
 
             ' Singles are compared exactly, so two values that differ only in their last digits
             ' count as unequal.
-            If Me.gradientAngle <> toObj.gradientAngle Then
+            If Not Nullable.Equals(Me.gradientAngle, toObj.gradientAngle) Then
                 Return False
             End If
 
-            If Me.gradientPercentage <> toObj.gradientPercentage Then
+            If Not Nullable.Equals(Me.gradientPercentage, toObj.gradientPercentage) Then
                 Return False
             End If
 
-            If Me.gradientPercentage2 <> toObj.gradientPercentage2 Then
+            If Not Nullable.Equals(Me.gradientPercentage2, toObj.gradientPercentage2) Then
                 Return False
             End If
 
