@@ -35,6 +35,7 @@ Namespace workspace
 
         Public Sub Reset() Implements IPTStyle.Reset
             ' Initialize runs first so backColor exists before SetFrom is called on it.
+            emptyStyle = Nothing
             Initialize()
             backColor.SetFrom(255, 224, 223, 227)
         End Sub
