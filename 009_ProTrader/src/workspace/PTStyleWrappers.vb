@@ -558,6 +558,8 @@ Public Class PTGridStyle
         Me.fontHeaderFiltered.foreColor.SetFrom(Drawing.Color.Black)
         Me.fontRow.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
         Me.fontRow.foreColor.SetFrom(Drawing.Color.Black)
+        Me.fontCaptionColumn.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+        Me.fontCaptionColumn.foreColor.SetFrom(Drawing.Color.Black)
 
         Me.fontSummary.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
         Me.fontSummary.foreColor.SetFrom(255, 60, 60, 60)
