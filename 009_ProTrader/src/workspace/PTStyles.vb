@@ -143,7 +143,9 @@ Namespace workspace
 
             If (Me.legendFont Is Nothing) Then
                 Me.legendFont = New PTXmlFont
-                Me.legendFont.SetFrom(New Font("Arial", 10))
+                Using defaultFont As New Font("Arial", 10)
+                    Me.legendFont.SetFrom(defaultFont)
+                End Using
             End If
 
             ' Checked separately from the font itself, so an existing font without a colour still
@@ -154,7 +156,9 @@ Namespace workspace
 
             If (Me.balloonLabelFont Is Nothing) Then
                 Me.balloonLabelFont = New PTXmlFont
-                Me.balloonLabelFont.SetFrom(New Font("Arial", 8))
+                Using defaultFont As New Font("Arial", 8)
+                    Me.balloonLabelFont.SetFrom(defaultFont)
+                End Using
             End If
 
             ' Same separate check as for the legend font. The default is white, so the balloon
@@ -445,9 +449,13 @@ Namespace workspace
             ' it if needed.
             Me.menuStyle.Reset()
 
-            Me.legendFont.SetFrom(New Font("Arial", 10))
+            Using defaultFont As New Font("Arial", 10)
+                Me.legendFont.SetFrom(defaultFont)
+            End Using
             Me.legendFont.foreColor.SetFrom(Color.Black)
-            Me.balloonLabelFont.SetFrom(New Font("Arial", 8))
+            Using defaultFont As New Font("Arial", 8)
+                Me.balloonLabelFont.SetFrom(defaultFont)
+            End Using
             Me.balloonLabelFont.foreColor.SetFrom(Color.White)
             Me.borderColor.SetFrom(Color.Silver)
 
