@@ -93,6 +93,19 @@ Public Class WorkspacePersistenceTests
         Assert.NotNull(PTWorkspace.Load(broken, broken).styles.grid.fontRow)
     End Sub
 
+    ''' <summary>The defaults that Preferences offers, from a reset style, are those a new style starts with.</summary>
+    <Fact>
+    Public Sub ResetStylesGiveTheDefaultsOfANewStyle()
+        Dim cash As New PTCashCntrlStyle
+        cash.Reset()
+        Assert.Equal(Color.DarkOrange, cash.quoteSelectedBorderColor.ToColor())
+        Assert.Equal(Color.White, cash.quoteSpreadBorderColor.ToColor())
+
+        Dim order As New PTWindowOrderStyle
+        order.Reset()
+        Assert.Equal(Color.Black, order.backColorDataDisplayBorder.ToColor())
+    End Sub
+
     <Fact>
     Public Sub StyleServiceReadsTheStylesOfTheWorkspaceString()
         Dim workspace As PTWorkspace = ChangedWorkspace()

@@ -470,7 +470,7 @@ Namespace workspace
             quoteBorderColor.SetFrom(Color.Gray)
             quoteSelectedBorderColor.SetFrom(Color.DarkOrange)   'bug31082
 
-            quoteSelectedBorderColor.SetFrom(Color.White) 'bug53 04032024
+            quoteSpreadBorderColor.SetFrom(Color.White) 'bug53 04032024
             quoteSpreadBackground.SetFrom(Color.Black)
             optionBelowTheMoneyFont.fontFamily = "Microsoft Sans Serif"
             optionBelowTheMoneyFont.foreColor.SetFrom(Color.Black)
