@@ -208,7 +208,7 @@ Public Class PTWindowOrderStyle
         Me.foreColorMainLabelText.SetFrom(Color.Black)
         Me.foreColorLegAnalyticsText.SetFrom(Color.Navy)
         Me.backColorOrderControls.SetFrom(255, 245, 245, 245)
-        Me.backColorDataDisplayBorder.SetFrom(255, 160, 160, 160)
+        Me.backColorDataDisplayBorder.SetFrom(Color.Black)
         Me.backColorDataDisplayTopGradientColor.SetFrom(255, 245, 245, 245)
         Me.backColorDataDisplayBottomGradientColor.SetFrom(255, 211, 211, 211)
         Me.foreColorDataDisplayText.SetFrom(Color.Black)
