@@ -40,13 +40,16 @@ Public Class PTWorkspaceWinGroupOrder
     End Sub
 
     ''' <summary>
-    ''' Only the base window state decides equality here.
+    ''' The base window state, the grid position and the panel visibility decide equality here.
     ''' </summary>
     Public Overrides Function IsEqual(ByRef source As System.Windows.Forms.Form) As Boolean
         If Not MyBase.IsEqual(source) Then
             Return False
         End If
         With CType(source, PTFormGroupOrder)
+            If Me.gridLeft <> CType(.PtGridDE, System.Windows.Forms.Control).Left Then Return False
+            If Me.gridTop <> CType(.PtGridDE, System.Windows.Forms.Control).Top Then Return False
+            If Me.acctPanelVisible <> CType(.PanelAccount, System.Windows.Forms.Control).Visible Then Return False
         End With
         Return True
     End Function
