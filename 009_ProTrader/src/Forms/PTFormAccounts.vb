@@ -778,6 +778,7 @@ Public Class PTFormAccounts
             mAccount.Reload()
 
         Catch exc As Exception
+            EnableUpdateButton(ButtonUpdate, True)
             mMsgBox.ErrorMsg(exc)
         Finally
             Me.Cursor = Cursors.Default
@@ -803,7 +804,10 @@ Public Class PTFormAccounts
                 'account changed now do everything
             End If
 
-            If Not AccountSelector.Validateperson(False) Then Return
+            If Not AccountSelector.Validateperson(False) Then
+                EnableUpdateButton(ButtonUpdate, True)
+                Return
+            End If
             UpdateCursor(Cursors.WaitCursor)
 
             'get all the balances for all accounts for the person
@@ -830,6 +834,7 @@ Public Class PTFormAccounts
             UpdateRows(forceBestFit, False, True)
 
         Catch exc As Exception
+            EnableUpdateButton(ButtonUpdate, True)
             mMsgBox.ErrorMsg(exc)
         Finally
             UpdateCursor(Cursors.Default)
