@@ -26,7 +26,7 @@ Public Class CBTPerson
             ' With no resolver, external DTDs and entities are not fetched while loading.
             xmlDoc.XmlResolver = Nothing
             xmlDoc.LoadXml(s)
-            If xmlDoc.ChildNodes(0).ChildNodes.Count = 0 Then ok = True
+            If xmlDoc.DocumentElement.ChildNodes.Count = 0 Then ok = True
         Catch ex As Exception
             ok = True
         End Try

@@ -154,9 +154,8 @@ Partial Public Class CBridgeTrader
 
             Try
                 ReportEvent("FetchUserInfo step 1 done", LogLevel.VeryImportantForUsers, False)
-                ' This assumes the document's first node is the root and that the root's first
-                ' child holds the user fields.
-                userSection = m_resourceXMLDoc.ChildNodes(0).ChildNodes(0)
+                ' This assumes that the root's first child holds the user fields.
+                userSection = m_resourceXMLDoc.DocumentElement.ChildNodes(0)
                 fullName = GetNodeText(userSection, "fullname", "")
                 fullName = System.Web.HttpUtility.HtmlDecode(fullName)
 
@@ -167,7 +166,7 @@ Partial Public Class CBridgeTrader
 
             Try
                 ReportEvent("FetchUserInfo step 3 done", LogLevel.VeryImportantForUsers, False)
-                userSection = m_resourceXMLDoc.ChildNodes(0).ChildNodes(0)
+                userSection = m_resourceXMLDoc.DocumentElement.ChildNodes(0)
                 userName = GetNodeText(userSection, "username", "")
                 userName = System.Web.HttpUtility.HtmlDecode(userName)
 

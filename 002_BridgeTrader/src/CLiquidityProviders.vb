@@ -25,15 +25,15 @@ Public Class CLiquidityProviders : Implements ILiquidityProviders
         lckLiquidityProviders = lpData.SyncRoot
 
         SyncLock lckLiquidityProviders
-            ' Rows are the children of the document's first node. This is the last index, so an
+            ' Rows are the children of the root element. This is the last index, so an
             ' empty root gives -1 and no rows load.
-            Dim reccount As Integer = liquidityProviders.ChildNodes.Item(0).ChildNodes.Count - 1
+            Dim reccount As Integer = liquidityProviders.DocumentElement.ChildNodes.Count - 1
             Dim counter As Integer = 0
             Dim childnode As System.Xml.XmlNode
 
             Do While counter <= reccount
                 Try
-                    childnode = liquidityProviders.ChildNodes.Item(0).ChildNodes.Item(counter)
+                    childnode = liquidityProviders.DocumentElement.ChildNodes.Item(counter)
 
                     ' A row with a missing or non-numeric field throws here and is skipped; later
                     ' rows still load.

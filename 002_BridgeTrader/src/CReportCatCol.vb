@@ -38,7 +38,7 @@ Public Class CReportCatCol
             Doc.LoadXml(OB)
             ' Each child of the root element is one report node that also carries its category id
             ' and name.
-            For Each el As XmlNode In Doc.ChildNodes(0).ChildNodes
+            For Each el As XmlNode In Doc.DocumentElement.ChildNodes
                 Dim id As String
                 Try
                     id = GetAttributeValue(el, modBridgeTraderHelper.CategoryIdAttr, "")

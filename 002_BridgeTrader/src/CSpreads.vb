@@ -77,7 +77,7 @@ Public Class CSpreads
             xmlDOM = New XmlDocument
             xmlDOM.LoadXml(xmlSpreads)
             Dim SpreadNumber As Integer, s As String, sv As SpreadValueType, cv As SpreadValueType
-            For Each xml As XmlNode In xmlDOM.ChildNodes(0).ChildNodes
+            For Each xml As XmlNode In xmlDOM.DocumentElement.ChildNodes
                 SpreadNumber = 0
                 s = ""
                 If xml.Name = "OptionSpreadIncrement" Then

@@ -186,11 +186,8 @@ Partial Friend Class PricesExporter
             ' With no resolver, LoadXml fetches no external DTDs or entities.
             oDoc.XmlResolver = Nothing
             oDoc.LoadXml(sXML)
-            If (oDoc.ChildNodes.Count > 0) Then
-                ' The first child node is taken. It is the root element only when nothing precedes
-                ' it; a leading XML declaration or comment would be taken instead.
-                oNode = oDoc.ChildNodes.Item(0)
-            End If
+            ' The root element is taken, after any leading XML declaration or comment.
+            oNode = oDoc.DocumentElement
         End If
         ParseNode(oNode, bFromDB)
     End Sub
