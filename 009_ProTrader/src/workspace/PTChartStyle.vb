@@ -33,7 +33,9 @@ Public Class PTChartStyle
             titleFont = New PTXmlFont()
             ' Title and axis fonts both default to Arial at 10 pt. Font(String, Single) measures
             ' size in points.
-            titleFont.SetFrom(New Font("Arial", 10))
+            Using defaultFont As New Font("Arial", 10)
+                titleFont.SetFrom(defaultFont)
+            End Using
         End If
 
         ' Checked separately because a loaded font can carry no foreColor. This applies to both
@@ -45,7 +47,9 @@ Public Class PTChartStyle
         ' initialize font axis
         If (axisFont Is Nothing) Then
             axisFont = New PTXmlFont()
-            axisFont.SetFrom(New Font("Arial", 10))
+            Using defaultFont As New Font("Arial", 10)
+                axisFont.SetFrom(defaultFont)
+            End Using
         End If
 
         If (axisFont.foreColor Is Nothing) Then
@@ -103,9 +107,13 @@ Public Class PTChartStyle
         ' Runs first so every font, every foreColor and every colour exists before SetFrom is
         ' called on it.
         Initialize()
-        Me.titleFont.SetFrom(New Font("Arial", 10))
+        Using defaultFont As New Font("Arial", 10)
+            Me.titleFont.SetFrom(defaultFont)
+        End Using
         Me.titleFont.foreColor.SetFrom(Color.Black)
-        Me.axisFont.SetFrom(New Font("Arial", 10))
+        Using defaultFont As New Font("Arial", 10)
+            Me.axisFont.SetFrom(defaultFont)
+        End Using
         Me.axisFont.foreColor.SetFrom(Color.Black)
         Me.backgroundTopGradientColor.SetFrom(Color.White)
         Me.backgroundBottomGradientColor.SetFrom(Color.White)

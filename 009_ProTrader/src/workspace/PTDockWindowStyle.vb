@@ -42,7 +42,9 @@ Namespace workspace
             With fill
                 If all OrElse .font Is Nothing Then
                     If .font Is Nothing Then .font = New PTXmlFont
-                    .font.SetFrom(New Font("Arial", 8.25, If(selected, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point))
+                    Using defaultFont As New Font("Arial", 8.25, If(selected, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point)
+                        .font.SetFrom(defaultFont)
+                    End Using
                 End If
                 PTXmlColor.SetDefault(.font.foreColor, If(selected, Color.White, SystemColors.ControlText), all)
                 PTXmlColor.SetDefault(.backColor, If(selected, Color.FromArgb(255, 84, 130, 190), Color.FromArgb(255, 224, 223, 227)), all)

@@ -100,7 +100,9 @@ Public Class PTMainFormStyle
     Public Sub Initialize() Implements IPTStyle.Initialize
         If font Is Nothing Then
             font = New PTXmlFont()
-            font.SetFrom(New Font("Microsoft Sans Serif", 8.25F))
+            Using defaultFont As New Font("Microsoft Sans Serif", 8.25F)
+                font.SetFrom(defaultFont)
+            End Using
         End If
         If font.foreColor Is Nothing Then
             font.foreColor = New PTXmlColor(SystemColors.ControlText)
@@ -122,7 +124,9 @@ Public Class PTMainFormStyle
 
         If contextMenuItemFont Is Nothing Then
             contextMenuItemFont = New PTXmlFont()
-            contextMenuItemFont.SetFrom(New Font("Microsoft Sans Serif", 8.25F))
+            Using defaultFont As New Font("Microsoft Sans Serif", 8.25F)
+                contextMenuItemFont.SetFrom(defaultFont)
+            End Using
         End If
         If contextMenuItemFont.foreColor Is Nothing Then
             contextMenuItemFont.foreColor = New PTXmlColor(SystemColors.ControlText)
@@ -158,7 +162,9 @@ Public Class PTMainFormStyle
 
         If statusBarFont Is Nothing Then
             statusBarFont = New PTXmlFont()
-            statusBarFont.SetFrom(New Font("Microsoft Sans Serif", 8.25F))
+            Using defaultFont As New Font("Microsoft Sans Serif", 8.25F)
+                statusBarFont.SetFrom(defaultFont)
+            End Using
         End If
         If statusBarFont.foreColor Is Nothing Then
             statusBarFont.foreColor = New PTXmlColor(SystemColors.ControlText)
@@ -193,7 +199,9 @@ Public Class PTMainFormStyle
     Public Sub Reset() Implements IPTStyle.Reset
         Initialize()
 
-        font.SetFrom(New Font("Microsoft Sans Serif", 8.25F))
+        Using defaultFont As New Font("Microsoft Sans Serif", 8.25F)
+            font.SetFrom(defaultFont)
+        End Using
         font.foreColor.SetFrom(SystemColors.ControlText)
         backColor.SetFrom(SystemColors.Control)
 
@@ -201,7 +209,9 @@ Public Class PTMainFormStyle
 
         contextMenuBorderColor.SetFrom(SystemColors.Control)
 
-        contextMenuItemFont.SetFrom(New Font("Microsoft Sans Serif", 8.25F))
+        Using defaultFont As New Font("Microsoft Sans Serif", 8.25F)
+            contextMenuItemFont.SetFrom(defaultFont)
+        End Using
         contextMenuItemFont.foreColor.SetFrom(SystemColors.ControlText)
         contextMenuItemBackColor.SetFrom(SystemColors.Control)
         contextMenuItemSelectedForeColor.SetFrom(Color.Black)
@@ -214,7 +224,9 @@ Public Class PTMainFormStyle
         contextMenuItemCheckPressedBackColor.SetFrom(255, 128, 188, 235)
         contextMenuItemButtonSelectedBorder.SetFrom(255, 253, 248, 225)
 
-        statusBarFont.SetFrom(New Font("Microsoft Sans Serif", 8.25F))
+        Using defaultFont As New Font("Microsoft Sans Serif", 8.25F)
+            statusBarFont.SetFrom(defaultFont)
+        End Using
         statusBarFont.foreColor.SetFrom(SystemColors.ControlText)
         statusBarBackColor.SetFrom(SystemColors.Control)
 

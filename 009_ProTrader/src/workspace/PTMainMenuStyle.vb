@@ -35,7 +35,9 @@ Public Class PTMainMenuStyle
 
         If font Is Nothing Then
             font = New PTXmlFont()
-            font.SetFrom(New Font("Segoe UI", 9))
+            Using defaultFont As New Font("Segoe UI", 9)
+                font.SetFrom(defaultFont)
+            End Using
         End If
         If font.foreColor Is Nothing Then
             font.foreColor = New PTXmlColor(SystemColors.ControlText)
@@ -43,7 +45,9 @@ Public Class PTMainMenuStyle
 
         If itemFont Is Nothing Then
             itemFont = New PTXmlFont()
-            itemFont.SetFrom(New Font("Segoe UI", 9))
+            Using defaultFont As New Font("Segoe UI", 9)
+                itemFont.SetFrom(defaultFont)
+            End Using
         End If
         If itemFont.foreColor Is Nothing Then
             itemFont.foreColor = New PTXmlColor(SystemColors.ControlText)
@@ -83,11 +87,15 @@ Public Class PTMainMenuStyle
     Public Sub Reset() Implements IPTStyle.Reset
         Initialize()
 
-        font.SetFrom(New Font("Segoe UI", 9))
+        Using defaultFont As New Font("Segoe UI", 9)
+            font.SetFrom(defaultFont)
+        End Using
         font.foreColor.SetFrom(SystemColors.ControlText)
         backColor.SetFrom(Color.Transparent)
 
-        itemFont.SetFrom(New Font("Segoe UI", 9))
+        Using defaultFont As New Font("Segoe UI", 9)
+            itemFont.SetFrom(defaultFont)
+        End Using
         itemFont.foreColor.SetFrom(SystemColors.ControlText)
         itemBackColor.SetFrom(Color.Transparent)
         itemSelectedForeColor.SetFrom(Color.Black)

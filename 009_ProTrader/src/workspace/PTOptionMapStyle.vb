@@ -46,7 +46,9 @@ Namespace workspace
             ' never left Nothing after this method.
             If textBlock Is Nothing Then
                 textBlock = New PTXmlFont
-                textBlock.SetFrom(New Font("Tahoma", 9.25))
+                Using defaultFont As New Font("Tahoma", 9.25)
+                    textBlock.SetFrom(defaultFont)
+                End Using
             End If
 
             If backgroundTopGradientColor Is Nothing Then backgroundTopGradientColor = New PTXmlColor(Color.White)
@@ -95,7 +97,9 @@ Namespace workspace
             ' Reset changes the existing objects through SetFrom instead of assigning new ones, so
             ' code holding a reference to one of these objects still holds the same object
             ' afterwards.
-            textBlock.SetFrom(New Font("Tahoma", 9.25))
+            Using defaultFont As New Font("Tahoma", 9.25)
+                textBlock.SetFrom(defaultFont)
+            End Using
 
             backgroundTopGradientColor.SetFrom(Color.White)
             backgroundBottomGradientColor.SetFrom(Color.WhiteSmoke)

@@ -20,7 +20,9 @@ Namespace workspace
             If unselectedStyle Is Nothing Then unselectedStyle = New PTRadControlFillStyleData
             If unselectedStyle.font Is Nothing Then
                 unselectedStyle.font = New PTXmlFont
-                unselectedStyle.font.SetFrom(New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, 1, False))
+                Using defaultFont As New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, 1, False)
+                    unselectedStyle.font.SetFrom(defaultFont)
+                End Using
             End If
             ' Checked after the font block, so a font that already exists but has no fore colour
             ' still gets one.
@@ -38,7 +40,9 @@ Namespace workspace
             If selectedStyle Is Nothing Then selectedStyle = New PTRadControlFillStyleData
             If selectedStyle.font Is Nothing Then
                 selectedStyle.font = New PTXmlFont
-                selectedStyle.font.SetFrom(New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, 1, False))
+                Using defaultFont As New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, 1, False)
+                    selectedStyle.font.SetFrom(defaultFont)
+                End Using
             End If
             If selectedStyle.font.foreColor Is Nothing Then selectedStyle.font.foreColor = New PTXmlColor(SystemColors.ControlText)
             ' The selected state defaults to a Linear gradient, while the unselected state
@@ -63,7 +67,9 @@ Namespace workspace
 
             ' Fonts and colours are changed in place through SetFrom. The nullable gradient values
             ' are plain assignments that replace the stored value.
-            unselectedStyle.font.SetFrom(New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, 1, False))
+            Using defaultFont As New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, 1, False)
+                unselectedStyle.font.SetFrom(defaultFont)
+            End Using
             unselectedStyle.font.foreColor.SetFrom(SystemColors.ControlText)
             unselectedStyle.gradientStyle = Telerik.WinControls.GradientStyles.Solid
             unselectedStyle.gradientAngle = 90
@@ -75,7 +81,9 @@ Namespace workspace
             unselectedStyle.backColor3.SetFrom(Color.Transparent)
             unselectedStyle.backColor4.SetFrom(Color.Transparent)
 
-            selectedStyle.font.SetFrom(New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, 1, False))
+            Using defaultFont As New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, 1, False)
+                selectedStyle.font.SetFrom(defaultFont)
+            End Using
             selectedStyle.font.foreColor.SetFrom(SystemColors.ControlText)
             selectedStyle.gradientStyle = Telerik.WinControls.GradientStyles.Linear
             selectedStyle.gradientAngle = 90

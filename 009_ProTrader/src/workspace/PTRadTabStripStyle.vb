@@ -16,7 +16,9 @@ Namespace workspace
             ' keeps its set values, and only the gaps get defaults.
             If emptyStyle.font Is Nothing Then
                 emptyStyle.font = New PTXmlFont
-                emptyStyle.font.SetFrom(New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, 1, False))
+                Using defaultFont As New Font("Arial", 8.25, FontStyle.Regular, GraphicsUnit.Point, 1, False)
+                    emptyStyle.font.SetFrom(defaultFont)
+                End Using
             End If
             ' Runs after the font check, so an existing font without a fore colour also gets one.
             ' font cannot be Nothing at this point.

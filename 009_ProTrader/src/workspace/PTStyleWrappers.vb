@@ -56,7 +56,9 @@ Public Class PTWindowStyle
     Public Sub Initialize() Implements IPTStyle.Initialize
         If Me.font Is Nothing Then
             Me.font = New PTXmlFont()
-            Me.font.SetFrom(New Drawing.Font("Microsoft Sans Serif", 8.25))
+            Using defaultFont As New Drawing.Font("Microsoft Sans Serif", 8.25)
+                Me.font.SetFrom(defaultFont)
+            End Using
         End If
         ' This is checked apart from the font itself because a stored font can come back without a
         ' foreColor, and code reading the font colour would then get Nothing.
@@ -64,7 +66,9 @@ Public Class PTWindowStyle
 
         If Me.textBoxFont Is Nothing Then
             Me.textBoxFont = New PTXmlFont()
-            Me.textBoxFont.SetFrom(New Drawing.Font("Microsoft Sans Serif", 8.25, FontStyle.Regular, GraphicsUnit.Point))
+            Using defaultFont As New Drawing.Font("Microsoft Sans Serif", 8.25, FontStyle.Regular, GraphicsUnit.Point)
+                Me.textBoxFont.SetFrom(defaultFont)
+            End Using
         End If
         If Me.textBoxFont.foreColor Is Nothing Then Me.textBoxFont.foreColor = New PTXmlColor(Drawing.Color.Black)
 
@@ -103,10 +107,14 @@ Public Class PTWindowStyle
         ' Must run first: it makes sure every field and every font foreColor exists, so none of
         ' the SetFrom calls below meet Nothing.
         Initialize()
-        font.SetFrom(New Drawing.Font("Microsoft Sans Serif", 8.25))
+        Using defaultFont As New Drawing.Font("Microsoft Sans Serif", 8.25)
+            font.SetFrom(defaultFont)
+        End Using
         font.foreColor.SetFrom(Drawing.SystemColors.ControlText)
 
-        textBoxFont.SetFrom(New Drawing.Font("Microsoft Sans Serif", 8.25, FontStyle.Regular, GraphicsUnit.Point))
+        Using defaultFont As New Drawing.Font("Microsoft Sans Serif", 8.25, FontStyle.Regular, GraphicsUnit.Point)
+            textBoxFont.SetFrom(defaultFont)
+        End Using
         textBoxFont.foreColor.SetFrom(Drawing.Color.Black)
 
         backColor.SetFrom(Drawing.SystemColors.Control)
@@ -473,25 +481,33 @@ Public Class PTGridStyle
     Public Sub Initialize() Implements IPTStyle.Initialize
         If Me.fontHeader Is Nothing Then
             Me.fontHeader = New PTXmlFont()
-            Me.fontHeader.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+            Using defaultFont As New Drawing.Font("Arial", mDefaultFontSize)
+                Me.fontHeader.SetFrom(defaultFont)
+            End Using
         End If
         If Me.fontHeader.foreColor Is Nothing Then Me.fontHeader.foreColor = New PTXmlColor(Drawing.Color.Black)
 
         If Me.fontHeaderFiltered Is Nothing Then
             Me.fontHeaderFiltered = New PTXmlFont()
-            Me.fontHeaderFiltered.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+            Using defaultFont As New Drawing.Font("Arial", mDefaultFontSize)
+                Me.fontHeaderFiltered.SetFrom(defaultFont)
+            End Using
         End If
         If Me.fontHeaderFiltered.foreColor Is Nothing Then Me.fontHeaderFiltered.foreColor = New PTXmlColor(Drawing.Color.Black)
 
         If Me.fontRow Is Nothing Then
             Me.fontRow = New PTXmlFont()
-            Me.fontRow.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+            Using defaultFont As New Drawing.Font("Arial", mDefaultFontSize)
+                Me.fontRow.SetFrom(defaultFont)
+            End Using
         End If
         If Me.fontRow.foreColor Is Nothing Then Me.fontRow.foreColor = New PTXmlColor(Drawing.Color.Black)
 
         If Me.fontCaptionColumn Is Nothing Then
             Me.fontCaptionColumn = New PTXmlFont()
-            Me.fontCaptionColumn.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+            Using defaultFont As New Drawing.Font("Arial", mDefaultFontSize)
+                Me.fontCaptionColumn.SetFrom(defaultFont)
+            End Using
         End If
         If Me.fontCaptionColumn.foreColor Is Nothing Then Me.fontCaptionColumn.foreColor = New PTXmlColor(Drawing.Color.Black)
 
@@ -520,7 +536,9 @@ Public Class PTGridStyle
 
         If Me.fontSummary Is Nothing Then
             Me.fontSummary = New PTXmlFont()
-            Me.fontSummary.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+            Using defaultFont As New Drawing.Font("Arial", mDefaultFontSize)
+                Me.fontSummary.SetFrom(defaultFont)
+            End Using
         End If
         ' The summary text defaults to a dark grey rather than the Black used by the other grid
         ' fonts.
@@ -552,16 +570,26 @@ Public Class PTGridStyle
     ''' </summary>
     Public Sub Reset() Implements IPTStyle.Reset
         Initialize()
-        Me.fontHeader.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+        Using defaultFont As New Drawing.Font("Arial", mDefaultFontSize)
+            Me.fontHeader.SetFrom(defaultFont)
+        End Using
         Me.fontHeader.foreColor.SetFrom(Drawing.Color.Black)
-        Me.fontHeaderFiltered.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+        Using defaultFont As New Drawing.Font("Arial", mDefaultFontSize)
+            Me.fontHeaderFiltered.SetFrom(defaultFont)
+        End Using
         Me.fontHeaderFiltered.foreColor.SetFrom(Drawing.Color.Black)
-        Me.fontRow.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+        Using defaultFont As New Drawing.Font("Arial", mDefaultFontSize)
+            Me.fontRow.SetFrom(defaultFont)
+        End Using
         Me.fontRow.foreColor.SetFrom(Drawing.Color.Black)
-        Me.fontCaptionColumn.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+        Using defaultFont As New Drawing.Font("Arial", mDefaultFontSize)
+            Me.fontCaptionColumn.SetFrom(defaultFont)
+        End Using
         Me.fontCaptionColumn.foreColor.SetFrom(Drawing.Color.Black)
 
-        Me.fontSummary.SetFrom(New Drawing.Font("Arial", mDefaultFontSize))
+        Using defaultFont As New Drawing.Font("Arial", mDefaultFontSize)
+            Me.fontSummary.SetFrom(defaultFont)
+        End Using
         Me.fontSummary.foreColor.SetFrom(255, 60, 60, 60)
 
         Me.backColorHeaderTop.SetFrom(255, 211, 211, 211)

@@ -630,7 +630,9 @@ Namespace workspace
 
             If (receivedTextFont Is Nothing) Then
                 receivedTextFont = New PTXmlFont
-                receivedTextFont.SetFrom(New Font("Arial", 10))
+                Using defaultFont As New Font("Arial", 10)
+                    receivedTextFont.SetFrom(defaultFont)
+                End Using
             End If
 
             ' Checked separately so a font that exists without a colour still gets one.
@@ -640,7 +642,9 @@ Namespace workspace
 
             If (sentTextFont Is Nothing) Then
                 sentTextFont = New PTXmlFont
-                sentTextFont.SetFrom(New Font("Arial", 10))
+                Using defaultFont As New Font("Arial", 10)
+                    sentTextFont.SetFrom(defaultFont)
+                End Using
             End If
 
             If (sentTextFont.foreColor Is Nothing) Then
@@ -649,7 +653,9 @@ Namespace workspace
 
             If (dateTimeFont Is Nothing) Then
                 dateTimeFont = New PTXmlFont
-                dateTimeFont.SetFrom(New Font("Arial", 10))
+                Using defaultFont As New Font("Arial", 10)
+                    dateTimeFont.SetFrom(defaultFont)
+                End Using
             End If
 
             If (dateTimeFont.foreColor Is Nothing) Then
@@ -658,7 +664,9 @@ Namespace workspace
 
             If (dealerIdFont Is Nothing) Then
                 dealerIdFont = New PTXmlFont
-                dealerIdFont.SetFrom(New Font("Arial", 10))
+                Using defaultFont As New Font("Arial", 10)
+                    dealerIdFont.SetFrom(defaultFont)
+                End Using
             End If
 
             If (dealerIdFont.foreColor Is Nothing) Then
@@ -667,7 +675,9 @@ Namespace workspace
 
             If (clientIdFont Is Nothing) Then
                 clientIdFont = New PTXmlFont
-                clientIdFont.SetFrom(New Font("Arial", 10))
+                Using defaultFont As New Font("Arial", 10)
+                    clientIdFont.SetFrom(defaultFont)
+                End Using
             End If
 
             If (clientIdFont.foreColor Is Nothing) Then
@@ -676,7 +686,9 @@ Namespace workspace
 
             If (enteredTextFont Is Nothing) Then
                 enteredTextFont = New PTXmlFont
-                enteredTextFont.SetFrom(New Font("Arial", 10))
+                Using defaultFont As New Font("Arial", 10)
+                    enteredTextFont.SetFrom(defaultFont)
+                End Using
             End If
 
             If (enteredTextFont.foreColor Is Nothing) Then
@@ -693,22 +705,34 @@ Namespace workspace
 
             Me.Initialize()
 
-            Me.receivedTextFont.SetFrom(New Font("Arial", 10))
+            Using defaultFont As New Font("Arial", 10)
+                Me.receivedTextFont.SetFrom(defaultFont)
+            End Using
             Me.receivedTextFont.foreColor.SetFrom(Color.Black)
 
-            Me.sentTextFont.SetFrom(New Font("Arial", 10))
+            Using defaultFont As New Font("Arial", 10)
+                Me.sentTextFont.SetFrom(defaultFont)
+            End Using
             Me.sentTextFont.foreColor.SetFrom(Color.Black)
 
-            Me.dateTimeFont.SetFrom(New Font("Arial", 10))
+            Using defaultFont As New Font("Arial", 10)
+                Me.dateTimeFont.SetFrom(defaultFont)
+            End Using
             Me.dateTimeFont.foreColor.SetFrom(Color.Gray)
 
-            Me.dealerIdFont.SetFrom(New Font("Arial", 10))
+            Using defaultFont As New Font("Arial", 10)
+                Me.dealerIdFont.SetFrom(defaultFont)
+            End Using
             Me.dealerIdFont.foreColor.SetFrom(Color.Blue)
 
-            Me.clientIdFont.SetFrom(New Font("Arial", 10))
+            Using defaultFont As New Font("Arial", 10)
+                Me.clientIdFont.SetFrom(defaultFont)
+            End Using
             Me.clientIdFont.foreColor.SetFrom(Color.Red)
 
-            Me.enteredTextFont.SetFrom(New Font("Arial", 10))
+            Using defaultFont As New Font("Arial", 10)
+                Me.enteredTextFont.SetFrom(defaultFont)
+            End Using
             Me.enteredTextFont.foreColor.SetFrom(Color.Black)
 
         End Sub

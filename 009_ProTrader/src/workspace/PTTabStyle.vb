@@ -33,7 +33,9 @@ Public Class PTTabStyle
         ' initialize font unselected tab
         If (fontUnselectedTab Is Nothing) Then
             fontUnselectedTab = New PTXmlFont()
-            fontUnselectedTab.SetFrom(New Font("Arial", 8.25))
+            Using defaultFont As New Font("Arial", 8.25)
+                fontUnselectedTab.SetFrom(defaultFont)
+            End Using
         End If
 
         ' foreColor is checked even for a loaded font, because it can be missing on its own.
@@ -46,7 +48,9 @@ Public Class PTTabStyle
             fontSelectedTab = New PTXmlFont()
             ' Same 8.25 pt Arial as the unselected tab, with bold added, so only the style sets
             ' the selected tab apart.
-            fontSelectedTab.SetFrom(New Font("Arial", 8.25, FontStyle.Bold))
+            Using defaultFont As New Font("Arial", 8.25, FontStyle.Bold)
+                fontSelectedTab.SetFrom(defaultFont)
+            End Using
         End If
 
         If (fontSelectedTab.foreColor Is Nothing) Then
@@ -64,9 +68,13 @@ Public Class PTTabStyle
         Initialize()
         Me.backColorUnselectedTab.SetFrom(Color.Silver)
         Me.backColorSelectedTab.SetFrom(Color.Gray)
-        Me.fontUnselectedTab.SetFrom(New Font("Arial", 8.25))
+        Using defaultFont As New Font("Arial", 8.25)
+            Me.fontUnselectedTab.SetFrom(defaultFont)
+        End Using
         Me.fontUnselectedTab.foreColor.SetFrom(Color.Black)
-        Me.fontSelectedTab.SetFrom(New Font("Arial", 8.25, FontStyle.Bold))
+        Using defaultFont As New Font("Arial", 8.25, FontStyle.Bold)
+            Me.fontSelectedTab.SetFrom(defaultFont)
+        End Using
         Me.fontSelectedTab.foreColor.SetFrom(Color.Black)
 
     End Sub

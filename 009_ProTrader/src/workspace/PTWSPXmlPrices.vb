@@ -110,7 +110,9 @@ Namespace workspace
             ' can rely on it.
             If fontTitle Is Nothing Then
                 fontTitle = New PTXmlFont
-                fontTitle.SetFrom(New Font("Arial", 9.75F))
+                Using defaultFont As New Font("Arial", 9.75F)
+                    fontTitle.SetFrom(defaultFont)
+                End Using
             End If
             If fontTitle.foreColor Is Nothing Then
                 fontTitle.foreColor = New PTXmlColor(Color.Black)
@@ -118,7 +120,9 @@ Namespace workspace
 
             If fontLabelBidAsk Is Nothing Then
                 fontLabelBidAsk = New PTXmlFont
-                fontLabelBidAsk.SetFrom(New Font("Arial", 8.25F))
+                Using defaultFont As New Font("Arial", 8.25F)
+                    fontLabelBidAsk.SetFrom(defaultFont)
+                End Using
 
             End If
             If fontLabelBidAsk.foreColor Is Nothing Then
@@ -126,28 +130,36 @@ Namespace workspace
             End If
             If fontValueBidAsk Is Nothing Then
                 fontValueBidAsk = New PTXmlFont
-                fontValueBidAsk.SetFrom(New Font("Arial", 8.25F))
+                Using defaultFont As New Font("Arial", 8.25F)
+                    fontValueBidAsk.SetFrom(defaultFont)
+                End Using
             End If
             If fontValueBidAsk.foreColor Is Nothing Then
                 fontValueBidAsk.foreColor = New PTXmlColor(Color.Black)
             End If
             If fontPipts Is Nothing Then
                 fontPipts = New PTXmlFont
-                fontPipts.SetFrom(New Font("Arial", 20.25F))
+                Using defaultFont As New Font("Arial", 20.25F)
+                    fontPipts.SetFrom(defaultFont)
+                End Using
             End If
             If fontPipts.foreColor Is Nothing Then
                 fontPipts.foreColor = New PTXmlColor(Color.Black)
             End If
             If fontLabelHighLow Is Nothing Then
                 fontLabelHighLow = New PTXmlFont
-                fontLabelHighLow.SetFrom(New Font("Arial", 8.25F))
+                Using defaultFont As New Font("Arial", 8.25F)
+                    fontLabelHighLow.SetFrom(defaultFont)
+                End Using
             End If
             If fontLabelHighLow.foreColor Is Nothing Then
                 fontLabelHighLow.foreColor = New PTXmlColor(Color.Black)
             End If
             If fontValueHighLow Is Nothing Then
                 fontValueHighLow = New PTXmlFont
-                fontValueHighLow.SetFrom(New Font("Arial", 8.25F))
+                Using defaultFont As New Font("Arial", 8.25F)
+                    fontValueHighLow.SetFrom(defaultFont)
+                End Using
             End If
             If fontValueHighLow.foreColor Is Nothing Then
                 fontValueHighLow.foreColor = New PTXmlColor(Color.Black)
@@ -155,7 +167,9 @@ Namespace workspace
 
             If fontSuperscript Is Nothing Then
                 fontSuperscript = New PTXmlFont
-                fontSuperscript.SetFrom(New Font("Arial", 14.25F))
+                Using defaultFont As New Font("Arial", 14.25F)
+                    fontSuperscript.SetFrom(defaultFont)
+                End Using
             End If
 
             If backColorTitle Is Nothing Then
@@ -400,23 +414,37 @@ Namespace workspace
             Initialize()
             ' Values are written into the existing objects rather than replacing them. Any code
             ' that already holds one of these instances keeps the same object.
-            fontTitle.SetFrom(New Font("Arial", 9.75F))
+            Using defaultFont As New Font("Arial", 9.75F)
+                fontTitle.SetFrom(defaultFont)
+            End Using
             fontTitle.foreColor.SetFrom(Color.Black)
 
-            fontLabelBidAsk.SetFrom(New Font("Arial", 8.25F))
+            Using defaultFont As New Font("Arial", 8.25F)
+                fontLabelBidAsk.SetFrom(defaultFont)
+            End Using
             fontLabelBidAsk.foreColor.SetFrom(Color.Black)
 
-            fontValueBidAsk.SetFrom(New Font("Arial", 8.25F))
+            Using defaultFont As New Font("Arial", 8.25F)
+                fontValueBidAsk.SetFrom(defaultFont)
+            End Using
             fontValueBidAsk.foreColor.SetFrom(Color.Black)
 
-            fontPipts.SetFrom(New Font("Arial", 20.25F))
+            Using defaultFont As New Font("Arial", 20.25F)
+                fontPipts.SetFrom(defaultFont)
+            End Using
             fontPipts.foreColor.SetFrom(Color.Black)
-            fontSuperscript.SetFrom(New Font("Arial", 14.25F))
+            Using defaultFont As New Font("Arial", 14.25F)
+                fontSuperscript.SetFrom(defaultFont)
+            End Using
 
-            fontLabelHighLow.SetFrom(New Font("Arial", 8.25F))
+            Using defaultFont As New Font("Arial", 8.25F)
+                fontLabelHighLow.SetFrom(defaultFont)
+            End Using
             fontLabelHighLow.foreColor.SetFrom(Color.Black)
 
-            fontValueHighLow.SetFrom(New Font("Arial", 8.25F))
+            Using defaultFont As New Font("Arial", 8.25F)
+                fontValueHighLow.SetFrom(defaultFont)
+            End Using
             fontValueHighLow.foreColor.SetFrom(Color.Black)
 
             backColorTitle.SetFrom(Color.White)

@@ -180,7 +180,9 @@ Public Class PTWindowOrderStyle
         If (fontLabel Is Nothing) Then
             fontLabel = New PTXmlFont()
             ' Font(String, Single) measures size in points, so this is Arial at 9.75 pt.
-            fontLabel.SetFrom(New Font("Arial", 9.75))
+            Using defaultFont As New Font("Arial", 9.75)
+                fontLabel.SetFrom(defaultFont)
+            End Using
         End If
 
         ' Checked apart from the font itself, because a font can be present while its foreColor is
@@ -227,7 +229,9 @@ Public Class PTWindowOrderStyle
         Me.backColorOrderConfirmation.SetFrom(Color.LightGray)
         Me.backColorOrderConfirmationDataBorder.SetFrom(Color.FromArgb(255, 130, 135, 144))
         Me.backColorOrderConfirmationDataList.SetFrom(Color.White)
-        Me.fontLabel.SetFrom(New Font("Arial", 9.75))
+        Using defaultFont As New Font("Arial", 9.75)
+            Me.fontLabel.SetFrom(defaultFont)
+        End Using
         Me.fontLabel.foreColor.SetFrom(Color.Black)
         Me.showDottedLine = False
         Me.usePipsStyleForSellBuyButtons = False
