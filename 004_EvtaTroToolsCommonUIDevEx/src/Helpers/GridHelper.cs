@@ -29,6 +29,7 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
 		private readonly IList<GridColumn> captionColumns = new List<GridColumn>();
 		private ContextMenuStrip m_filterContextMenu;
 		private IGridPainter m_GridPainter = new DefaultGridPainter();
+		private readonly Dictionary<string, Font> m_BoldFonts = new Dictionary<string, Font>();
 		private GridStyle m_GridStyle;
 		private bool m_HotTrackingEnabled;
 		private int[] m_MarkedRows = new int[0];
@@ -251,7 +252,10 @@ namespace EvtaTro.Tools.Common.UI.DevEx.Helpers
 			{
 				// Bold is built on whatever font the painter-driven appearance already has,
 				// keeping its family and size.
-				e.Appearance.Font = new Font(e.Appearance.Font, FontStyle.Bold);
+				string key = e.Appearance.Font.ToString();
+				if (!m_BoldFonts.ContainsKey(key))
+					m_BoldFonts[key] = new Font(e.Appearance.Font, FontStyle.Bold);
+				e.Appearance.Font = m_BoldFonts[key];
 			}
 			if (m_GridPainter.ShouldCellBeColored(e.Column, e.RowHandle))
 			{
