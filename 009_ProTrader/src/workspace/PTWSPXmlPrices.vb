@@ -496,9 +496,9 @@ Namespace workspace
             cashQuoteItemBackground.SetFrom(CType(255, Byte), CType(244, Byte), CType(244, Byte), CType(244, Byte))
             quoteHeaderBackground.SetFrom(CType(255, Byte), CType(221, Byte), CType(221, Byte), CType(221, Byte))
             quoteBorderColor.SetFrom(Color.Gray)
-            quoteSelectedBorderColor.SetFrom(Color.DarkOrange)   'bug31082
+            quoteSelectedBorderColor.SetFrom(Color.DarkOrange)
 
-            quoteSpreadBorderColor.SetFrom(Color.White) 'bug53 04032024
+            quoteSpreadBorderColor.SetFrom(Color.White)
             quoteSpreadBackground.SetFrom(Color.Black)
             optionBelowTheMoneyFont.fontFamily = "Microsoft Sans Serif"
             optionBelowTheMoneyFont.foreColor.SetFrom(Color.Black)
