@@ -211,30 +211,30 @@ Partial Public Class CBTAccount
 
     End Class
 
-    Private Class bDOfQbbukVHGGUYPnMoQuLVbnTUB
-        Public ReadOnly dkDcSemahsQpXYdiwIHYKnFwqEYH As BridgeTraderReportCoverages
-        Public ReadOnly ghbuGHfqLgytgWtfgksChTBhDEXs As DateTime
-        Public ReadOnly JVKGmJGLrEbivRWExZZzsCtzCNqjA As PositionsCache
+    Private Class ReportPositions
+        Public ReadOnly Coverages As BridgeTraderReportCoverages
+        Public ReadOnly ReportTime As DateTime
+        Public ReadOnly Positions As PositionsCache
 
         ''' <summary>
         ''' The trader is only read here, so passing it ByRef does not let this constructor replace
         ''' the caller's variable.
         ''' </summary>
         Public Sub New(reportTime As DateTime, coverages As BridgeTraderReportCoverages, ByRef trader As IBridgeTrader)
-            ghbuGHfqLgytgWtfgksChTBhDEXs = reportTime
-            dkDcSemahsQpXYdiwIHYKnFwqEYH = coverages
+            Me.ReportTime = reportTime
+            Me.Coverages = coverages
             ' Each instance starts with its own empty position container for the given trader.
-            JVKGmJGLrEbivRWExZZzsCtzCNqjA = New PositionsCache(trader)
+            Me.Positions = New PositionsCache(trader)
         End Sub
     End Class
 
-    Private Class mTjvTIfLrnCSmipRvPaSQLMvAIyBb
-        Public ReadOnly fmtyNoIBAPGPWbRjbWtxPUULjYOqA As Boolean
-        Public ReadOnly KDvFNikWiEshqVWNxIehuVutHWZpA As String
+    Private Class FlaggedText
+        Public ReadOnly Flag As Boolean
+        Public ReadOnly Text As String
 
         Public Sub New(flag As Boolean, text As String)
-            fmtyNoIBAPGPWbRjbWtxPUULjYOqA = flag
-            KDvFNikWiEshqVWNxIehuVutHWZpA = text
+            Me.Flag = flag
+            Me.Text = text
         End Sub
     End Class
 
