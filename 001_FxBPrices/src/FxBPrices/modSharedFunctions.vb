@@ -51,7 +51,7 @@ Namespace FxBPrices
         Public Const SpreadCorrectionNodeName As String = "CiEgWYaqngktAFFHLlkJpvgZuppqA"
         Public Const BidCorrectionOldNodeName As String = "thgmsLCGhovdOBQcbsFrKlOaQaxK"
         Public Const ExpiryNodeName As String = "vYexnvNbhuARZFwTEYHYrqwmldZr"
-        Public Const jbNaCPqBoAtVowKHqDnMVGJmHgaM As String = "jbNaCPqBoAtVowKHqDnMVGJmHgaM"
+        Public Const ModelNodeDeleteAttribName As String = "jbNaCPqBoAtVowKHqDnMVGJmHgaM"
         Public Const ModelNodeExpiryMonthAttribName As String = "zmjrLtAEWeZTqpBlEHNMpYTufSiK"
 
         ''' <summary>Rates used when no rate is known for an expiry.</summary>

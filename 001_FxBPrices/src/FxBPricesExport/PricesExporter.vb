@@ -312,7 +312,7 @@ Partial Friend Class PricesExporter
                         If (oExpiryNode IsNot Nothing) Then
                             Dim dExpiryDate As Date = FxBPrices.modSharedFunctions.ParseXmlDate(oExpiryNode.InnerText)
                             Dim dDate As Date = dExpiryDate.Date
-                            Dim oDelete As Xml.XmlAttribute = oNode.Attributes(FxBPrices.modSharedFunctions.jbNaCPqBoAtVowKHqDnMVGJmHgaM)
+                            Dim oDelete As Xml.XmlAttribute = oNode.Attributes(FxBPrices.modSharedFunctions.ModelNodeDeleteAttribName)
                             If (oDelete IsNot Nothing) AndAlso (oDelete.Value = "") Then
                                 SyncLock DirectCast(_settings, ICollection).SyncRoot
                                     _settings.Remove(dDate)
@@ -531,7 +531,7 @@ Partial Friend Class PricesExporter
                     If (Me._xmlFormat = FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
                         oPeriodsRoot = FxBPrices.modSharedFunctions.CreateXMLNode(oRet, FxBPrices.modSharedFunctions.ModelNodeName)
                         FxBPrices.modSharedFunctions.AppendXmlNode(oPeriodsRoot, FxBPrices.modSharedFunctions.ExpiryNodeName, FxBPrices.modSharedFunctions.FormatXmlDate(oP.ExpirationDate))
-                        FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodsRoot, FxBPrices.modSharedFunctions.jbNaCPqBoAtVowKHqDnMVGJmHgaM, "0S")
+                        FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodsRoot, FxBPrices.modSharedFunctions.ModelNodeDeleteAttribName, "0S")
                     Else
                         oPeriodsRoot = FxBPrices.modSharedFunctions.CreateXMLNode(oRet, FxBPrices.modSharedFunctions.ModelAttribNodeName)
                         FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodsRoot, FxBPrices.modSharedFunctions.ExpiryAttribName, FxBPrices.modSharedFunctions.FormatXmlDate(oP.ExpirationDate))
