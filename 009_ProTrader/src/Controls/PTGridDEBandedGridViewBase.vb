@@ -52,24 +52,24 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
                 RemoveHandler Main.Main.workspace.OnLanguageUpdate, AddressOf UpdateLanguage
                 RemoveHandler Main.Main.workspace.OnStyleChange, AddressOf UpdateStyle
             End If
-            For Each f As Font In m_linkCellFonts.Values
-                f.Dispose()
-            Next
-            m_linkCellFonts.Clear()
         End If
 
         MyBase.Dispose(disposing)
     End Sub
 
     Private m_rowFont As Font
-    Private m_linkCellFonts As New Dictionary(Of Tuple(Of String, Single, GraphicsUnit, FontStyle, FontStyle), Font)
+    Private Shared ReadOnly s_styledFonts As New Dictionary(Of String, Font)
 
-    Private Function GetLinkCellFont(ByVal baseFont As Font, ByVal fontStyle As FontStyle) As Font
-        Dim key As Tuple(Of String, Single, GraphicsUnit, FontStyle, FontStyle) = Tuple.Create(baseFont.Name, baseFont.Size, baseFont.Unit, baseFont.Style, fontStyle)
+    ''' <summary>
+    ''' A cell font in the given style, made once per base font and style and kept for every grid,
+    ''' so that painting a cell makes no new font. Cells are painted on the UI thread only.
+    ''' </summary>
+    Public Shared Function StyledFont(ByVal baseFont As Font, ByVal fontStyle As FontStyle) As Font
+        Dim key As String = baseFont.ToString() & "|" & fontStyle.ToString()
         Dim result As Font = Nothing
-        If Not m_linkCellFonts.TryGetValue(key, result) Then
+        If Not s_styledFonts.TryGetValue(key, result) Then
             result = New Font(baseFont, fontStyle)
-            m_linkCellFonts(key) = result
+            s_styledFonts(key) = result
         End If
         Return result
     End Function
@@ -838,7 +838,7 @@ Partial Public Class PTGridDEBandedGridViewBase : Inherits PTBandedGridViewBase
                 End If
                 ' The link font is cached per appearance font and style, so it always derives from
                 ' the current appearance font.
-                e.Appearance.Font = GetLinkCellFont(e.Appearance.Font, cellFontStyle)
+                e.Appearance.Font = StyledFont(e.Appearance.Font, cellFontStyle)
             End If
         End If
         MyBase.RaiseCustomDrawCell(e)

@@ -60,7 +60,6 @@ Public Class PTFormConfiguration
     Private m_hashLP_byLPID As Hashtable
     Private m_filterConfigName As String = "ALL" 'selects a specific configuration name (from cbo)
     Private m_filterClassification As String = "ALL" 'selects a specific LP or PRODUCT_SETTING (from cbo)
-    Private m_cellFonts As New Dictionary(Of String, Drawing.Font)
     Private m_initializingLPID As Integer = Int32.MinValue
 
     Protected Overrides ReadOnly Property DefaultTitle() As String
@@ -358,16 +357,6 @@ Public Class PTFormConfiguration
     End Sub
     Private Delegate Sub dlgInitCbo(ByVal sl As SortedList(Of String, Models.PTListItem(Of String)))
 
-    Private Function GetCellFont(ByVal baseFont As Drawing.Font, ByVal style As FontStyle) As Drawing.Font
-        Dim key As String = baseFont.ToString() & "|" & style.ToString()
-        Dim f As Drawing.Font = Nothing
-        If Not m_cellFonts.TryGetValue(key, f) Then
-            f = New Drawing.Font(baseFont, style)
-            m_cellFonts.Add(key, f)
-        End If
-        Return f
-    End Function
-
     ''' <summary>
     ''' Only ROUTE_ENABLED rows are coloured, and every cell of such a row is coloured. The checks
     ''' run in order. A value that is not enabled is grey. A route that is off is grey. A connection
@@ -382,16 +371,16 @@ Public Class PTFormConfiguration
             If Not row("col.cfg.value").ToString.ToLower.Contains("enable") Or row("col.cfg.value").ToString.ToLower.Contains("disable") Then
                 'gray for all the other config combinations
                 e.Appearance.ForeColor = Drawing.Color.Gray
-                e.Appearance.Font = GetCellFont(e.Appearance.Font, FontStyle.Italic)
+                e.Appearance.Font = PTGridDEBandedGridViewBase.StyledFont(e.Appearance.Font, FontStyle.Italic)
             ElseIf lpRow.dealerEnabled = 0 Then
                 e.Appearance.ForeColor = Drawing.Color.Gray
-                e.Appearance.Font = GetCellFont(e.Appearance.Font, FontStyle.Italic)
+                e.Appearance.Font = PTGridDEBandedGridViewBase.StyledFont(e.Appearance.Font, FontStyle.Italic)
             ElseIf lpRow.serviceReady = 0 Then
                 e.Appearance.ForeColor = Drawing.Color.Red
-                e.Appearance.Font = GetCellFont(e.Appearance.Font, FontStyle.Bold)
+                e.Appearance.Font = PTGridDEBandedGridViewBase.StyledFont(e.Appearance.Font, FontStyle.Bold)
             Else
                 e.Appearance.ForeColor = Drawing.Color.Green
-                e.Appearance.Font = GetCellFont(e.Appearance.Font, FontStyle.Regular)
+                e.Appearance.Font = PTGridDEBandedGridViewBase.StyledFont(e.Appearance.Font, FontStyle.Regular)
             End If
         End If
     End Sub

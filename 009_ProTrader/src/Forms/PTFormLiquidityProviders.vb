@@ -37,23 +37,6 @@ Public Class PTFormLiquidityProviders : Inherits PTForm
 
     Private mMenuEnable As ToolStripMenuItem
     Private mMenuShowConfiguration As ToolStripMenuItem
-    Private mItalicFont As Font
-    Private mBoldFont As Font
-
-    Private Function GetStyledFont(ByRef cached As Font, baseFont As Font, style As FontStyle) As Font
-        If cached Is Nothing OrElse cached.Name <> baseFont.Name OrElse cached.Size <> baseFont.Size OrElse cached.Unit <> baseFont.Unit OrElse cached.Style <> style Then
-            If cached IsNot Nothing Then cached.Dispose()
-            cached = New Font(baseFont, style)
-        End If
-        Return cached
-    End Function
-
-    Private Sub PTFormLiquidityProviders_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
-        If mItalicFont IsNot Nothing Then mItalicFont.Dispose()
-        If mBoldFont IsNot Nothing Then mBoldFont.Dispose()
-        mItalicFont = Nothing
-        mBoldFont = Nothing
-    End Sub
     Public Overrides Sub UpdateStyle()
         MyBase.UpdateStyle()
         PtGridView.Style = Main.workspace.styles.grid
@@ -290,12 +273,12 @@ Public Class PTFormLiquidityProviders : Inherits PTForm
             ' depend on the language.
             If CInt(PtGridView.GetRowCellValue(e.RowHandle, "dealer_enabled")) = 0 Then
                 e.Appearance.ForeColor = Drawing.Color.Gray
-                e.Appearance.Font = GetStyledFont(mItalicFont, e.Appearance.Font, FontStyle.Italic)
+                e.Appearance.Font = PTGridDEBandedGridViewBase.StyledFont(e.Appearance.Font, FontStyle.Italic)
             Else
                 e.Appearance.ForeColor = Drawing.Color.Green
                 If e.Column.FieldName = "col.lp.connection.status" AndAlso CInt(PtGridView.GetRowCellValue(e.RowHandle, "service_ready")) = 0 Then
                     e.Appearance.ForeColor = Drawing.Color.Red
-                    e.Appearance.Font = GetStyledFont(mBoldFont, e.Appearance.Font, FontStyle.Bold)
+                    e.Appearance.Font = PTGridDEBandedGridViewBase.StyledFont(e.Appearance.Font, FontStyle.Bold)
                 End If
             End If
         End If

@@ -32,8 +32,6 @@ Public Class PTFormOptionQuotes
     ''' </summary>
     Private mRowFromATM As Integer? = Nothing
     Protected mTradingIsAllowed As Boolean = True
-    Private mBoldFont As Font
-    Private mBoldFontBase As Font
 #End Region
 
     Private ReadOnly oqForTooltips As New Dictionary(Of Integer, IOptionQuote)
@@ -862,7 +860,7 @@ Public Class PTFormOptionQuotes
         ' Item, so two rows are bolded: for an index of 5, handles 4 and 5, the strikes either
         ' side of the money.
         If e.RowHandle + 1 = mAtTheMoneyRow Or e.RowHandle + 1 = mAtTheMoneyRow + 1 Then
-            e.Appearance.Font = GetBoldFont(e.Appearance.Font)
+            e.Appearance.Font = PTGridDEBandedGridViewBase.StyledFont(e.Appearance.Font, FontStyle.Bold)
             If e.Column.FieldName = "col.bid" OrElse e.Column.FieldName = "col.ask" Then
                 ' Bid and ask cells whose colour already differs from the row font colour keep it.
                 ' Only cells still in the default colour take the ATM colour.
@@ -873,24 +871,8 @@ Public Class PTFormOptionQuotes
             e.Appearance.ForeColor = Main.workspace.styles.grid.ATMRowColor.ToColor
         End If
         If e.Column.FieldName = "col.strike" Then
-            e.Appearance.Font = GetBoldFont(e.Appearance.Font)
+            e.Appearance.Font = PTGridDEBandedGridViewBase.StyledFont(e.Appearance.Font, FontStyle.Bold)
         End If
-    End Sub
-    Private Function GetBoldFont(ByVal baseFont As Font) As Font
-        If mBoldFont IsNot Nothing AndAlso baseFont Is mBoldFont Then Return mBoldFont
-        If mBoldFont Is Nothing OrElse Not baseFont.Equals(mBoldFontBase) Then
-            If mBoldFont IsNot Nothing Then mBoldFont.Dispose()
-            mBoldFontBase = baseFont
-            mBoldFont = New Font(baseFont, FontStyle.Bold)
-        End If
-        Return mBoldFont
-    End Function
-    Private Sub PTFormOptionQuotes_DisposedBoldFont(sender As Object, e As EventArgs) Handles Me.Disposed
-        If mBoldFont IsNot Nothing Then
-            mBoldFont.Dispose()
-            mBoldFont = Nothing
-        End If
-        mBoldFontBase = Nothing
     End Sub
     Private Sub PtGridOptionView_MergedData(sender As Object, e As ProTrader.Controls.PTGridDEView.mergedDataEventArgs) Handles PtGridOptionView.MergedData
         If mCenterATMRows OrElse mRowFromATM IsNot Nothing Then

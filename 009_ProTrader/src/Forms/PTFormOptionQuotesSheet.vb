@@ -195,22 +195,13 @@ Public Class PTFormOptionQuotesSheet
         End If
     End Sub
 
-    Private ReadOnly mBoldFonts As New Dictionary(Of String, Font)
-
-    ''' <summary>One bold font per base font, made at its first paint and kept with the form.</summary>
-    Private Function GetBoldFont(ByVal baseFont As Font) As Font
-        Dim key As String = baseFont.ToString()
-        If Not mBoldFonts.ContainsKey(key) Then mBoldFonts(key) = New Font(baseFont, FontStyle.Bold)
-        Return mBoldFonts(key)
-    End Function
-
     Private Sub PtGridOptionView_CustomDrawCell(sender As Object, e As DevExpress.XtraGrid.Views.Base.RowCellCustomDrawEventArgs) Handles PtGridOptionView.CustomDrawCell
         Dim fieldName As String = GetFieldNameForColumn(e.Column)
         ' Row handles atmRow-1 and atmRow are bolded, which are the two strikes either side of the
         ' mid; atmRow 2 bolds rows 1 and 2. This relies on the rows being sorted by ascending
         ' strike, as set in CreateOptionGridColumns.
         If (e.RowHandle + 1 = m_currentSelectedExpiryTab.atmRow Or e.RowHandle + 1 = m_currentSelectedExpiryTab.atmRow + 1) Then
-            e.Appearance.Font = GetBoldFont(e.Appearance.Font)
+            e.Appearance.Font = ProTrader.Controls.PTGridDEBandedGridViewBase.StyledFont(e.Appearance.Font, FontStyle.Bold)
             ' Bid and ask cells keep any colour already set on them; only the default row colour
             ' is replaced with the ATM colour.
             If (fieldName <> "col.bid" AndAlso fieldName <> "col.ask") OrElse (e.Appearance.ForeColor() = Main.workspace.styles.grid.fontRow.foreColor) Then
@@ -218,7 +209,7 @@ Public Class PTFormOptionQuotesSheet
             End If
         End If
         If (fieldName = "col.strike") Then
-            e.Appearance.Font = GetBoldFont(e.Appearance.Font)
+            e.Appearance.Font = ProTrader.Controls.PTGridDEBandedGridViewBase.StyledFont(e.Appearance.Font, FontStyle.Bold)
         End If
     End Sub
 
