@@ -80,7 +80,8 @@ Public Class PTFormReports
                 Next
 
                 ' If the contract category is not among the listed (non-hidden) categories, the
-                ' first listed category is used instead.
+                ' first listed category is used instead, and with no contract report in it no type
+                ' is set.
                 If _item Is Nothing Then
 
                     _item = cboCategory.Items(0)
@@ -91,7 +92,7 @@ Public Class PTFormReports
                 ' before the type.
                 cboCategory.Text = _contractReportCategory.name
 
-                cboType.Text = _contractReportCategory.GetReport("8").name
+                cboType.Text = _contractReportCategory.GetReport("8")?.name
 
 
 
