@@ -54,8 +54,8 @@ Partial Public Class PTFormOrder
       ByVal buyOrSell As BridgeTraderInterfaces.BridgeTraderBuyIndicator, _
       ByVal orderMethod As Base.PTOrder.orderMethods _
     )
-        ' The flag starts True, so ResetForm in Finally runs only when ValidOrder returns False.
-        ' An exception from ValidOrder or PlaceAnOrder leaves it True.
+        ' The flag starts True, so ResetForm in Finally runs only when ValidOrder returns False or
+        ' ValidOrder or PlaceAnOrder throws.
         Dim blnvalidOrder As Boolean = True
         Try
 
@@ -71,6 +71,7 @@ Partial Public Class PTFormOrder
                 If blnvalidOrder Then Me.Refresh()
             Catch ex As Exception
                 exHolder = ex
+                blnvalidOrder = False
             End Try
             If exHolder Is Nothing AndAlso blnvalidOrder Then
                 PlaceAnOrder(buyOrSell, orderMethod)
@@ -81,6 +82,7 @@ Partial Public Class PTFormOrder
             End If
 
         Catch ex As Exception
+            blnvalidOrder = False
             AlertException(ex)
         Finally
             If Not blnvalidOrder Then ResetForm()
@@ -500,13 +502,13 @@ Partial Public Class PTFormOrder
       ByRef price As FxBPricesInterfaces.IPrices, _
       Optional ByVal productChanged As Boolean = False)
 
-        ' This handler can run on a price thread. It re-invokes itself on the UI thread with only
-        ' price, so a call arriving off the UI thread always runs with productChanged False.
+        ' This handler can run on a price thread. It re-invokes itself on the UI thread with the
+        ' same arguments.
         If cboTenor.InvokeRequired Then
             If Not Me.TopLevelControl Is Nothing Then
-                Me.TopLevelControl.Invoke(New dlgUpdateStrike(AddressOf Me.UpdateStrike), New Object() {price})
+                Me.TopLevelControl.Invoke(New dlgUpdateStrike(AddressOf Me.UpdateStrike), New Object() {price, productChanged})
             Else
-                cboTenor.Invoke(New dlgUpdateStrike(AddressOf Me.UpdateStrike), New Object() {price})
+                cboTenor.Invoke(New dlgUpdateStrike(AddressOf Me.UpdateStrike), New Object() {price, productChanged})
             End If
             Exit Sub
         End If

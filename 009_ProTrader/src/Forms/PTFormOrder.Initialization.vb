@@ -186,7 +186,7 @@ Partial Public Class PTFormOrder
                                                        mStrings.GetValue("lbl.order.limit")))
         End If
 
-        Dim exerciseTypes As String() = {CStr(ControlVerticalMargin), CStr(11), CStr(9), CStr(12)}
+        Dim exerciseTypes As String() = {CStr(10), CStr(11), CStr(9), CStr(12)}
         ' Exercise is offered only on close tickets.
         If mOperation = PTOrderOperationType.close And
         exerciseTypes.Any(Function(typeId As String) configResult.Contains(typeId)) Then

@@ -462,6 +462,6 @@ Namespace Forms
         Private Delegate Sub UpdateSellTextDelegate(ByVal sellText As String)
         Private Delegate Sub UpdateBuyTextDelegate(ByVal buyText As String)
         Private Delegate Sub UpdateExpiryDelegate()
-        Private Delegate Sub dlgUpdateStrike(ByRef price As FxBPricesInterfaces.IPrices)
+        Private Delegate Sub dlgUpdateStrike(ByRef price As FxBPricesInterfaces.IPrices, ByVal productChanged As Boolean)
     End Class
 End Namespace

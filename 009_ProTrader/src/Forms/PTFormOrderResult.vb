@@ -44,7 +44,7 @@ Public Class PTFormOrderResult
       If (DesignMode) Then Exit Sub
 
       m_orders = OrdersToProcess
-      If (m_orders Is Nothing OrElse m_orders.Count = 0) Then Close()
+      If (m_orders Is Nothing OrElse m_orders.Count = 0) Then Close() : Exit Sub
       m_titleAppend = " (" & m_orders.Count & ")"
 
       If (Not String.IsNullOrEmpty(AppendTitle)) Then
