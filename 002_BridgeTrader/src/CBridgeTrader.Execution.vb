@@ -137,16 +137,19 @@ Partial Public Class CBridgeTrader
                 dDone = s.ClientOrdersID
             End If
             ' If s is Nothing, dDone stays Guid.Empty. Only orders registered by a blocking call
-            ' are signaled, so fire-and-forget completions skip this block.
-            If mOrderEvents.ContainsKey(dDone) Then
-                Dim ev As Threading.AutoResetEvent
-                ev = mOrderEvents.Item(dDone)
-                ' The result is stored before the handle is removed and signaled, so the waiting
-                ' thread finds it in mPendingOrders as soon as WaitOne returns.
-                mPendingOrders.Item(dDone) = s
-                mOrderEvents.Remove(s.ClientOrdersID)
-                ev.Set()
-            End If
+            ' are signaled, so fire-and-forget completions skip this block. Both maps are used
+            ' under the lock of mOrderEvents, as completions come on other threads.
+            SyncLock mOrderEvents
+                If mOrderEvents.ContainsKey(dDone) Then
+                    Dim ev As Threading.AutoResetEvent
+                    ev = mOrderEvents.Item(dDone)
+                    ' The result is stored before the handle is removed and signaled, so the waiting
+                    ' thread finds it in mPendingOrders as soon as WaitOne returns.
+                    mPendingOrders.Item(dDone) = s
+                    mOrderEvents.Remove(s.ClientOrdersID)
+                    ev.Set()
+                End If
+            End SyncLock
             RecordTiming("", "BridgeTraderLink.Execute.UnblockingError", CType(s, COrders).PerformanceVariable, CType(s, COrders).PerformanceLabel, CType(s, COrders).PerformanceStart, Date.UtcNow)
         Catch ex As Exception
             LogException("Exception when sending orders result: ", ex, MidebexLogger.LogLevel.ERR)
@@ -186,7 +189,9 @@ Partial Public Class CBridgeTrader
                 arv = New System.Threading.AutoResetEvent(False)
                 ' The handle is registered before the remote call so a completion that arrives
                 ' quickly still finds a waiter to signal.
-                mOrderEvents.Item(s.ClientOrdersID) = arv
+                SyncLock mOrderEvents
+                    mOrderEvents.Item(s.ClientOrdersID) = arv
+                End SyncLock
             End If
             RemotingClient.ExecuteAsync(s)
             If Not UseAsync Then
@@ -195,12 +200,14 @@ Partial Public Class CBridgeTrader
                 If arv.WaitOne(Timeout, False) Then
                     ' Because s is ByRef, a successful lookup replaces the caller's orders with
                     ' the object returned by the remote side.
-                    If mPendingOrders.TryGetValue(s.ClientOrdersID, s) Then
-                        mPendingOrders.Remove(s.ClientOrdersID)
-                    Else
-                        LogMessage("Request has been signaled as done, but no response has been logged", MidebexLogger.LogLevel.ERR, False)
-                        Throw New Exception("Request has been signaled as done, but no response has been logged")
-                    End If
+                    SyncLock mOrderEvents
+                        If mPendingOrders.TryGetValue(s.ClientOrdersID, s) Then
+                            mPendingOrders.Remove(s.ClientOrdersID)
+                        Else
+                            LogMessage("Request has been signaled as done, but no response has been logged", MidebexLogger.LogLevel.ERR, False)
+                            Throw New Exception("Request has been signaled as done, but no response has been logged")
+                        End If
+                    End SyncLock
                 Else
                     LogMessage("Timeout waiting for trading platform window", MidebexLogger.LogLevel.ERR, False)
                     Throw New System.Exception("Timeout waiting for response from trading platform window")
