@@ -69,6 +69,13 @@ Public Class CompanySettingsTests
         Assert.DoesNotContain("PutSkew", diff)
         before.SettingsModels.ImportXmlMerge(diff)
         Assert.Equal(after.SettingsModels.ExportXML(), before.SettingsModels.ExportXML())
+
+        ' In the element layout, a period that only this side holds is removed by the merge.
+        Dim withJune As ICompanyPrices = Settings(0.11), withoutJune As ICompanyPrices = CompanyPrices("1001", "")
+        AddSettings(withoutJune, Entered, Tuple.Create(April, 0.11))
+        withJune.SettingsModels.XMLFormat = FxBXMLFormat.fbxErrorString
+        withJune.SettingsModels.ImportXmlMerge(withJune.SettingsModels.ExportXmlDiff(withoutJune.SettingsModels))
+        Assert.Equal(1, withJune.SettingsModels(0).Count)
     End Sub
 
     <Fact>
@@ -81,6 +88,11 @@ Public Class CompanySettingsTests
         Dim twoMonths As IPricesSettings = prices.Settings.PricesSettings("2M", trade)
         Assert.Equal(0.12, twoMonths.SettingsData(SettingValueTypes.AtmVolatility))
         Assert.Equal(New Date(2025, 5, 2, 14, 0, 0), twoMonths.ExpirationDate)
+
+        ' Settings made without company prices have no calendar to work a tenor out with.
+        Dim alone As ICompanySettings = New CCompanySettings(CType(Nothing, ICompanyPrices))
+        alone.Add(New CPricesSettings(Nothing, Nothing) With {.ExpirationDate = April})
+        Assert.Null(alone.PricesSettings("2M", trade))
     End Sub
 
 End Class

@@ -27,6 +27,13 @@ Public Class FxCalendarTests
         Assert.Equal(Date.Parse(expiry), Calendar.ExpiryDate(Date.Parse(today), tenor, "EUR", "USD"))
     End Sub
 
+    ''' <summary>USD/CAD settles T+1 and CAD/USD T+2, so asked one after the other their spot-next differs.</summary>
+    <Fact>
+    Public Sub A_tenor_of_a_pair_and_of_the_reversed_pair_expire_by_their_own_spot()
+        Assert.Equal(New Date(2025, 3, 6), Calendar.ExpiryDate(New Date(2025, 3, 4, 15, 0, 0), "SPO", "USD", "CAD"))
+        Assert.Equal(New Date(2025, 3, 7), Calendar.ExpiryDate(New Date(2025, 3, 4, 15, 0, 0), "SPO", "CAD", "USD"))
+    End Sub
+
     <Fact>
     Public Sub The_roll_is_at_17_00_New_York()
         Assert.Equal(New Date(2025, 3, 7, 22, 0, 0), Calendar.RollTimeUTC(New Date(2025, 3, 7, 9, 0, 0), "EUR", "USD", False))

@@ -247,9 +247,10 @@ Partial Public Class CCompanySettings
                         Next
                     Else
                         ' A stored entry keyed by the tenor comes first. Only when there is none
-                        ' is the date worked out from the calendar.
+                        ' is the date worked out from the calendar, which settings without company
+                        ' prices lack: they give Nothing.
                         mreturnvalue = mSettingsData(Tenor)
-                        If mreturnvalue Is Nothing Then
+                        If mreturnvalue Is Nothing AndAlso Calendar IsNot Nothing Then
                             Dim tenorExpDate As Date = Calendar.ExpiryDate(todayUTC, Tenor, CCY1, CCY2)
                             mreturnvalue = Me.iExpirySettingValues(tenorExpDate)
                             CType(mreturnvalue, CPricesSettings).Tenor = Tenor

@@ -599,14 +599,11 @@ Public Class CFXCalendar
 
         Sub New(ByVal Tenor As String, ccy1 As String, ccy2 As String)
 
-            ' Upper-casing makes tenor keys case-insensitive. A Nothing tenor throws here.
+            ' Upper-casing makes tenor keys case-insensitive. A Nothing tenor throws here. The
+            ' currencies keep their order, as spot days and holiday rules depend on it.
             Me.Tenor = Tenor.ToUpper
 
-            If String.Compare(ccy1, ccy2) > 0 Then
-                FirstCurrency = ccy1 : SecondCurrency = ccy2
-            Else
-                FirstCurrency = ccy2 : SecondCurrency = ccy1
-            End If
+            FirstCurrency = ccy1 : SecondCurrency = ccy2
         End Sub
 
         Public Overrides Function Equals(obj As Object) As Boolean

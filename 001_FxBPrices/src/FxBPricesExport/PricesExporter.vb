@@ -531,12 +531,11 @@ Partial Friend Class PricesExporter
                     If (Me._xmlFormat = FxBPricesInterfaces.FxBXMLFormat.fbxErrorString) Then
                         oPeriodsRoot = FxBPrices.modSharedFunctions.CreateXMLNode(oRet, FxBPrices.modSharedFunctions.ModelNodeName)
                         FxBPrices.modSharedFunctions.AppendXmlNode(oPeriodsRoot, FxBPrices.modSharedFunctions.ExpiryNodeName, FxBPrices.modSharedFunctions.FormatXmlDate(oP.ExpirationDate))
-                        FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodsRoot, FxBPrices.modSharedFunctions.ModelNodeDeleteAttribName, "0S")
+                        FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodsRoot, FxBPrices.modSharedFunctions.ModelNodeDeleteAttribName, "")
                     Else
                         oPeriodsRoot = FxBPrices.modSharedFunctions.CreateXMLNode(oRet, FxBPrices.modSharedFunctions.ModelAttribNodeName)
                         FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodsRoot, FxBPrices.modSharedFunctions.ExpiryAttribName, FxBPrices.modSharedFunctions.FormatXmlDate(oP.ExpirationDate))
-                        ' The empty value is what ParseNode treats as a removal in the attribute
-                        ' layout.
+                        ' The empty value is what ParseNode treats as a removal, in either layout.
                         FxBPrices.modSharedFunctions.SetXmlAttribute(oPeriodsRoot, FxBPrices.modSharedFunctions.DeleteAttribName, "")
                     End If
                     oRet.ChildNodes(0).AppendChild(oRet.ImportNode(oPeriodsRoot, True))
