@@ -209,18 +209,10 @@ End Class
     End Function
     Private Function IReport_GetReportResults(ByVal reportCoverage As BridgeTraderInterfaces.BridgeTraderReportCoverages, ByVal personNumber As String, ByVal dateRequested As Date) As String Implements BridgeTraderInterfaces.IReport.GetReportResults
         Dim returnData As String
+        ' The query already holds the target application, when the report has one.
         Dim requestData As String = Me.IReport_GetQueryString(reportCoverage, personNumber, dateRequested)
-        Const SC_APP_TARGET_START = "&app="
-        Dim targetApplication As String
         Dim pageData As String
         Dim errorMessage As String = ""
-
-        targetApplication = GetAttributeValue(Me.MeSiteTreeNode, modBridgeTraderHelper.XS_WorksheetTarget, "")
-        ' This repeats the app check from GetQueryString against the same attribute, so the two
-        ' conditions must stay in step.
-        If targetApplication.Length > 0 And Not Me.IReport_ServletTarget.Equals(btlWorksheetTargetType.X_Web.ToString()) Then
-            requestData = requestData & SC_APP_TARGET_START & targetApplication
-        End If
 
         '-- 9.0.2 
         pageData = CBridgeTrader.GetWebPage(CType(Me.MeParent, CBridgeTrader), _

@@ -23,7 +23,7 @@ Partial Public Class CBridgeTrader
     ''' </summary>
     Private Function GetIpAddress(ByVal s As String) As String
         ' Get hostname from sHTTP
-        Dim Hostname As String = s.ToLower()
+        Dim Hostname As String = If(s.Contains("://"), New Uri(s).Host, s).ToLower()
         Dim Error_Renamed As System.Exception
         Dim host As System.Net.IPHostEntry
         host = Nothing

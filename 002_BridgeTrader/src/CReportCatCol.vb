@@ -15,17 +15,15 @@ Public Class CReportCatCol
     End Sub
     Friend Sub WaitForload()
         If Not (Ar Is Nothing) Then
-            If Not Ar.IsCompleted Then
-                ' Blocks until the background load finishes; an exception from fetching the XML,
-                ' which sits outside the Try, is rethrown here.
-                AsyncLoadCaller.EndInvoke(Ar.AsyncState, Ar)
-            End If
+            ' Blocks until the background load finishes, or ends the finished one; an exception
+            ' from fetching or reading the XML is rethrown here.
+            AsyncLoadCaller.EndInvoke(Ar.AsyncState, Ar)
+            AsyncLoadCaller = Nothing
+            Ar = Nothing
         End If
     End Sub
     Private Sub AsnycLoadReportsComplete(ByVal s As IAsyncResult)
         CType(s.AsyncState, CBridgeTrader).WriteLog("Async! Redy To Use Reports", ElsymLogger.LogLevel.Info, False)
-        AsyncLoadCaller = Nothing
-        Ar = Nothing
     End Sub
     Private Sub LoadTheReports(ByRef s As BridgeTraderInterfaces.IBridgeTrader)
         ' Count and Item read this collection while it is being filled, so callers need
@@ -62,7 +60,7 @@ Public Class CReportCatCol
                 cat = Nothing
             Next
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -152,7 +150,7 @@ Public Class CReportCol
             rep = New CReport
             rep.Initialize(s, bt)
             ' Reports are keyed by report id; a repeated id makes Add throw, which ends the outer
-            ' loop in LoadTheReports.
+            ' loop in LoadTheReports and reaches WaitForload.
             mCol.Add(rep, GetAttributeValue(s, modBridgeTraderHelper.ReportIdAttr, ""))
         End If
     End Sub

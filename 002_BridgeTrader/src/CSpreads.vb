@@ -231,10 +231,9 @@ Public Class CSpreads
             End If
         End If
 
-        ' The flag holds whatever the last imported spot or option element set, so it decides for
-        ' every later lookup whether office, group or master increments are added. False keeps
-        ' only the account's own increment.
-        If mDebugModeOn Then
+        ' Spot increments add the office, group or master increments; option increments stand
+        ' alone, whatever order the imported elements came in.
+        If txnType = BridgeTraderTxnTypes.SpotTrade Then
             If (accountInfo.PersonType = 1) Or (accountInfo.PersonType = 4 And accountInfo.GroupNumber <= 0) Or (accountInfo.PersonType = 6) Then
                 GetSpreadValue(accountInfo.OfficeNumber.ToString, Symbol, txnType, sv)
             ElseIf (accountInfo.PersonType = 2) Or (accountInfo.PersonType = 5) Then

@@ -177,17 +177,20 @@ Public Class BridgeTraderServerDataTests
 
     ''' <summary>
     ''' A customer's spot increment adds its office's, as the account list says (person type 1);
-    ''' the option increments stand alone.
+    ''' the option increments stand alone. The order of the server's elements changes neither.
     ''' </summary>
-    <Fact>
-    Public Sub SpreadsAreReadFromTheServersXmlAndAddUpAlongTheAccount()
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub SpreadsAreReadFromTheServersXmlAndAddUpAlongTheAccount(optionsFirst As Boolean)
         Dim client As New BTRemotingClient(Nothing)
         client.LoadAccountInfo("<accounts><" & [Module].t(Of String)(3464172500UI) & ">" & Field([Module].w(Of String)(876101168UI), 100) &
             Field([Module].v(Of String)(1018246060UI), 1) & Field([Module].v(Of String)(1016551929UI), 9) & "</" & [Module].t(Of String)(3464172500UI) & "></accounts>")
-        client.LoadSpreads("<spreads>" &
-            "<OptionSpreadIncrement><SpreadNumber>1</SpreadNumber><Symbol>EURUSD</Symbol><AccountNumber>100</AccountNumber><TxnType>1</TxnType><Ask>0.002</Ask><Bid>0.001</Bid></OptionSpreadIncrement>" &
-            "<SpotSpreadIncrement SpreadNumber=""1"" Symbol=""EURUSD""><Account AccountNumber=""100"" TxnType=""0"" Ask=""0.0002"" Bid=""0.0001"" />" &
-            "<Account AccountNumber=""9"" TxnType=""0"" Ask=""0.0003"" Bid=""0.0004"" /></SpotSpreadIncrement></spreads>")
+        Dim options As String = "<OptionSpreadIncrement><SpreadNumber>1</SpreadNumber><Symbol>EURUSD</Symbol><AccountNumber>100</AccountNumber><TxnType>1</TxnType><Ask>0.002</Ask><Bid>0.001</Bid></OptionSpreadIncrement>" &
+            "<OptionSpreadIncrement><SpreadNumber>1</SpreadNumber><Symbol>EURUSD</Symbol><AccountNumber>9</AccountNumber><TxnType>1</TxnType><Ask>0.003</Ask><Bid>0.003</Bid></OptionSpreadIncrement>"
+        Dim spot As String = "<SpotSpreadIncrement SpreadNumber=""1"" Symbol=""EURUSD""><Account AccountNumber=""100"" TxnType=""0"" Ask=""0.0002"" Bid=""0.0001"" />" &
+            "<Account AccountNumber=""9"" TxnType=""0"" Ask=""0.0003"" Bid=""0.0004"" /></SpotSpreadIncrement>"
+        client.LoadSpreads("<spreads>" & If(optionsFirst, options & spot, spot & options) & "</spreads>")
         Dim spreads As ISpreads = DirectCast(client, IBTRemotingClient).Spreads()
 
         Assert.Equal(0.0005, spreads.SpotAskIncrement("100", "EURUSD"), 10)
