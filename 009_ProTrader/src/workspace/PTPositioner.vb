@@ -35,11 +35,10 @@ Public Class PTPositioner
 
     Public Sub New(ByVal dock As RadDock, ByVal [overrides] As IDictionary(Of FxbCategory, Func(Of Form, DockWindow)))
         Me.New(dock)
-        ' Dictionary.Add rejects a key that is already present, so override keys must be
-        ' categories the first constructor did not register.
+        ' An override replaces the rule the first constructor registered for its category.
         If [overrides] IsNot Nothing AndAlso [overrides].Count > 0 Then
             For Each key As FxbCategory In [overrides].Keys
-                dockingFunctions.Add(key, [overrides](key))
+                dockingFunctions(key) = [overrides](key)
             Next
         End If
     End Sub
